@@ -1,0 +1,70 @@
+Namespace RalmeVo
+Partial Class frmGauge
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Panel2 As System.Windows.Forms.Panel
+    Friend WithEvents cmdManual As System.Windows.Forms.Button
+    Friend WithEvents cmdAuto As System.Windows.Forms.Button
+    Friend WithEvents cmdOFF As System.Windows.Forms.Button
+    Friend WithEvents lblCurrVal As System.Windows.Forms.Label
+    Friend WithEvents lblLpName As System.Windows.Forms.Label
+    Friend WithEvents Panel3 As System.Windows.Forms.Panel
+    Friend WithEvents lblFocus1 As System.Windows.Forms.Label
+    Friend WithEvents cmdWetOff As System.Windows.Forms.Button
+    Friend WithEvents cmdWetOn As System.Windows.Forms.Button
+    Friend WithEvents cmdFoam As System.Windows.Forms.Button
+    Friend WithEvents cmdO2Enrh As System.Windows.Forms.Button
+    Friend WithEvents cmd4Gas As System.Windows.Forms.Button
+    Friend WithEvents cmdSparge As System.Windows.Forms.Button
+    Friend WithEvents pnlAddDel As System.Windows.Forms.Panel
+    Friend WithEvents cmdAdd As System.Windows.Forms.Button
+    Friend WithEvents lblSetptUnits As System.Windows.Forms.Label
+    Friend WithEvents opnlGains As System.Windows.Forms.Panel
+    Friend WithEvents lblGains As System.Windows.Forms.Label
+    Friend WithEvents cmdFactory As System.Windows.Forms.Button
+    Friend WithEvents txtDeadband As System.Windows.Forms.TextBox
+    Friend WithEvents lblDeadBand As System.Windows.Forms.Label
+    Friend WithEvents txtNormal As System.Windows.Forms.TextBox
+    Friend WithEvents lblNormal As System.Windows.Forms.Label
+    Friend WithEvents txtIntegral As System.Windows.Forms.TextBox
+    Friend WithEvents lblIntegral As System.Windows.Forms.Label
+    Friend WithEvents txtProportional As System.Windows.Forms.TextBox
+    Friend WithEvents lblProportional As System.Windows.Forms.Label
+    Friend WithEvents opnlLimits As System.Windows.Forms.Panel
+    Friend WithEvents txtDspHigh As System.Windows.Forms.TextBox
+    Friend WithEvents lblDspHigh As System.Windows.Forms.Label
+    Friend WithEvents txtDspLow As System.Windows.Forms.TextBox
+    Friend WithEvents lblDspLow As System.Windows.Forms.Label
+    Friend WithEvents txtSetHigh As System.Windows.Forms.TextBox
+    Friend WithEvents lblSetHigh As System.Windows.Forms.Label
+    Friend WithEvents txtSetLow As System.Windows.Forms.TextBox
+    Friend WithEvents lblSetLow As System.Windows.Forms.Label
+    Friend WithEvents lblLimits As System.Windows.Forms.Label
+    Friend WithEvents opnlPWM As System.Windows.Forms.Panel
+    Friend WithEvents lblPWM As System.Windows.Forms.Label
+    Friend WithEvents txtPWM As System.Windows.Forms.TextBox
+    Friend WithEvents opnlDecPl As System.Windows.Forms.Panel
+    Friend WithEvents cmdDec1 As System.Windows.Forms.Button
+    Friend WithEvents cmdDec0 As System.Windows.Forms.Button
+    Friend WithEvents cmdDec2 As System.Windows.Forms.Button
+    Friend WithEvents cmdDec3 As System.Windows.Forms.Button
+    Friend WithEvents lblPWMUnits As System.Windows.Forms.Label
+    Friend WithEvents lblDecPl As System.Windows.Forms.Label
+    Friend WithEvents cmdFocus As System.Windows.Forms.Button
+    Friend WithEvents txtFocus As System.Windows.Forms.TextBox
+    Friend WithEvents cmdDel As System.Windows.Forms.Button
+    Friend WithEvents cmdRstTotal As System.Windows.Forms.Button
+    Friend WithEvents txtTotal As System.Windows.Forms.TextBox
+    Friend WithEvents lblTotal As System.Windows.Forms.Label
+    Friend WithEvents txtMixFlow As System.Windows.Forms.TextBox
+    Friend WithEvents lblMixFlow As System.Windows.Forms.Label
+    Friend WithEvents lblControlMode As System.Windows.Forms.Label
+    Friend WithEvents pnlMixSelect As System.Windows.Forms.Panel
+    Friend WithEvents chkCO2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkO2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkN2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkAir As System.Windows.Forms.CheckBox
+    Friend WithEvents lblMixSel As System.Windows.Forms.Label
+    Friend WithEvents lblFG As System.Windows.Forms.Label
+End Class
+End Namespace
