@@ -67,6 +67,16 @@ Public Class clsB310HdwModule
         DOUT_32Out = 2
     End Enum
 
+    ' Slow PWM channels of the gas mix module (slot 3): 0-3 the sparge valves, 4-7 the overlay valves
+    Public Enum OutDevIdxs
+        CO2_PrimOut = 0
+        N2_PrimOut = 1
+        Air_OverlayOut = 4
+        O2_OverlayOut = 5
+        N2_OverlayOut = 6
+        CO2_OverlayOut = 7
+    End Enum
+
     Public Enum XRS_State
         XRS_Startup = 0
         XRS_Init = 1

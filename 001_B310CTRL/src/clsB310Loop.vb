@@ -89,6 +89,14 @@ Public Class clsB310Loop
         CM_VOLHRV
     End Enum
 
+    ' Output A device of a gas loop: the gas it doses (same order as the gas constants)
+    Public Enum OutDevices
+        OD_CO2Out = 0
+        OD_N2Out = 1
+        OD_O2Out = 2
+        OD_AirOut = 3
+    End Enum
+
     Public Enum Action
         AC_DIRECT
         AC_DIRECT_W_EN
@@ -721,7 +729,7 @@ Public Class clsB310Loop
         If moController Is Nothing Then Return bNumTMFCs
 
         For i = 10 To 12
-            objModule = moController.Modules(i)
+            objModule = moController.HdwModules(i)
             If Not objModule Is Nothing Then
                 If objModule.Active Then
                     bNumTMFCs += CByte(1)
@@ -1523,11 +1531,11 @@ Public Class clsB310Loop
             ' device number is left as it was.
             If DevType = InType.IT_SERIAL Then
                 If miInpModule >= 0 And miInpModule < moController.NumModules Then
-                    If Not moController.Modules(miInpModule) Is Nothing Then
-                        InputDevices = moController.Modules(miInpModule).GetInputDevices
+                    If Not moController.HdwModules(miInpModule) Is Nothing Then
+                        InputDevices = moController.HdwModules(miInpModule).GetInputDevices
                         If Not InputDevices Is Nothing Then
                             If miInpDev >= 0 And miInpDev <= UBound(InputDevices) Then
-                                moController.Modules(miInpModule).FreeInputDevice(miInpDev)
+                                moController.HdwModules(miInpModule).FreeInputDevice(miInpDev)
                             End If
                         End If
                     End If
@@ -1545,7 +1553,7 @@ Public Class clsB310Loop
                 Return False
             End If
 
-            InputDevices = moController.Modules(ModNum).GetInputDevices()
+            InputDevices = moController.HdwModules(ModNum).GetInputDevices()
             If InputDevices Is Nothing Then
                 Return False
             End If
@@ -1564,7 +1572,7 @@ Public Class clsB310Loop
             ' releases it.
             If miInpModule = ModNum And miInpDev = DevNum Then
                 If DevType = InType.IT_NONE Then
-                    moController.Modules(ModNum).FreeInputDevice(DevNum)
+                    moController.HdwModules(ModNum).FreeInputDevice(DevNum)
                     miInpModule = -1
                     miInpDev = -1
                     meInType = InType.IT_NONE
@@ -1574,13 +1582,13 @@ Public Class clsB310Loop
                 Exit Function
             End If
 
-            If moController.Modules(ModNum).Active Then
+            If moController.HdwModules(ModNum).Active Then
 
-                ResultVal = moController.Modules(ModNum).AssignInputDevice(DevNum, miLpNumber, _
+                ResultVal = moController.HdwModules(ModNum).AssignInputDevice(DevNum, miLpNumber, _
                 "Input")
                 If ResultVal = DevType Then
                     If (miInpModule >= 0 And miInpModule < moController.NumModules) Then
-                        moController.Modules(miInpModule).FreeInputDevice(miInpDev)
+                        moController.HdwModules(miInpModule).FreeInputDevice(miInpDev)
                     End If
 
                     If ResultVal <> InType.IT_NONE Then
@@ -1662,11 +1670,11 @@ Public Class clsB310Loop
             If DevType = OutType.OT_SERIAL Then
 
                 If miOutAModule >= 0 And miOutAModule < moController.NumModules Then
-                    If Not moController.Modules(miOutAModule) Is Nothing Then
-                        OutputDevices = moController.Modules(miOutAModule).GetOutputDevices
+                    If Not moController.HdwModules(miOutAModule) Is Nothing Then
+                        OutputDevices = moController.HdwModules(miOutAModule).GetOutputDevices
                         If Not OutputDevices Is Nothing Then
                             If miOutADev >= 0 And miOutADev <= UBound(OutputDevices) Then
-                                moController.Modules(miOutAModule).FreeOutputDevice(miOutADev)
+                                moController.HdwModules(miOutAModule).FreeOutputDevice(miOutADev)
                             End If
                         End If
                     End If
@@ -1688,7 +1696,7 @@ Public Class clsB310Loop
                 End If
             End If
 
-            OutputDevices = moController.Modules(ModNum).GetOutputDevices()
+            OutputDevices = moController.HdwModules(ModNum).GetOutputDevices()
             If OutputDevices Is Nothing Then
                 Return False
             End If
@@ -1705,7 +1713,7 @@ Public Class clsB310Loop
 
             If miOutAModule = ModNum And miOutADev = DevNum Then
                 If DevType = OutType.OT_NONE Then
-                    moController.Modules(ModNum).FreeOutputDevice(DevNum)
+                    moController.HdwModules(ModNum).FreeOutputDevice(DevNum)
                     miOutAModule = -1
                     miOutADev = -1
                     meOutTypeA = OutType.OT_NONE
@@ -1716,8 +1724,8 @@ Public Class clsB310Loop
                 Exit Function
             End If
 
-            If moController.Modules(ModNum).Active Then
-                ResultVal = moController.Modules(ModNum).AssignOutputDevice(DevNum, _
+            If moController.HdwModules(ModNum).Active Then
+                ResultVal = moController.HdwModules(ModNum).AssignOutputDevice(DevNum, _
                 miLpNumber, "OutDevA")
                 ' Analog voltage is also accepted where the module reports current. The
                 ' requested type is stored, not the reported one, so SendOutputs applies the
@@ -1726,7 +1734,7 @@ Public Class clsB310Loop
                     ResultVal = OutType.OT_SPWM) OrElse (DevType = OutType.OT_ANALOG_V AndAlso _
                     ResultVal = OutType.OT_ANALOG_I) Then
                     If (miOutAModule >= 0 And miOutAModule < moController.NumModules) Then
-                        moController.Modules(miOutAModule).FreeOutputDevice(miOutADev)
+                        moController.HdwModules(miOutAModule).FreeOutputDevice(miOutADev)
                     End If
                     If ResultVal <> OutType.OT_NONE Then
                         miOutAModule = ModNum
@@ -1781,7 +1789,7 @@ Public Class clsB310Loop
                 Return False
             End If
 
-            OutputDevices = moController.Modules(ModNum).GetOutputDevices()
+            OutputDevices = moController.HdwModules(ModNum).GetOutputDevices()
             If OutputDevices Is Nothing Then
                 Return False
             End If
@@ -1798,7 +1806,7 @@ Public Class clsB310Loop
 
             If miOutBModule = ModNum And miOutBDev = DevNum Then
                 If DevType = OutType.OT_NONE Then
-                    moController.Modules(ModNum).FreeOutputDevice(DevNum)
+                    moController.HdwModules(ModNum).FreeOutputDevice(DevNum)
                     miOutBModule = -1
                     miOutBDev = -1
                     meOutTypeB = OutType.OT_NONE
@@ -1809,12 +1817,12 @@ Public Class clsB310Loop
                 Exit Function
             End If
 
-            If moController.Modules(ModNum).Active Then
-                ResultVal = moController.Modules(ModNum).AssignOutputDevice(DevNum, _
+            If moController.HdwModules(ModNum).Active Then
+                ResultVal = moController.HdwModules(ModNum).AssignOutputDevice(DevNum, _
                 miLpNumber, "OutDevB")
                 If ResultVal = DevType Then
                     If (miOutBModule >= 0 And miOutBModule < moController.NumModules) Then
-                        moController.Modules(miOutBModule).FreeOutputDevice(miOutBDev)
+                        moController.HdwModules(miOutBModule).FreeOutputDevice(miOutBDev)
                     End If
                     If ResultVal <> OutType.OT_NONE Then
                         miOutBModule = ModNum
@@ -1863,7 +1871,7 @@ Public Class clsB310Loop
                 Return False
             End If
 
-            OutputDevices = moController.Modules(ModNum).GetOutputDevices()
+            OutputDevices = moController.HdwModules(ModNum).GetOutputDevices()
             If OutputDevices Is Nothing Then
                 Return False
             End If
@@ -1880,7 +1888,7 @@ Public Class clsB310Loop
 
             If miAuxModule = ModNum And miAuxOutDev = DevNum Then
                 If DevType = OutType.OT_NONE Then
-                    moController.Modules(ModNum).FreeOutputDevice(DevNum)
+                    moController.HdwModules(ModNum).FreeOutputDevice(DevNum)
                     miAuxModule = -1
                     miAuxOutDev = -1
                     meAuxOutType = OutType.OT_NONE
@@ -1890,12 +1898,12 @@ Public Class clsB310Loop
                 Exit Function
             End If
 
-            If moController.Modules(ModNum).Active Then
-                ResultVal = moController.Modules(ModNum).AssignOutputDevice(DevNum, _
+            If moController.HdwModules(ModNum).Active Then
+                ResultVal = moController.HdwModules(ModNum).AssignOutputDevice(DevNum, _
                 miLpNumber, "AuxOut")
                 If ResultVal = DevType Then
                     If (miAuxModule >= 0 And miAuxModule < moController.NumModules) Then
-                        moController.Modules(miAuxModule).FreeOutputDevice(miAuxOutDev)
+                        moController.HdwModules(miAuxModule).FreeOutputDevice(miAuxOutDev)
                     End If
                     If ResultVal <> OutType.OT_NONE Then
                         miAuxModule = ModNum
@@ -1975,7 +1983,7 @@ Public Class clsB310Loop
         Try
 
             If miInpModule >= 0 And miInpModule < 14 Then
-                objModule = moController.Modules(miInpModule)
+                objModule = moController.HdwModules(miInpModule)
             Else
                 objModule = Nothing
             End If
@@ -2389,9 +2397,9 @@ Public Class clsB310Loop
                     If mbPrimary Then
                         ' A primary agitation loop drives the auxiliary SPWM at duty 0 of
                         ' period 1000; otherwise it is fully on at 1000 of 1000.
-                        moController.Modules(miAuxModule).SetSPWM(miAuxOutDev, 1000, 0)
+                        moController.HdwModules(miAuxModule).SetSPWM(miAuxOutDev, 1000, 0)
                     Else
-                        moController.Modules(miAuxModule).SetSPWM(miAuxOutDev, 1000, 1000)
+                        moController.HdwModules(miAuxModule).SetSPWM(miAuxOutDev, 1000, 1000)
                     End If
                 Catch Ex As Exception
                     If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
@@ -2481,7 +2489,7 @@ Public Class clsB310Loop
                         ' and 3. Only the air device (4) opens, at 100 %, and the overlay TMFC
                         ' is enabled only while the switch reads active.
                         Dim objModule As clsB310HdwModule
-                        objModule = moController.Modules(2)
+                        objModule = moController.HdwModules(2)
                         If Not objModule Is Nothing Then
                             If objModule(0) > 0 Then
 
@@ -2505,7 +2513,7 @@ Public Class clsB310Loop
                     Case ContMode.CM_WET_ON 'ALSO=ContMode.CM_LVL2_WET Then
 
                         Dim objModule As clsB310HdwModule
-                        objModule = moController.Modules(2)
+                        objModule = moController.HdwModules(2)
                         If Not objModule Is Nothing Then
                             If objModule(1) > 0 Then
                                 moController.SetOvlTMFC(True)
@@ -2528,7 +2536,7 @@ Public Class clsB310Loop
                     Case ContMode.CM_LVL3_WET
 
                         Dim objModule As clsB310HdwModule
-                        objModule = moController.Modules(2)
+                        objModule = moController.HdwModules(2)
                         If Not objModule Is Nothing Then
                             If objModule(2) > 0 Then
                                 moController.SetOvlTMFC(True)
@@ -2900,7 +2908,7 @@ Public Class clsB310Loop
             If miInpModule >= 0 And miInpModule < 15 Then ' Fault with input 12 is thrown so that remaining 
                 ' controls still run if there is a hardware 
                 ' failure with a module
-                InputModule = moController.Modules(miInpModule)
+                InputModule = moController.HdwModules(miInpModule)
             Else
                 InputModule = Nothing
             End If
@@ -3195,7 +3203,7 @@ Public Class clsB310Loop
                         Dim FBModule As clsB310HdwModule
                         Dim bFB1 As Boolean
 
-                        FBModule = moController.Modules(2)
+                        FBModule = moController.HdwModules(2)
                         ' Without module 2, Control exits before the output is set or
                         ' published.
                         If FBModule Is Nothing Then Exit Sub
@@ -3743,9 +3751,9 @@ Public Class clsB310Loop
             abOutput(10) = CInt(MeasTemp * 10) Mod 256
             abOutput(11) = CInt(MeasTemp * 10) \ 256
 
-            If moController.Modules(8) Is Nothing = False Then
-                moController.Modules(8).SetOutputs(abOutput)
-                moController.Modules(8).SendCal = True
+            If moController.HdwModules(8) Is Nothing = False Then
+                moController.HdwModules(8).SetOutputs(abOutput)
+                moController.HdwModules(8).SendCal = True
             End If
 
         Catch Ex As Exception
@@ -3764,7 +3772,7 @@ Public Class clsB310Loop
         Try
 
             ' Send Output A                   
-            objModule = moController.Modules(miOutAModule)
+            objModule = moController.HdwModules(miOutAModule)
             Select Case meOutTypeA
 
                 Case OutType.OT_SERIAL
@@ -3793,11 +3801,11 @@ Public Class clsB310Loop
                             'TMFC cannot handel OUTPUT VALUES BELOW THE LOWER OPERATING
                             'VALUE
                             objModule.SetDigTMFCOut(mfTransOutA)
-                            moController.Modules(3).SetSPWM(2, 2000, 0)
-                            moController.Modules(3).SetSPWM(3, 2000, 2000)
+                            moController.HdwModules(3).SetSPWM(2, 2000, 0)
+                            moController.HdwModules(3).SetSPWM(3, 2000, 2000)
                         Else
-                            moController.Modules(3).SetSPWM(2, 2000, 2000)
-                            moController.Modules(3).SetSPWM(3, 2000, 0)
+                            moController.HdwModules(3).SetSPWM(2, 2000, 2000)
+                            moController.HdwModules(3).SetSPWM(3, 2000, 0)
                         End If
                     ElseIf GetMixLoopGas(miLpNumber) = 2 Then
                         'if no O2 output in 4GAS mode send N2 output
@@ -3897,7 +3905,7 @@ Public Class clsB310Loop
             End Select
 
             ' Send Output B if desired
-            objModule = moController.Modules(miOutBModule)
+            objModule = moController.HdwModules(miOutBModule)
             Select Case meOutTypeB
 
                 Case OutType.OT_FPWM

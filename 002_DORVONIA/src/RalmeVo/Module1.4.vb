@@ -13,7 +13,6 @@ Namespace RalmeVo
 Partial Module Module1
 
 
-    Public Const TOKEN_ADJUST_PRIVILEGES As Integer = 32
 
 
     ''' <summary>

@@ -8,7 +8,6 @@ Imports B310CTRL
 Namespace RalmeVo
 Partial Module Module1
 
-    Public Const TOKEN_ADJUST_PRIVILEGES As Integer = 32
 
 #Region "Pages - Controller"
     Sub ChangeGasMixPeriod(ByVal iUnit As Integer, ByVal fValue As Double)

@@ -8,7 +8,6 @@ Namespace RalmeVo
 Partial Module Module1
 
 
-    Public Const TOKEN_ADJUST_PRIVILEGES As Int32 = &H20
 
 
 

@@ -2,16 +2,6 @@ Namespace RalmeVo
 Partial Public Class frmCasc1
     Inherits System.Windows.Forms.Form
     ''' <summary>
-    ''' These four codes name the number-pad item, and they index sLabels as iType - MINSET. MAXSET
-    ''' also marks "no loop" in loop numbers, and MINOUT is the last loop index, so loops run 0 to
-    ''' 31.
-    ''' </summary>
-    Const MINSET As Int32 = 30
-    Const MINOUT As Int32 = 31
-    Const MAXSET As Int32 = 32
-    Const MAXOUT As Int32 = 33
-
-    ''' <summary>
     ''' Rebuilds all five follower lists for the source in iLpFrom and resets every follower slot to
     ''' NONE before SetSelIdx reselects the stored links.
     ''' </summary>
