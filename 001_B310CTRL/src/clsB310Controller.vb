@@ -648,11 +648,10 @@ Public Class clsB310Controller
                 End If
                 moGSEScale = Nothing
             End If
-            ' RmvController undoes the AddController made in New. The shared reference is then
-            ' cleared, so a controller created afterwards builds a new port.
-            If ScadaPort.mSCADAPort IsNot Nothing Then
+            ' RmvController undoes the AddController made in New. The port clears the shared
+            ' reference after its last controller, so a controller created afterwards builds a new port.
+            If ScadaPort.mSCADAPort IsNot Nothing And miControlNumber < 4 Then
                 ScadaPort.mSCADAPort.RmvController()
-                ScadaPort.mSCADAPort = Nothing
             End If
             If objModSlave IsNot Nothing Then
                 objModSlave.Dispose()
