@@ -164,7 +164,7 @@ Public Class clsSCADAPort
             moThread.Start()
         Catch ex As Exception
             If ActivityLog.Logger IsNot Nothing Then
-                ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, "SCADA port " & msConnection & " not opened: " & ex.Message)
+                ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, "SCADA port " & msConnection & " (COM" & miCommPort & ", TCP " & miTCPPort & ") not opened: " & ex.Message)
             End If
             ClosePort()
         End Try
