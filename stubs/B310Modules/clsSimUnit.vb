@@ -77,6 +77,8 @@ Public Class clsSimUnit
 
     Public Sub Start()
         moListener = New Net.Sockets.TcpListener(moAddress, miPort)
+        ' Started again at once on the same port after a stop
+        moListener.Server.SetSocketOption(Net.Sockets.SocketOptionLevel.Socket, Net.Sockets.SocketOptionName.ReuseAddress, True)
         moListener.Start()
         miPort = CType(moListener.LocalEndpoint, Net.IPEndPoint).Port
         mbRunning = True
