@@ -1,6 +1,11 @@
 Public Class clsB310Controller
     Implements IDisposable
 
+    ' Hardware module slots by function, as indexes of HdwModules
+    Public Enum MODULES
+        GASMODULE = 3
+    End Enum
+
     Private moCtrlBus As clsB310ControlBus  ' Copy of reference to clsB310ControlBus object for this object
 
     ' Reference to the configuration object for the total assy.  This controller is 0 of the assembly

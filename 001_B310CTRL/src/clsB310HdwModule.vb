@@ -77,6 +77,21 @@ Public Class clsB310HdwModule
         CO2_OverlayOut = 7
     End Enum
 
+    ' The four sparge valves of the gas mix module (slot 3) by gas, as channel numbers for
+    ' OverrideSPWM (same order as clsB310Loop.OutDevices)
+    Public Enum MUX_CO2
+        MUX_NUM = 0
+    End Enum
+    Public Enum MUX_N2
+        MUX_NUM = 1
+    End Enum
+    Public Enum MUX_O2
+        MUX_NUM = 2
+    End Enum
+    Public Enum MUX_AIR
+        MUX_NUM = 3
+    End Enum
+
     Public Enum XRS_State
         XRS_Startup = 0
         XRS_Init = 1

@@ -107,6 +107,11 @@ Public Class clsB310Loop
         AC_2CH_OVERLP
     End Enum
 
+    ' Control modes of a loop's output as the operator screens name them
+    Public Enum OutLpMode
+        ManualCtl = ContMode.CM_MANUAL
+    End Enum
+
 #End Region
 
 #Region " Member Variables "

@@ -8,6 +8,21 @@ Module Globals
     ''' Holds the main INI parameters described by typMain.
     ''' </summary>
     Public MainIni As typMain
+
+    ''' <summary>
+    ''' The read-only program drive and the writable data drive. They are read once at start from
+    ''' the settings DORVONIA_READDRIVE and DORVONIA_WRITEDRIVE (environment variables), so that
+    ''' both can be folders of this machine; without them they are C:\ and D:\.
+    ''' </summary>
+    Public ReadOnly READDRIVE As String = DriveSetting("DORVONIA_READDRIVE", "C:\") 'Primary read-only drive
+    Public ReadOnly WRITEDRIVE As String = DriveSetting("DORVONIA_WRITEDRIVE", "D:\") 'Primary writable drive
+
+    Private Function DriveSetting(ByVal sName As String, ByVal sDefault As String) As String
+        Dim sValue As String = Environment.GetEnvironmentVariable(sName)
+        If sValue Is Nothing OrElse sValue = "" Then Return sDefault
+        If Not sValue.EndsWith("\") And Not sValue.EndsWith("/") Then sValue = sValue & "\"
+        Return sValue
+    End Function
     ''' <summary>
     ''' Current alarm state of one loop. gAlmActive holds one per controller and loop. This is a
     ''' Structure, so a copy taken into a local variable does not change the array. Assign through
@@ -108,10 +123,7 @@ Module Globals
     Public ControllerStatus(3) As Integer
     Public UserLoops(31) As clsLoopConfig
     Public RM As clsResMgr
-    ''' <summary>
-    ''' This path is written out in full. Changing READDRIVE, NBSDIR or LOCKDIR does not move it.
-    ''' </summary>
-    Public gsDefFile As String = "C:\DORVONIA\Locked\BF310CONTROL.DEF"
+    Public gsDefFile As String = READDRIVE & NBSDIR & LOCKDIR & "BF310CONTROL.DEF"
 
     Public MaintModeTimer As Integer = 0
     Public MaintKeyFile As String = ""
@@ -133,8 +145,6 @@ Module Globals
     ''' Each of these ends in a backslash, so they join without a separator. For example, WRITEDRIVE
     ''' &amp; NBSDIR &amp; RECIPEDIR = "D:\DORVONIA\RECIPES\".
     ''' </summary>
-    Public Const READDRIVE = "C:\" 'Primary read-only drive
-    Public Const WRITEDRIVE = "D:\" 'Primary writable drive
     Public Const ACTIVEDIR = "Active\" 'Default Active recipe dir
     Public Const NBSDIR = "DORVONIA\"
     Public Const RECIPEDIR = "RECIPES\"
@@ -331,7 +341,7 @@ Module Globals
     Public aryAlarms(5, 20) As structAlarm
 
     ''' <summary>
-    ''' Empty until SetMainDirectory sets it to "C:\DORVONIA\", with the trailing backslash.
+    ''' Empty until SetMainDirectory sets it to READDRIVE &amp; "DORVONIA\", with the trailing backslash.
     ''' </summary>
     Public gsMainDir As String = ""
 
@@ -340,7 +350,7 @@ Module Globals
     ''' <summary>
     ''' No trailing backslash here, unlike gsMainDir.
     ''' </summary>
-    Public sCurrentDirectory As String = "C:\DORVONIA"
+    Public sCurrentDirectory As String = READDRIVE & "DORVONIA"
     Public UnitNumber As Integer = 0
     Public LoopNumber As Integer = 0
 
@@ -382,5 +392,125 @@ Module Globals
     ''' 4 x 32 x 32 = 4096 entries.
     ''' </summary>
     Public gShutMask(3, 31, 31) As Boolean 'Masks the resume of a loop due to other loops reenabling
+    ''' <summary>
+    ''' Loop kinds named by other builds of this program that this build never configures
+    ''' (BuildCfgInfo and the loop types of clsB310Loop.LpType have no such loops). Their values
+    ''' lie outside LpType, so a test of a loop against one of them never holds.
+    ''' </summary>
+    Public Enum LpTypes
+        lpPID = 100
+        lpCascadePID
+        lpPIDLoop
+        lpMAN
+        lpAOUT
+        lpAccessory1
+        lpInoculation
+        lpAirflow
+        lpCondenser
+        Humidity
+        CO
+        Agas
+        O2
+        lptSampleTo
+        lptSampleFrom
+        lpPSIP5
+        lpSTK1_5
+        lpCOUNTER
+        lpOVERFLOW
+        SuperZero
+        N2CAL
+        CapLoop
+        NonPrim
+        PressLoop
+        DigitalData
+        PFCloop
+        ZERO_BLEED
+        PERFUSION
+        FILTRATION
+        FERMENTATION
+        Linearity
+        FlowCascade
+        OxygenCascade
+        LT_AGITREGWEIGHT
+        LT_PHREGWEIGHT
+        PWM_TC_TEMPERATURE
+        Main_Heater
+        Skin_Heater
+        Probe_Gas
+    End Enum
+
+    ''' <summary>
+    ''' Input kinds of other builds; outside clsB310Loop.InType, so they never match.
+    ''' </summary>
+    Public Enum InTypes
+        ChkEthLowAlm = 100
+        ChkEthMoist
+        FlowCascInput
+    End Enum
+
+    ''' <summary>
+    ''' Output kinds of other builds; outside clsB310Loop.OutType, so they never match.
+    ''' </summary>
+    Public Enum OutTypes
+        VALVE = 100
+        VFD
+        PROPVALVE
+    End Enum
+
+    ''' <summary>
+    ''' Gas mix modes as stored in GasMixMode (CONTROL file key and UnitIni/controller field).
+    ''' </summary>
+    Public Enum MIX_MODE
+        AIR_MODE = 1
+        O2_MODE = 3
+        N2_MODE = 4
+        CO2_MODE = 5
+        N2GAS = 5
+    End Enum
+
+    ''' <summary>
+    ''' Gas mix choices of the setup page beside the numbered ones (0, 1, 3, 4, 5).
+    ''' </summary>
+    Public Enum eGasMix
+        GasCO2 = 6
+        GasNH3 = 7
+    End Enum
+
+    ''' <summary>
+    ''' Number pad change items beside the numbered ones (see frmInNumber.SetChangeItem).
+    ''' </summary>
+    Public Enum ChgItem
+        CascLinBoost = 72
+        CascLinCutoff = 73
+        FermLinearity = 74
+    End Enum
+
+    ''' <summary>
+    ''' Screen numbers of frmMain.ChangeScreen: the status (summary) screen is 0.
+    ''' </summary>
+    Public Enum CurScreen
+        Status = 0
+    End Enum
+
+    ''' <summary>
+    ''' State of an alarm in AlarmStatus (TestAlarm sets 16 when an alarm is raised).
+    ''' </summary>
+    Public Enum AlarmCodes
+        ALARM = 16
+    End Enum
+
+    ''' <summary>
+    ''' Default gain sets of GetDefGain, given as the loop types that use them; the three sets
+    ''' that no loop type of this build has lie outside clsB310Loop.LpType.
+    ''' </summary>
+    Public Enum LoopTypeValues
+        ltT1 = 0        'temperature (LT_TEMP)
+        ltRPM = 1       'agitation (LT_AGIT)
+        ltPh = 3        'pH (LT_PH), which takes the ltTCarp set
+        ltTheta = 4     'DO (LT_DO)
+        ltTCarp = 100
+        ltTEthanol = 101
+        ltTipSpeed = 102
+    End Enum
 End Module
 End Namespace

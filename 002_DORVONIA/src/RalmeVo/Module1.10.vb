@@ -402,7 +402,7 @@ Partial Module Module1
                 If s = sSep Then
                     ' Loops already Off are left alone so their resume mode is not replaced with
                     ' Off.
-                    If goLoops(iUnit, CInt(sN)).Active AndAlso goLoops(iUnit, CInt(sN)).ControlMode <> clsB310Loop.ContMode.Off Then
+                    If goLoops(iUnit, CInt(sN)).Active AndAlso goLoops(iUnit, CInt(sN)).ControlMode <> clsB310Loop.ContMode.CM_OFF Then
                         gAlmResumeMode(iUnit, CInt(sN)) = goLoops(iUnit, CInt(sN)).ControlMode
                         ChangeControlMode(iUnit, CInt(sN), 0)
                     End If
@@ -444,14 +444,14 @@ Partial Module Module1
             End If
             ' The loop's in-memory limits are updated before the database writes, so they change
             ' even if a save fails.
-            goLoops(iUnit, iLoop).TrendHighLimit = gobjLogger.TrendSettings.Value(iUnit, iPosition)
+            goLoops(iUnit, iLoop).TrendHighLimit = gobjLogger.TrendSettings.DisplayHigh(iUnit, iPosition)
             goLoops(iUnit, iLoop).TrendLowLimit = gobjLogger.TrendSettings.DisplayLow(iUnit, iPosition)
 
             sVal(0) = CStr(iPosition)
             ' The colour is stored as its KnownColor number; a colour that is not a known colour
             ' gives 0.
             sVal(1) = CStr(CInt(gobjLogger.TrendSettings.DisplayColor(iUnit, iPosition).ToKnownColor))
-            sVal(2) = CStr(gobjLogger.TrendSettings.Value(iUnit, iPosition))
+            sVal(2) = CStr(gobjLogger.TrendSettings.DisplayHigh(iUnit, iPosition))
             sVal(3) = CStr(gobjLogger.TrendSettings.DisplayLow(iUnit, iPosition))
             sVal(4) = CStr(gobjLogger.TrendSettings.SampleRate(iUnit, iPosition))
             SaveDBValue(iUnit, iLoop, dbCol(0), sVal(0), False)

@@ -1489,7 +1489,7 @@ Partial Module Module1
         Next
         FileContentString = FileContentString & "[END]" & vbCrLf
         ' There is one file per unit, named from the unit number; unit 2 writes CONTROL2.CFG.
-        tn = "D:\Active\CONTROL" & Unit & ".CFG"
+        tn = WRITEDRIVE & "Active\CONTROL" & Unit & ".CFG"
         SaveIniFile(tn, FileContentString)
 
         ' Copy control configuration file to backup directory

@@ -188,19 +188,19 @@ Partial Module Module1
 
                 Select Case LoopType
 
-                    Case B310CTRL.clsB310Loop.LpType.lpTemperature
+                    Case B310CTRL.clsB310Loop.LpType.LT_TEMP
                         If fValue < 25 Then fValue = 25
 
-                    Case B310CTRL.clsB310Loop.LpType.lpStirSpeed
+                    Case B310CTRL.clsB310Loop.LpType.LT_AGIT
                         If fValue < 10 Then fValue = 10
 
-                    Case B310CTRL.clsB310Loop.LpType.lpAccessory1
+                    Case LpTypes.lpAccessory1
                         If fValue < 2 Then fValue = 2
 
-                    Case B310CTRL.clsB310Loop.LpType.lpInoculation
+                    Case LpTypes.lpInoculation
                         If fValue < 6 Then fValue = 6
 
-                    Case B310CTRL.clsB310Loop.LpType.lpTMFC
+                    Case B310CTRL.clsB310Loop.LpType.LT_ANALOG
                         ' A TMFC low limit of exactly zero is kept as is. Any other value is
                         ' raised to 0.2% of OnModeScale, for example 0.02 on a scale of 10. A
                         ' scale of exactly 5 uses 0.05 instead of 0.01.
@@ -214,7 +214,7 @@ Partial Module Module1
 
                     ' Sparge loops have no type floor; only the high-limit cap below applies to
                     ' them.
-                    Case B310CTRL.clsB310Loop.LpType.lpCO2_N2_Sparge, B310CTRL.clsB310Loop.LpType.lpO2_Sparge
+                    Case B310CTRL.clsB310Loop.LpType.LT_GAS, B310CTRL.clsB310Loop.LpType.LT_GAS
 
                     Case Else
                         If fValue < 0 Then fValue = 0
@@ -259,7 +259,7 @@ Partial Module Module1
 
                 Select Case LoopType
 
-                    Case B310CTRL.clsB310Loop.LpType.lpTemperature
+                    Case B310CTRL.clsB310Loop.LpType.LT_TEMP
 
                         ' A VesselSize of 0 allows a temperature ceiling of 200; any other size
                         ' allows 150.
@@ -270,19 +270,19 @@ Partial Module Module1
                         End If
 
 
-                    Case B310CTRL.clsB310Loop.LpType.lpStirSpeed
+                    Case B310CTRL.clsB310Loop.LpType.LT_AGIT
                         If fValue > 40 Then fValue = 40
 
-                    Case B310CTRL.clsB310Loop.LpType.lpAccessory1
+                    Case LpTypes.lpAccessory1
                         If fValue > 12 Then fValue = 12
 
-                    Case B310CTRL.clsB310Loop.LpType.lpInoculation
+                    Case LpTypes.lpInoculation
                         If fValue > 8 Then fValue = 8  'Amended max to 8hrs
 
-                    Case B310CTRL.clsB310Loop.LpType.lpAirflow
+                    Case LpTypes.lpAirflow
                         If fValue > 150 Then fValue = 150
 
-                    Case B310CTRL.clsB310Loop.LpType.lpTMFC
+                    Case B310CTRL.clsB310Loop.LpType.LT_ANALOG
                         ' With a TMFC range of 20 the ceiling is fixed at 7.5. Otherwise the
                         ' ceiling is OnModeScale itself.
                         If UnitIni(iUnit).TMFCRange = 20 Then
@@ -304,7 +304,7 @@ Partial Module Module1
 
                         End If
 
-                    Case B310CTRL.clsB310Loop.LpType.lpCO2_N2_Sparge, B310CTRL.clsB310Loop.LpType.lpO2_Sparge
+                    Case B310CTRL.clsB310Loop.LpType.LT_GAS, B310CTRL.clsB310Loop.LpType.LT_GAS
 
                     Case Else
                         If fValue > 100 Then fValue = 100
@@ -484,16 +484,16 @@ Partial Module Module1
             ' changed loop is a heater or a condenser, every loop of that same type on the unit
             ' (indices 0 to 31) gets the new period and its own database row. The Else branch runs
             ' before any For, so it still saves under the caller's index.
-            If goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.lpHeater Then
+            If goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.LT_TEMP Then
                 For iLoop = 0 To 31
-                    If goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.lpHeater Then
+                    If goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.LT_TEMP Then
                         goLoops(iUnit, iLoop).PWMPeriod = CInt(fValue)
                         Call SaveDBValue(iUnit, iLoop, sParameter, CStr(fValue), True)
                     End If
                 Next
-            ElseIf goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.lpCondenser Then
+            ElseIf goLoops(iUnit, iLoop).LoopType = LpTypes.lpCondenser Then
                 For iLoop = 0 To 31
-                    If goLoops(iUnit, iLoop).LoopType = B310CTRL.clsB310Loop.LpType.lpCondenser Then
+                    If goLoops(iUnit, iLoop).LoopType = LpTypes.lpCondenser Then
                         goLoops(iUnit, iLoop).PWMPeriod = CInt(fValue)
                         Call SaveDBValue(iUnit, iLoop, sParameter, CStr(fValue), True)
                     End If

@@ -75,7 +75,7 @@ Partial Module Module1
             If (lModule = 11 And lDevice = 0) Then
                 Dim i As Integer
                 For i = 0 To 31
-                    If (goLoops(iUnit, i).LoopType = clsB310Loop.LpType.lptTMCFlow And goLoops(iUnit, i).InputModule = 11 And goLoops(iUnit, i).InputDevice = 1) Then
+                    If (goLoops(iUnit, i).LoopType = clsB310Loop.LpType.LT_ANALOG And goLoops(iUnit, i).InputModule = 11 And goLoops(iUnit, i).InputDevice = 1) Then
                         goLoops(iUnit, i).InputOffset = goLoops(iUnit, iLoop).InputOffset
                         goLoops(iUnit, i).ZeroStandard = goLoops(iUnit, iLoop).ZeroStandard
                         SaveDBValue(iUnit, i, l_sKeys(1), CStr(dValue(1)), False)
@@ -150,7 +150,7 @@ Partial Module Module1
                 If (lModule = 11 And lDevice = 0) Then
                     Dim i As Integer
                     For i = 0 To 31
-                        If (goLoops(iUnit, i).LoopType = clsB310Loop.LpType.lptTMCFlow And goLoops(iUnit, i).InputModule = 11 And goLoops(iUnit, i).InputDevice = 1) Then
+                        If (goLoops(iUnit, i).LoopType = clsB310Loop.LpType.LT_ANALOG And goLoops(iUnit, i).InputModule = 11 And goLoops(iUnit, i).InputDevice = 1) Then
                             goLoops(iUnit, i).InputOffset = goLoops(iUnit, iLoop).InputOffset
                             goLoops(iUnit, i).ZeroStandard = goLoops(iUnit, iLoop).ZeroStandard
                             SaveDBValue(iUnit, i, l_sKeys(1), CStr(dValue(1)), False)
@@ -250,9 +250,9 @@ Partial Module Module1
             dTotFlowRate = goLoops(iUnit, iLoop).PumpTotalFlowRate
             ' Input loops add their share of the calibrated rate. Every other input type adds the
             ' live current reading instead.
-            If goLoops(iUnit, iLoop).InputType = clsB310Loop.InType.itInput Then
+            If goLoops(iUnit, iLoop).InputType = clsB310Loop.InType.IT_NONE Then
                 dOutput = goLoops(iUnit, iLoop).OutPercent
-                If goLoops(iUnit, iLoop).LoopType = clsB310Loop.LpType.lptOverlay Then
+                If goLoops(iUnit, iLoop).LoopType = clsB310Loop.LpType.LT_GASOVLY Then
                     Dim sTempStr As String
                     sTempStr = goLoops(iUnit, iLoop).LpName
                     ' Overlay loops whose names start with "Ovl" take their rate from the overlay
@@ -287,7 +287,7 @@ Partial Module Module1
                     ' never stored below.
                     dCalFlowRate = CDbl(GetDBValue(iUnit, iLoop, l_sKey(0)))
                 End If
-                If (dOutput > 0 And dCalFlowRate > 0 And goLoops(iUnit, iLoop).LoopType <> clsB310Loop.LpType.lptSampleTo And goLoops(iUnit, iLoop).LoopType <> clsB310Loop.LpType.lptSampleFrom) Then
+                If (dOutput > 0 And dCalFlowRate > 0 And goLoops(iUnit, iLoop).LoopType <> LpTypes.lptSampleTo And goLoops(iUnit, iLoop).LoopType <> LpTypes.lptSampleFrom) Then
                     ' Sample-to and sample-from loops never add to the total, and a zero or
                     ' negative output leaves it unchanged. The step is calibrated rate times
                     ' output fraction, so 2.0 at 50% output adds 1.0 on each call.

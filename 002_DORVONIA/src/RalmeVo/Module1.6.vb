@@ -58,13 +58,13 @@ Partial Module Module1
         sFile = ""
 
         Try
-            sFile = "D:\Active\DORVONIA.CFG"
+            sFile = WRITEDRIVE & "Active\DORVONIA.CFG"
 
             ' Dir returns the file name only when the file exists. Otherwise the default is copied
             ' in and flushed before it is read.
             If UCase(Dir(sFile, FileAttribute.Normal)) <> "DORVONIA.CFG" Then
                 MsgBox("Main INI file Not Found. Defaulting to Original Settings...", MsgBoxStyle.Information, "ERROR-Loading INI File")
-                FileCopy("C:\DORVONIA\Locked\DORVONIA.DEF", sFile)
+                FileCopy(READDRIVE & "DORVONIA\Locked\DORVONIA.DEF", sFile)
                 FlushFileToDisk(sFile)
             End If
 
@@ -165,7 +165,7 @@ Partial Module Module1
                 MsgBox("Controller Object Not Found", MsgBoxStyle.OkOnly, Nothing)
             End If
 
-            gsDefFile = "C:\DORVONIA\Locked\CGDisp50CONTROL.DEF"
+            gsDefFile = READDRIVE & "DORVONIA\Locked\CGDisp50CONTROL.DEF"
             ' The unit index is part of each file name: unit 2 uses CONTROL2.CFG and
             ' CalibrationBackup2.dat.
             sCntl = "CONTROL" & i & ".CFG"
@@ -173,14 +173,14 @@ Partial Module Module1
 
             ' A missing control file is replaced by the default and DefaultStart is set. An
             ' existing file is validated instead.
-            If UCase(Dir("D:\Active\" & sCntl, FileAttribute.Normal)) <> UCase(sCntl) Then
+            If UCase(Dir(WRITEDRIVE & "Active\" & sCntl, FileAttribute.Normal)) <> UCase(sCntl) Then
                 DefaultStart = True
                 If Not MsgFlag Then
                     MsgBox("Unit " & i & " INI file Not Found. Defaulting to Original Settings...", MsgBoxStyle.Information, "ERROR-Loading INI File")
                     MsgFlag = True
                 End If
-                FileCopy(gsDefFile, "D:\Active\" & sCntl)
-                FlushFileToDisk("D:\Active\" & sCntl)
+                FileCopy(gsDefFile, WRITEDRIVE & "Active\" & sCntl)
+                FlushFileToDisk(WRITEDRIVE & "Active\" & sCntl)
             Else
                 'data file not valid
                 ValidateConfigFile(i)
@@ -188,7 +188,7 @@ Partial Module Module1
 
             ' The backup file decides the direction. If it exists, calibrations are restored from
             ' it. If not, a backup is made and the start is marked clean.
-            If File.Exists("D:\Active\" & sBKFile) Then
+            If File.Exists(WRITEDRIVE & "Active\" & sBKFile) Then
                 RetrieveTMFCCalBackup(i)
                 RetrieveBF510Backup(i)
                 RetrieveLoopCalBackup(i)
@@ -200,7 +200,7 @@ Partial Module Module1
                 CleanStartFlag = True
             End If
 
-            sIniFile = LoadIniFile("D:\Active\" & sCntl)
+            sIniFile = LoadIniFile(WRITEDRIVE & "Active\" & sCntl)
 
             'Read the Controller section
             sKey = "[CONTROLLER]"
@@ -463,11 +463,11 @@ Partial Module Module1
         sVal = ""
 
         Try
-            sFile = "D:\Active\DORVONIA.CFG"
+            sFile = WRITEDRIVE & "Active\DORVONIA.CFG"
 
             ' When the active file is missing, the edit is written to the default file itself.
             If UCase(Dir(sFile, FileAttribute.Normal)) <> "DORVONIA.CFG" Then
-                sFile = "C:\DORVONIA\Locked\DORVONIA.DEF"
+                sFile = READDRIVE & "DORVONIA\Locked\DORVONIA.DEF"
             End If
 
             sIniFile = LoadIniFile(sFile)
@@ -541,12 +541,12 @@ Partial Module Module1
 
             ' A missing control file is created from CONTROL.DEF, not from the gsDefFile that
             ' FillUnitIni copies.
-            If UCase(Dir("D:\Active\" & sFile, FileAttribute.Normal)) <> sFile Then
-                FileCopy("C:\DORVONIA\Locked\CONTROL.DEF", "D:\Active\" & sFile)
-                FlushFileToDisk("D:\Active\" & sFile)
+            If UCase(Dir(WRITEDRIVE & "Active\" & sFile, FileAttribute.Normal)) <> sFile Then
+                FileCopy(READDRIVE & "DORVONIA\Locked\CONTROL.DEF", WRITEDRIVE & "Active\" & sFile)
+                FlushFileToDisk(WRITEDRIVE & "Active\" & sFile)
             End If
 
-            sIniFile = LoadIniFile("D:\Active\" & sFile)
+            sIniFile = LoadIniFile(WRITEDRIVE & "Active\" & sFile)
 
             sKey = Sitem
             iStart = InStr(sIniFile, sKey)
@@ -573,7 +573,7 @@ Partial Module Module1
             sVal = "=" + sNewValue
             sLine = sLeft + sVal + sRight
 
-            WriteTextFile("D:\Active\" & sFile, sLine, True)
+            WriteTextFile(WRITEDRIVE & "Active\" & sFile, sLine, True)
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, _

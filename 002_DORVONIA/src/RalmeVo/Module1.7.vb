@@ -254,19 +254,19 @@ Partial Module Module1
                 loopType = goLoops(iUnit, iLoop).LoopType
                 fOldLowLimit = goLoops(iUnit, iLoop).ABSLowLimit
 
-                If loopType = LpType.Temp Then
+                If loopType = LpType.LT_TEMP Then
                     'Temperature
                     If fValue > 500 Then fValue = 500
-                ElseIf loopType = LpType.Humidity Then
+                ElseIf loopType = LpTypes.Humidity Then
                     'Humidity
                     If fValue > 80 Then fValue = 80
-                ElseIf loopType = LpType.CO Or loopType = LpType.Agas Then
+                ElseIf loopType = LpTypes.CO Or loopType = LpTypes.Agas Then
                     'Agas or CO
                     If fValue > 12 Then fValue = 12
-                ElseIf loopType = LpType.O2 Then
+                ElseIf loopType = LpTypes.O2 Then
                     'O2
                     If fValue > goLoops(iUnit, iLoop).OnModeScale Then fValue = goLoops(iUnit, iLoop).OnModeScale
-                ElseIf loopType = LpType.SerialGas Or loopType = LpType.SERIAL Then
+                ElseIf loopType = LpType.LT_SERIAL Or loopType = LpType.LT_SERIAL Then
                     'Serial (A). Do nothing.
                 Else
                     'CO2, Pres, Volume
@@ -314,16 +314,16 @@ Partial Module Module1
                 loopType = goLoops(iUnit, iLoop).LoopType
                 fOldHighLimit = goLoops(iUnit, iLoop).ABSHighLimit
 
-                If loopType = LpType.Temp Then
+                If loopType = LpType.LT_TEMP Then
                     'Temperature
                     If fValue < 25 Then fValue = 25
-                ElseIf loopType = LpType.Humidity Then
+                ElseIf loopType = LpTypes.Humidity Then
                     'Humidity
                     If fValue < 10 Then fValue = 10
-                ElseIf loopType = LpType.CO Or loopType = LpType.Agas Then
+                ElseIf loopType = LpTypes.CO Or loopType = LpTypes.Agas Then
                     'Agas or CO
                     If fValue < 2 Then fValue = 2
-                ElseIf loopType = LpType.SerialGas Or loopType = LpType.SERIAL Then
+                ElseIf loopType = LpType.LT_SERIAL Or loopType = LpType.LT_SERIAL Then
                     'Serial (A). Do nothing.
                 Else
                     'CO2, Pres, Volume, O2
@@ -597,12 +597,12 @@ Partial Module Module1
                 'Reconfigure the sensor attached to a loop
                 If Not IsNumeric(iValue) Then
                     'Our new loop is configured as serial. Check if a config file is chosen.
-                    If goLoops(iUnit, iLoop).InputType = InType.SERIAL Or goLoops(iUnit, iLoop).OutputTypeA = OutType.OFF_SR Then
+                    If goLoops(iUnit, iLoop).InputType = InType.IT_SERIAL Or goLoops(iUnit, iLoop).OutputTypeA = OutType.OT_SERIAL Then
                         ' If the file is missing, the loop keeps its previous type, but the name
                         ' is still written to the store below.
-                        If System.IO.File.Exists("C:\DORVONIA\SERIALCFG\" & iValue) Then
-                            goLoops(iUnit, iLoop).LoopType = LpType.SERIAL
-                            goLoops(iUnit, iLoop).SerialConfigFile = "C:\DORVONIA\SERIALCFG\" & iValue
+                        If System.IO.File.Exists(READDRIVE & "DORVONIA\SERIALCFG\" & iValue) Then
+                            goLoops(iUnit, iLoop).LoopType = LpType.LT_SERIAL
+                            goLoops(iUnit, iLoop).SerialConfigFile = READDRIVE & "DORVONIA\SERIALCFG\" & iValue
                         End If
                     Else
                         ' A non-numeric value on a loop whose input is not SERIAL and whose output

@@ -343,7 +343,7 @@ Partial Module Module1
 
                             'Alarms:  Serial Driver/Communication Failure
 
-                            If goLoops(iunit, iLoop).LoopType = clsB310Loop.LpType.Serial Then
+                            If goLoops(iunit, iLoop).LoopType = clsB310Loop.LpType.LT_SERIAL Then
                                 If goLoops(iunit, iLoop).SerialDriverStatus Then
                                     'StartState
                                     If gAlmActive(iunit, iLoop).CommState < 2 Then

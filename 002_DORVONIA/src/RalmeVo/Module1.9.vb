@@ -89,7 +89,7 @@ Partial Module Module1
 
             If (Not EvLogger Is Nothing) Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.Diagnostic, clsQUAVOVEXEventLogger.LogTargets.All, "SaveDBValue - " & sSection & " " & sValue & ".")
 
-            sUnitCfg = "D:\Active\CONTROL" & CStr(iUnit) & ".CFG"
+            sUnitCfg = WRITEDRIVE & "Active\CONTROL" & CStr(iUnit) & ".CFG"
 
 
             sAry(0) = ReadTextFile(sUnitCfg)
@@ -166,7 +166,7 @@ Partial Module Module1
         sNBSDBFile = ""
 
         Try
-            sAccFileFullPath = "D:\Active\CONTROL" & CStr(iUnit) & ".CFG"
+            sAccFileFullPath = WRITEDRIVE & "Active\CONTROL" & CStr(iUnit) & ".CFG"
             sNBSDBFile = ReadTextFile(sAccFileFullPath)
             sLoopSection = GetLoopSection(sNBSDBFile, iLoop)
             sDBValue = GetString(sLoopSection, sSection)
@@ -224,7 +224,7 @@ Partial Module Module1
                 Return CStr(GetDefGain(UnitIni(iUnit).UnitType, bFermValid, LoopTypeValues.ltTEthanol, UnitIni(iUnit).VesselSize, sSection))
             Else
 
-                sPath = "C:\DORVONIA\Locked\CONTROL.DEF"
+                sPath = READDRIVE & "DORVONIA\Locked\CONTROL.DEF"
                 sAllSect = ReadTextFile(sPath)
                 sLoopSection = GetLoopSection(sAllSect, iLoop)
                 sString = GetString(sLoopSection, sSection)
@@ -253,8 +253,8 @@ Partial Module Module1
 
 
             ' The "0" is literal: unit 2 gives NBSALM02.txt, and unit 10 would give NBSALM010.txt.
-            sSrcFile = "D:\Active\NBSALM0" & CStr(iUnit) & sFile
-            sDstnFile = "C:\DORVONIA\Locked\NBSALM0" & CStr(iUnit) & sFile
+            sSrcFile = WRITEDRIVE & "Active\NBSALM0" & CStr(iUnit) & sFile
+            sDstnFile = READDRIVE & "DORVONIA\Locked\NBSALM0" & CStr(iUnit) & sFile
             If Not DoesFileExist((sSrcFile)) Then
                 myFileCopy(sDstnFile, sSrcFile)
             Else
@@ -293,8 +293,8 @@ Partial Module Module1
         Try
 
 
-            sSrcFile = "D:\Active\NBSHIS0" & CStr(iUnit) & sFile
-            sDstnFile = "C:\DORVONIA\Locked\NBSHIS0" & CStr(iUnit) & sFile
+            sSrcFile = WRITEDRIVE & "Active\NBSHIS0" & CStr(iUnit) & sFile
+            sDstnFile = READDRIVE & "DORVONIA\Locked\NBSHIS0" & CStr(iUnit) & sFile
             If Not DoesFileExist((sSrcFile)) Then
                 myFileCopy(sDstnFile, sSrcFile)
             Else

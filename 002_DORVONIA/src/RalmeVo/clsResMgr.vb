@@ -23,15 +23,15 @@ Public Class clsResMgr
             meLang = Value
             rm = Nothing
             If Value = Lang.English Then
-                rm = ResourceManager.CreateFileBasedResourceManager("C:\DORVONIA\BF310Eng", ".", Nothing)
+                rm = ResourceManager.CreateFileBasedResourceManager(READDRIVE & "DORVONIA\BF310Eng", ".", Nothing)
             ElseIf Value = Lang.French Then
-                rm = ResourceManager.CreateFileBasedResourceManager("C:\DORVONIA\BF310Fre", ".", Nothing)
+                rm = ResourceManager.CreateFileBasedResourceManager(READDRIVE & "DORVONIA\BF310Fre", ".", Nothing)
             ElseIf Value = Lang.German Then
-                rm = ResourceManager.CreateFileBasedResourceManager("C:\DORVONIA\BF310Ger", ".", Nothing)
+                rm = ResourceManager.CreateFileBasedResourceManager(READDRIVE & "DORVONIA\BF310Ger", ".", Nothing)
             ElseIf Value = Lang.Spanish Then
-                rm = ResourceManager.CreateFileBasedResourceManager("C:\DORVONIA\BF310Spa", ".", Nothing)
+                rm = ResourceManager.CreateFileBasedResourceManager(READDRIVE & "DORVONIA\BF310Spa", ".", Nothing)
             Else
-                rm = ResourceManager.CreateFileBasedResourceManager("C:\DORVONIA\BF310Eng", ".", Nothing)
+                rm = ResourceManager.CreateFileBasedResourceManager(READDRIVE & "DORVONIA\BF310Eng", ".", Nothing)
             End If
         End Set
         Get

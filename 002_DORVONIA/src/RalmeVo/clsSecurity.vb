@@ -2,8 +2,8 @@ Namespace RalmeVo
 Public Class clsSecurity
     Private m_Users As New Collection
     Private m_CurrentUser As clsUserInfo
-    Private m_File As String = "D:\Active\SecurityInfo.dat"
-    Private m_BkFile As String = "D:\Active\SecurityInfo.bak"
+    Private m_File As String = WRITEDRIVE & "Active\SecurityInfo.dat"
+    Private m_BkFile As String = WRITEDRIVE & "Active\SecurityInfo.bak"
     Private m_Enabled As Boolean
 
     Public Sub New()

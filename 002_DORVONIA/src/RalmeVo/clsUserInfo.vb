@@ -2,6 +2,14 @@ Option Explicit On
 
 Namespace RalmeVo
 Public Class clsUserInfo
+    ''' <summary>
+    ''' Privilege levels as clsSecurity stores them (the PL_* values of Globals).
+    ''' </summary>
+    Public Enum gePermissionLevel
+        ePLAdministrator = PL_ADMIN
+        ePLSupervisor = PL_SUPV
+        ePLOperator = PL_OPER
+    End Enum
     Private m_Name As String
     Private m_PW As String
     Private m_PL As Integer

@@ -147,7 +147,7 @@ Public Class frmCGSynoptic
                     Gauge.Mode = CInt(goLoops(0, GaugeIndex).ControlMode)
 
                     'Added a patch so pH will appear with a manual control.
-                    If (goLoops(0, GaugeIndex).LoopType = B310CTRL.clsB310Loop.LpType.pHControl) And (goLoops(0, GaugeIndex).OutputADevice = 1) And UnitIni(0).GasMixMode = 1 Then
+                    If (goLoops(0, GaugeIndex).LoopType = B310CTRL.clsB310Loop.LpType.LT_PH) And (goLoops(0, GaugeIndex).OutputADevice = 1) And UnitIni(0).GasMixMode = 1 Then
                         Gauge.Mode = 0
                     End If
 

@@ -137,7 +137,7 @@ Partial Public Class frmCalib
                 If ((bActive) _
                            And (bEnCal) _
                            And (iLoopType <> 7) _
-                           And (goLoops(0, i).InputType <> clsB310Loop.InType.ChkEthLowAlm) _
+                           And (goLoops(0, i).InputType <> InTypes.ChkEthLowAlm) _
                            And ((iLoopType <> 6) Or (mbEnCalTMFC)) _
                            And ((iLoopType <> 6) Or (goLoops(m_UnitNumber, i).OutputADevice = 0))) Then
 
@@ -262,16 +262,16 @@ Partial Public Class frmCalib
 
                     ' GSE loops do not show Panel3 or raw counts. Their value comes from CurrValue
                     ' without formatting.
-                    If (goLoops(m_UnitNumber, m_LoopNumber).LoopType <> (clsB310Loop.LpType.GSE)) Then
+                    If (goLoops(m_UnitNumber, m_LoopNumber).LoopType <> (clsB310Loop.LpType.LT_GSESCALE)) Then
                         Panel3.Visible = True
                         lblRawCnt.Text = goLoops(m_UnitNumber, m_LoopNumber).RawInput
                     End If
 
-                    If (goLoops(m_UnitNumber, m_LoopNumber).LoopType = (clsB310Loop.LpType.GSE)) Then
+                    If (goLoops(m_UnitNumber, m_LoopNumber).LoopType = (clsB310Loop.LpType.LT_GSESCALE)) Then
                         txtCV.Text = goLoops(m_UnitNumber, m_LoopNumber).CurrValue
 
                         lblPresensAmp.Visible = False
-                    ElseIf (goLoops(m_UnitNumber, m_LoopNumber).LoopType = (clsB310Loop.LpType.SuperZero)) Then
+                    ElseIf (goLoops(m_UnitNumber, m_LoopNumber).LoopType = (LpTypes.SuperZero)) Then
                         txtCV.Text = goLoops(m_UnitNumber, m_LoopNumber).CurrValue
                     Else
                         lblPresensAmp.Visible = False
@@ -283,11 +283,11 @@ Partial Public Class frmCalib
                     txtSlope.Text = goLoops(m_UnitNumber, m_LoopNumber).CalSpanGain
 
                     'For TMFCs make sure the N2 loop is OFF.
-                    If ((goLoops(m_UnitNumber, m_LoopNumber).LoopType = clsB310Loop.LpType.TMFC) Or (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.TMFCN2)) Then
+                    If ((goLoops(m_UnitNumber, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_ANALOG) Or (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_ANALOG)) Then
                         ' This scans every loop on unit 0 for N2CAL loops with OutputADevice 1. If
                         ' more than one matches, the last one found sets lblN2.
                         For i As Integer = 0 To 31
-                            If (goLoops(0, i).LoopType = clsB310Loop.LpType.N2CAL) Then
+                            If (goLoops(0, i).LoopType = LpTypes.N2CAL) Then
                                 If (goLoops(0, i).OutputADevice = 1) Then
                                     lblN2.Text = Format(goLoops(0, i).OutPercent, "##0.0")
                                 End If
@@ -331,7 +331,7 @@ Partial Public Class frmCalib
 
             'Make sure a valid setting on the screen.
             If ((m_UnitNumber = 0) And (m_LoopNumber >= 0) And (m_LoopNumber < 32)) Then
-                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.GSE) Then
+                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_GSESCALE) Then
                     'Check the Scale "CALMODE" type.
                     If (Not (mobjScale Is Nothing)) Then
                         ' While the scale is in "MenuMode", the normal calibration panels are
@@ -389,7 +389,7 @@ Partial Public Class frmCalib
         Try
             ' For a GSE loop, the scale zero runs first. A typed zero in txtZero is still applied
             ' below if the box holds text.
-            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.GSE) Then
+            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_GSESCALE) Then
                 'Must scale:
                 ZeroGSEScale()
             End If
@@ -469,12 +469,12 @@ Partial Public Class frmCalib
 
             ' GSE and pressure system loops never reach ChangeSpanCalib from this button. GSE goes
             ' to the scale span, and pressure system opens the probe data panel.
-            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.GSE) Then
+            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_GSESCALE) Then
                 SpanGSEScale()
                 Return
             End If
 
-            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.PressureSystem) Then
+            If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_SSPH) Then
 
                 '------ PRESSURE SYSTEM CALIBRATION FUNCTION ------
 
@@ -613,20 +613,20 @@ Partial Public Class frmCalib
 
                 ' With fewer than two TMFCs on the unit, the N2 buttons are colored to show Off as
                 ' the selected state.
-                If (((goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.TMFC) Or _
-                    (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.TMFCN2)) And UnitIni(m_UnitNumber).NumTMFCs < 2) Then
+                If (((goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_ANALOG) Or _
+                    (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_ANALOG)) And UnitIni(m_UnitNumber).NumTMFCs < 2) Then
                     cmdN2ON.BackColor = clrInnerButtonBack
                     cmdN2ON.ForeColor = clrInnerButtonFore
                     cmdN2Off.BackColor = clrInnerButtonSelBack
                     cmdN2Off.ForeColor = clrInnerButtonSelFore
-                    If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.TMFC) Then cmdSpan.Visible = True
+                    If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_ANALOG) Then cmdSpan.Visible = True
                 Else
                     cmdN2ON.Visible = False
                     cmdN2Off.Visible = False
                     lblN2.Visible = False
                 End If
 
-                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.PressureSystem) Then
+                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_SSPH) Then
                     '------ FOR PRESSURE SYSTEM LOOPS - NEED TO CHANGE THE SCREEN A BIT ------
 
                     txtSpan.Visible = False
@@ -649,7 +649,7 @@ Partial Public Class frmCalib
                     Label8.Visible = True
                     Label11.Visible = True
                     Label9.Visible = False
-                ElseIf (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.GSE) Then
+                ElseIf (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_GSESCALE) Then
                     '------ FOR GRAVIMETRIC LOOPS - NEED TO CHANGE THE SCREEN A BIT ------
 
                     txtSlope.Visible = False
@@ -661,7 +661,7 @@ Partial Public Class frmCalib
                     btnPSMaint.Visible = False
                     GroupBox2.Visible = False
 
-                ElseIf (goLoops(0, m_LoopNumber).InputType = clsB310Loop.InType.ChkEthMoist) Then
+                ElseIf (goLoops(0, m_LoopNumber).InputType = InTypes.ChkEthMoist) Then
                     '------ FOR CHECK ETHYLENE MOISTURE - NEED TO CHANGE THE SCREEN A BIT ------
 
                     txtSlope.Visible = False
@@ -691,7 +691,7 @@ Partial Public Class frmCalib
                 txtCV.BackColor = Color.Gainsboro
                 lblRawCnt.BackColor = Color.Gainsboro
 
-                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.GSE) Then
+                If (goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_GSESCALE) Then
                     'Need to check if we have scale change to scale zero mode.
                     If (CurrentPrivilegeLevel = 0) Then
                         cmdZero.Enabled = True

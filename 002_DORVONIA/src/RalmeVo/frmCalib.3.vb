@@ -97,7 +97,7 @@ Partial Public Class frmCalib
 
         'close all N2 valves thats in CAL-n2 mode
         For N = 0 To 31
-            If Globals.goLoops(0, N).LoopType = clsB310Loop.LpType.CapLoop Then
+            If Globals.goLoops(0, N).LoopType = LpTypes.CapLoop Then
                 Module1.ChangeControlMode(m_UnitNumber, N, 0)
                 If Globals.goLoops(0, N).OutputADevice = 1 Then
                     Module1.ChangeSetPoint(m_UnitNumber, N, 0)
@@ -116,7 +116,7 @@ Partial Public Class frmCalib
 
         'open all N2 valves thats in CAL-n2 mode
         For N = 0 To 31
-            If Globals.goLoops(0, N).LoopType = clsB310Loop.LpType.CapLoop Then
+            If Globals.goLoops(0, N).LoopType = LpTypes.CapLoop Then
                 If Globals.goLoops(0, N).OutputADevice = 1 Then
                     Module1.ChangeControlMode(m_UnitNumber, N, 2)
                     Module1.ChangeSetPoint(m_UnitNumber, N, 100)

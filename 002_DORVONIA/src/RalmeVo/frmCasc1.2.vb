@@ -216,7 +216,7 @@ Partial Public Class frmCasc1
 
             ' The linear flag is 0 only for a Mix1Flow source driving an O2Flow loop. Every other
             ' pair is sent 1.
-            If goLoops(WrkgUnit, iLpFrom).LoopType = clsB310Loop.LpType.Mix1Flow And goLoops(WrkgUnit, iLp).LoopType = clsB310Loop.LpType.O2Flow Then
+            If goLoops(WrkgUnit, iLpFrom).LoopType = clsB310Loop.LpType.LT_ANALOG And goLoops(WrkgUnit, iLp).LoopType = clsB310Loop.LpType.LT_ANALOG Then
                 iLpLin = 0
             Else
                 iLpLin = 1
@@ -389,13 +389,13 @@ Partial Public Class frmCasc1
                 ' Only these types can drive a cascade. A NonPrim loop named "ExhstHtr" is left
                 ' out, and a pressure loop qualifies only when its input is a flow-cascade input.
                 ' Only entries 0 to 31 are scanned, so NONE is not added here.
-                If AllCasc(i).LoopType = clsB310Loop.LpType.DigiFlow _
-                 Or AllCasc(i).LoopType = clsB310Loop.LpType.Mix1Flow _
-                 Or AllCasc(i).LoopType = clsB310Loop.LpType.N2Mix1Flow _
-                 Or AllCasc(i).LoopType = clsB310Loop.LpType.Mix2Flow _
-                 Or AllCasc(i).LoopType = clsB310Loop.LpType.O2BleedFlow _
-                 Or (AllCasc(i).LoopType = clsB310Loop.LpType.NonPrim And AllCasc(i).LoopName <> "ExhstHtr") _
-                 Or (AllCasc(i).LoopType = clsB310Loop.LpType.PressLoop And AllCasc(i).InpType = clsB310Loop.InType.FlowCascInput) Then
+                If AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
+                 Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
+                 Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
+                 Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
+                 Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
+                 Or (AllCasc(i).LoopType = LpTypes.NonPrim And AllCasc(i).LoopName <> "ExhstHtr") _
+                 Or (AllCasc(i).LoopType = LpTypes.PressLoop And AllCasc(i).InpType = InTypes.FlowCascInput) Then
 
                     Lp = New SimpleLpItems
                     Lp.LoopNumber = AllCasc(i).LoopNumber

@@ -46,7 +46,7 @@ Partial Public Class frmCasc1
                 If AllCasc(iMainLoop).LoopNumber = iLpFrom Then
                     Select Case AllCasc(iMainLoop).LoopType
                         ' Types 14 and 15 share the gas list.
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.GAS, 14, 15
+                        Case B310CTRL.clsB310Loop.LpType.LT_GAS, 14, 15
                             ' A candidate joins the lists only if its type fits this source, it is
                             ' not the source itself, and its CascadeFrom is -1 or already this
                             ' source. A loop whose CascadeFrom names another loop is never
@@ -64,14 +64,14 @@ Partial Public Class frmCasc1
                                     Or AllCasc(iMainCombo).LoopType = 10 _
                                     Or AllCasc(iMainCombo).LoopType = 6 _
                                     Or (AllCasc(iMainCombo).LoopType = 11 _
-                                        And (AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VALVE _
-                                        Or AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VFD)) _
+                                        And (AllCasc(iMainCombo).OutAType = OutTypes.VALVE _
+                                        Or AllCasc(iMainCombo).OutAType = OutTypes.VFD)) _
                                     Or AllCasc(iMainCombo).LoopType = 12 _
                                     Or (AllCasc(iMainCombo).LoopType = 5 _
                                         And (UnitIni(WrkgUnit).ControlMode <> "Fermentation" _
                                         Or AllCasc(iMainCombo).OutDevA <> 1)) _
                                     Or (AllCasc(iMainCombo).LoopType = 7 _
-                                        And AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.PROPVALVE)) _
+                                        And AllCasc(iMainCombo).OutAType = OutTypes.PROPVALVE)) _
                                     AndAlso ((goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = -1 _
                                         Or goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = iLpFrom) _
                                     And iMainLoop <> iMainCombo) Then
@@ -90,7 +90,7 @@ Partial Public Class frmCasc1
                                     iIdx += 1
                                 End If
                             Next iMainCombo
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.HEAT, B310CTRL.clsB310Loop.LOOP_TYPE.MIX
+                        Case B310CTRL.clsB310Loop.LpType.LT_TEMP, B310CTRL.clsB310Loop.LpType.LT_AGIT
                             For iMainCombo = 0 To MINOUT
                                 'Combo List for Heat or Mix Basic LoopType is 
                                 '   Temp
@@ -111,11 +111,11 @@ Partial Public Class frmCasc1
                                     Or AllCasc(iMainCombo).LoopType = 6 _
                                     Or AllCasc(iMainCombo).LoopType = 2 _
                                     Or (AllCasc(iMainCombo).LoopType = 11 _
-                                        And (AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VALVE _
-                                        Or AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VFD)) _
+                                        And (AllCasc(iMainCombo).OutAType = OutTypes.VALVE _
+                                        Or AllCasc(iMainCombo).OutAType = OutTypes.VFD)) _
                                     Or AllCasc(iMainCombo).LoopType = 10 _
                                     Or (AllCasc(iMainCombo).LoopType = 7 _
-                                        And AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.PROPVALVE)) _
+                                        And AllCasc(iMainCombo).OutAType = OutTypes.PROPVALVE)) _
                                     AndAlso ((goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = -1 _
                                         Or goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = iLpFrom) _
                                     And iMainLoop <> iMainCombo) Then
@@ -133,7 +133,7 @@ Partial Public Class frmCasc1
                                     iIdx += 1
                                 End If
                             Next iMainCombo
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.PH
+                        Case B310CTRL.clsB310Loop.LpType.LT_PH
                             For iMainCombo = 0 To MINOUT
                                 'Combo List for pH Basic LoopType is 
                                 '   Heat/Cool
@@ -144,10 +144,10 @@ Partial Public Class frmCasc1
                                 If (AllCasc(iMainCombo).LoopType = 2 _
                                     Or AllCasc(iMainCombo).LoopType = 10 _
                                     Or (AllCasc(iMainCombo).LoopType = 11 _
-                                        And (AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VALVE _
-                                        Or AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VFD)) _
+                                        And (AllCasc(iMainCombo).OutAType = OutTypes.VALVE _
+                                        Or AllCasc(iMainCombo).OutAType = OutTypes.VFD)) _
                                     Or (AllCasc(iMainCombo).LoopType = 7 _
-                                        And AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.PROPVALVE)) _
+                                        And AllCasc(iMainCombo).OutAType = OutTypes.PROPVALVE)) _
                                     AndAlso ((goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = -1 _
                                         Or goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = iLpFrom) _
                                     And iMainLoop <> iMainCombo) Then
@@ -165,7 +165,7 @@ Partial Public Class frmCasc1
                                     iIdx += 1
                                 End If
                             Next iMainCombo
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.DO2, B310CTRL.clsB310Loop.LOOP_TYPE.LVL
+                        Case B310CTRL.clsB310Loop.LpType.LT_DO, B310CTRL.clsB310Loop.LpType.LT_LEVEL
                             For iMainCombo = 0 To MINOUT
                                 'Combo List for DO or Lvl Basic LoopType is 
                                 '   Heat/Cool
@@ -180,12 +180,12 @@ Partial Public Class frmCasc1
                                     Or AllCasc(iMainCombo).LoopType = 10 _
                                     Or AllCasc(iMainCombo).LoopType = 6 _
                                     Or (AllCasc(iMainCombo).LoopType = 11 _
-                                        And (AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VALVE _
-                                        Or AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.VFD)) _
+                                        And (AllCasc(iMainCombo).OutAType = OutTypes.VALVE _
+                                        Or AllCasc(iMainCombo).OutAType = OutTypes.VFD)) _
                                     Or AllCasc(iMainCombo).LoopType = 12 _
                                     Or AllCasc(iMainCombo).LoopType = 5 _
                                     Or (AllCasc(iMainCombo).LoopType = 7 _
-                                        And AllCasc(iMainCombo).OutAType = B310CTRL.clsB310Loop.OutType.PROPVALVE)) _
+                                        And AllCasc(iMainCombo).OutAType = OutTypes.PROPVALVE)) _
                                     AndAlso ((goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = -1 _
                                         Or goLoops(WrkgUnit, AllCasc(iMainCombo).LoopNumber).CascadeFrom = iLpFrom) _
                                     And iMainLoop <> iMainCombo) Then
@@ -205,12 +205,12 @@ Partial Public Class frmCasc1
                             Next iMainCombo
                         ' Both of these source types get no followers, so their lists hold only
                         ' NONE.
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.CASCPID, B310CTRL.clsB310Loop.LOOP_TYPE.PIDLOOP
+                        Case LpTypes.lpCascadePID, LpTypes.lpPIDLoop
                             'Combo list for PID Loops is
                             '   Heat/Cool
                             '   Mix
                             ' Not being used because can't track changes with this loop type
-                        Case B310CTRL.clsB310Loop.LOOP_TYPE.PID
+                        Case LpTypes.lpPID
                             ' A PID source offers only type 11 loops, whatever their output type.
                             ' The other cases require VALVE or VFD for type 11.
                             For iMainCombo = 0 To MINOUT

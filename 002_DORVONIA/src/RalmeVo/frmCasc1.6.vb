@@ -279,7 +279,7 @@ Partial Public Class frmCasc1
     Public Sub ChangeUnitUpdate(ByVal NewUnit As Integer)
         ' A locked unit closes the screen before anything is saved here. Me.Close still raises
         ' Closing, which saves any changed cascades of the current unit.
-        If objController.Item(NewUnit).OITLocked Then
+        If objController(NewUnit).OITLocked Then
             Me.Close()
             MainForm.ChangeScreen(0)
             Return

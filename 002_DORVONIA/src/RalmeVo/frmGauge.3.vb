@@ -52,7 +52,7 @@ Partial Public Class frmGauge
             lblCVHighLim.Text = HighLimit
             '-- If we have a PSIP5, change the setpoint limits to 0 to 100
             '-- and the labels on screen to Low Range and Hi Range
-            If goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.lpPSIP5 Then
+            If goLoops(0, m_LoopNumber).LoopType = LpTypes.lpPSIP5 Then
                 LowLimit = 0
                 lblCVLowLim.Text = "0.0"
                 HighLimit = 100
@@ -112,7 +112,7 @@ Partial Public Class frmGauge
             btnReverse.Text = "  Rotation"
             ' This sets only stirrer loops visible and never hides the button, so other loop types
             ' keep its designer visibility.
-            If goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.lpStirrer Then
+            If goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.LT_AGIT Then
                 btnReverse.Visible = True
             End If
 
@@ -217,11 +217,11 @@ Partial Public Class frmGauge
             ' The totalizer shows only for loops with a pump calibration flow rate above zero that
             ' are not excluded by type or by the name "Volume".
             If goLoops(0, m_LoopNumber).PumpCalFlowRate > 0 And _
-                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.lpSTK1_5 And _
+                goLoops(0, m_LoopNumber).LoopType <> LpTypes.lpSTK1_5 And _
                 goLoops(0, m_LoopNumber).LpName <> "Volume" And _
-                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.lpCOUNTER And _
-                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.lpWEIGHT And _
-                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.lpLEVEL Then
+                goLoops(0, m_LoopNumber).LoopType <> LpTypes.lpCOUNTER And _
+                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.LT_GSESCALE And _
+                goLoops(0, m_LoopNumber).LoopType <> clsB310Loop.LpType.LT_LEVEL Then
 
                 cmdRstTotal.Font = sFont
                 cmdRstTotal.ForeColor = clrCmdFore
@@ -236,9 +236,9 @@ Partial Public Class frmGauge
                 cmdRstTotal.Left = 520
                 ' Overflow loops other than "OvlFlo" use the TOTCC label; every other loop uses
                 ' TOTSL.
-                If goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.lpOVERFLOW And Not goLoops(0, m_LoopNumber).LpName = "OvlFlo" Then
+                If goLoops(0, m_LoopNumber).LoopType = LpTypes.lpOVERFLOW And Not goLoops(0, m_LoopNumber).LpName = "OvlFlo" Then
                     lblTotal.Text = RM.Rs("TOTCC")
-                ElseIf goLoops(0, m_LoopNumber).LoopType = clsB310Loop.LpType.lpSTK1_5 Then
+                ElseIf goLoops(0, m_LoopNumber).LoopType = LpTypes.lpSTK1_5 Then
                     lblTotal.Text = RM.Rs("TOTCC")
                 Else
                     lblTotal.Text = RM.Rs("TOTSL")

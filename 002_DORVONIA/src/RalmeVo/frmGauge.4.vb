@@ -152,13 +152,13 @@ Partial Public Class frmGauge
                         ' Cascade is disabled only when the loop was actually running. CO2 uses
                         ' the flow master slot and the other gases use the flow computer slot.
                         If iCurrMode <> 0 Then
-                            If Left(goLoops(0, m_LoopNumber).LpName, 6) = "AirFlo" Then
+                            If Strings.Left(goLoops(0, m_LoopNumber).LpName, 6) = "AirFlo" Then
                                 ChangeCascEnable(0, m_LoopNumber, iFC, 0)
-                            ElseIf Left(goLoops(0, m_LoopNumber).LpName, 5) = "O2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, m_LoopNumber).LpName, 5) = "O2Flo" Then
                                 ChangeCascEnable(m_UnitNumber, m_LoopNumber, iFC, 0)
-                            ElseIf Left(goLoops(0, m_LoopNumber).LpName, 6) = "CO2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, m_LoopNumber).LpName, 6) = "CO2Flo" Then
                                 ChangeCascEnable(m_UnitNumber, m_LoopNumber, iFM, 0)
-                            ElseIf Left(goLoops(0, m_LoopNumber).LpName, 5) = "N2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, m_LoopNumber).LpName, 5) = "N2Flo" Then
                                 ChangeCascEnable(m_UnitNumber, m_LoopNumber, iFC, 0)
                             End If
                         End If
@@ -428,13 +428,13 @@ Partial Public Class frmGauge
                     ' even when the loop was already in mode 15.
                     For i = 0 To 31
                         If goLoops(0, i).LoopType = 6 Then
-                            If Left(goLoops(0, i).LpName, 6) = "AirFlo" Then
+                            If Strings.Left(goLoops(0, i).LpName, 6) = "AirFlo" Then
                                 ChangeCascEnable(m_UnitNumber, i, iFC, 0)
-                            ElseIf Left(goLoops(0, i).LpName, 5) = "O2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, i).LpName, 5) = "O2Flo" Then
                                 ChangeCascEnable(0, i, iFC, 0)
-                            ElseIf Left(goLoops(0, i).LpName, 6) = "CO2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, i).LpName, 6) = "CO2Flo" Then
                                 ChangeCascEnable(0, i, iFM, 0)
-                            ElseIf Left(goLoops(0, i).LpName, 5) = "N2Flo" Then
+                            ElseIf Strings.Left(goLoops(0, i).LpName, 5) = "N2Flo" Then
                                 ChangeCascEnable(m_UnitNumber, i, iFC, 0)
                             End If
                         End If

@@ -19,7 +19,7 @@ Partial Public Class frmGauge
         If bHasHdw = False Then Return
         ' Process gas loops take the unit's gas mix period; all other loops use their own PWM
         ' period.
-        If goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.ProcessGas Then
+        If goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.LT_GAS Then
             sTemp = objController(m_UnitNumber).GasMixPeriod
         Else
             sTemp = goLoops(0, m_LoopNumber).PWMPeriod
@@ -38,7 +38,7 @@ Partial Public Class frmGauge
 
         'MFC Min and Max Flow displayed here
         Select Case goLoops(0, m_LoopNumber).LoopType
-            Case B310CTRL.clsB310Loop.LpType.Cooling
+            Case B310CTRL.clsB310Loop.LpType.LT_ANALOG
                 ' A cooling loop named GasFlo shows its own cascade limits; other cooling loops
                 ' show the unit's mix totals.
                 If goLoops(0, m_LoopNumber).LpName = "GasFlo" Then
@@ -48,7 +48,7 @@ Partial Public Class frmGauge
                     txtMixFlow.Text = FormatDecimal(m_UnitNumber, m_LoopNumber, objController(m_UnitNumber).MixTotalFlow)
                     txtMinFlow.Text = FormatDecimal(m_UnitNumber, m_LoopNumber, objController(m_UnitNumber).MixMinFlow)
                 End If
-            Case B310CTRL.clsB310Loop.LpType.ProcessGas
+            Case B310CTRL.clsB310Loop.LpType.LT_GAS
                 Dim nGasLp As Integer = -1
                 Dim jj As Integer
                 ' Searches the 32 loop slots of row 0 and takes the first loop named GasFlo.
@@ -430,7 +430,7 @@ Partial Public Class frmGauge
             ' ShowDialog blocks until the pad closes, so the high limit read here is the one
             ' present after editing. The CO2 multiplier follows it for gas type 0, or for process
             ' gas loops whose output A device is 0.
-            If lpGasType = 0 Or (goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.ProcessGas And goLoops(0, m_LoopNumber).OutputADevice = 0) Then
+            If lpGasType = 0 Or (goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.LT_GAS And goLoops(0, m_LoopNumber).OutputADevice = 0) Then
                 ChangeCO2Multiplier(m_UnitNumber, m_LoopNumber, goLoops(0, m_LoopNumber).SPHighLimit)
             End If
 
@@ -441,7 +441,7 @@ Partial Public Class frmGauge
 
             'We need to see if anything on a AIO card has an output multiplier equal to this setpoint
             'if so we need to change the multiplier also.
-            If (nType = B310CTRL.clsB310Loop.LpType.ProcessGas And goLoops(0, m_LoopNumber).OutputADevice = lpDevice) Or (nType = B310CTRL.clsB310Loop.LpType.Cooling And goLoops(0, m_LoopNumber).InputModule = 12) Then
+            If (nType = B310CTRL.clsB310Loop.LpType.LT_GAS And goLoops(0, m_LoopNumber).OutputADevice = lpDevice) Or (nType = B310CTRL.clsB310Loop.LpType.LT_ANALOG And goLoops(0, m_LoopNumber).InputModule = 12) Then
                 goLoops(0, m_LoopNumber).OutputMult = goLoops(0, m_LoopNumber).SPHighLimit
             End If
 
@@ -527,7 +527,7 @@ Partial Public Class frmGauge
             SetpointLowLimit = Val(lblSetLowLim.Text)
             ' Digital data loops are always scaled 0..100, and the labels are rewritten so the
             ' display matches the scaling used.
-            If goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.DigitalData Then  'make sure setpoints are 100
+            If goLoops(0, m_LoopNumber).LoopType = LpTypes.DigitalData Then  'make sure setpoints are 100
                 SetpointHighLimit = 100
                 SetpointLowLimit = 0
                 lblSetHighLim.Text = "100.0"
@@ -546,7 +546,7 @@ Partial Public Class frmGauge
 
             CVHighLimit = Val(lblCVHighLim.Text)
             CVLowLimit = Val(lblCVLowLim.Text)
-            If goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.DigitalData Then  'make sure setpoints are 100
+            If goLoops(0, m_LoopNumber).LoopType = LpTypes.DigitalData Then  'make sure setpoints are 100
                 CVHighLimit = 100
                 CVLowLimit = 0
                 lblCVLowLim.Text = "0.0"
@@ -562,7 +562,7 @@ Partial Public Class frmGauge
             'out bar graph - bidirectional output, changed to include pfc
 
 
-            If goLoops(0, m_LoopNumber).LoopType = B310CTRL.clsB310Loop.LpType.PFCloop And iCtlMode <> B310CTRL.clsB310Loop.OutLpMode.ManualCtl Then
+            If goLoops(0, m_LoopNumber).LoopType = LpTypes.PFCloop And iCtlMode <> B310CTRL.clsB310Loop.OutLpMode.ManualCtl Then
                 ' In automatic PFC mode the output is shown against the setpoint range instead.
                 ' With limits 0 and 200 and an output of 50, the bar shows 25. A range of 1 or
                 ' less shows an empty bar rather than dividing by a tiny or zero span.

@@ -13,7 +13,7 @@ Partial Public Class frmGauge
         Try
             ' Errors are shown with their stack trace, and are logged to the folder when a logger
             ' exists.
-            ChangeCtlMode(ContMode.FOAM)
+            ChangeCtlMode(ContMode.CM_FOAM)
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-cmdOFF")
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.LOGERROR, clsQUAVOVEXEventLogger.LogTargets.FOLDER, ex.Message & ex.StackTrace)
@@ -53,35 +53,35 @@ Partial Public Class frmGauge
             ' Reads row 0 of goLoops and objController(0). The rest of the form also reads loops
             ' at row 0, while UnitIni and objController elsewhere are indexed by m_UnitNumber.
             nLoop = m_LoopNumber
-            MsgBox(goLoops.Item(0, nLoop).LpName & vbCrLf _
-            & "LPNumber = " & goLoops.Item(0, nLoop).LpNumber & vbCrLf _
-            & "Active = " & goLoops.Item(0, nLoop).Active & vbCrLf _
-            & "PV = " & goLoops.Item(0, nLoop).CurrValue & vbCrLf _
-            & "Setpthilim   = " & goLoops.Item(0, nLoop).SPHighLimit & vbCrLf _
-            & "Setptlowlim  = " & goLoops.Item(0, nLoop).SPLowLimit & vbCrLf _
-            & "Setpt  = " & goLoops.Item(0, nLoop).SetPoint & vbCrLf _
-            & "P Gain = " & goLoops.Item(0, nLoop).PGain & vbCrLf _
-            & "I Gain = " & goLoops.Item(0, nLoop).IGain & vbCrLf _
-            & "D Gain = " & goLoops.Item(0, nLoop).DGain & vbCrLf _
-            & "InputDevice = " & goLoops.Item(0, nLoop).InputDevice & vbCrLf _
-            & "InputModule = " & goLoops.Item(0, nLoop).InputModule & vbCrLf _
-            & "InputType = " & goLoops.Item(0, nLoop).InputType & vbCrLf _
-            & "mAmp0To20 = " & goLoops.Item(0, nLoop).mAmp0To20 & vbCrLf _
-            & "LoopType = " & goLoops.Item(0, nLoop).LoopType & vbCrLf _
-            & "Norm Const = " & goLoops.Item(0, nLoop).NormConst & vbCrLf _
-            & "PWM Period = " & goLoops.Item(0, nLoop).PWMPeriod & vbCrLf _
-            & "InputOffset = " & goLoops.Item(0, nLoop).InputOffset & vbCrLf _
-            & "OutputDeviceA = " & goLoops.Item(0, nLoop).OutputADevice & vbCrLf _
-            & "OutputDeviceb = " & goLoops.Item(0, nLoop).OutputBDevice & vbCrLf _
-            & "OutputModuleA = " & goLoops.Item(0, nLoop).OutputModuleA & vbCrLf _
-            & "OutputModuleB = " & goLoops.Item(0, nLoop).OutputModuleB & vbCrLf _
-            & "OutputType = " & goLoops.Item(0, nLoop).OutputTypeA & vbCrLf _
-            & "OutputAction = " & goLoops.Item(0, nLoop).OutputAction & vbCrLf _
-            & "Control Mode = " & goLoops.Item(0, nLoop).ControlMode & vbCrLf _
-            & "CalGain    = " & goLoops.Item(0, nLoop).CalSpanGain & vbCrLf _
-            & "ZeroStd    = " & goLoops.Item(0, nLoop).ZeroStandard & vbCrLf _
-            & "Sensitivity= " & goLoops.Item(0, nLoop).Sensitivity & vbCrLf _
-            & "Raw Input  = " & goLoops.Item(0, nLoop).RawInput & vbCrLf _
+            MsgBox(goLoops(0, nLoop).LpName & vbCrLf _
+            & "LPNumber = " & goLoops(0, nLoop).LpNumber & vbCrLf _
+            & "Active = " & goLoops(0, nLoop).Active & vbCrLf _
+            & "PV = " & goLoops(0, nLoop).CurrValue & vbCrLf _
+            & "Setpthilim   = " & goLoops(0, nLoop).SPHighLimit & vbCrLf _
+            & "Setptlowlim  = " & goLoops(0, nLoop).SPLowLimit & vbCrLf _
+            & "Setpt  = " & goLoops(0, nLoop).SetPoint & vbCrLf _
+            & "P Gain = " & goLoops(0, nLoop).PGain & vbCrLf _
+            & "I Gain = " & goLoops(0, nLoop).IGain & vbCrLf _
+            & "D Gain = " & goLoops(0, nLoop).DGain & vbCrLf _
+            & "InputDevice = " & goLoops(0, nLoop).InputDevice & vbCrLf _
+            & "InputModule = " & goLoops(0, nLoop).InputModule & vbCrLf _
+            & "InputType = " & goLoops(0, nLoop).InputType & vbCrLf _
+            & "mAmp0To20 = " & goLoops(0, nLoop).mAmp0To20 & vbCrLf _
+            & "LoopType = " & goLoops(0, nLoop).LoopType & vbCrLf _
+            & "Norm Const = " & goLoops(0, nLoop).NormConst & vbCrLf _
+            & "PWM Period = " & goLoops(0, nLoop).PWMPeriod & vbCrLf _
+            & "InputOffset = " & goLoops(0, nLoop).InputOffset & vbCrLf _
+            & "OutputDeviceA = " & goLoops(0, nLoop).OutputADevice & vbCrLf _
+            & "OutputDeviceb = " & goLoops(0, nLoop).OutputBDevice & vbCrLf _
+            & "OutputModuleA = " & goLoops(0, nLoop).OutputModuleA & vbCrLf _
+            & "OutputModuleB = " & goLoops(0, nLoop).OutputModuleB & vbCrLf _
+            & "OutputType = " & goLoops(0, nLoop).OutputTypeA & vbCrLf _
+            & "OutputAction = " & goLoops(0, nLoop).OutputAction & vbCrLf _
+            & "Control Mode = " & goLoops(0, nLoop).ControlMode & vbCrLf _
+            & "CalGain    = " & goLoops(0, nLoop).CalSpanGain & vbCrLf _
+            & "ZeroStd    = " & goLoops(0, nLoop).ZeroStandard & vbCrLf _
+            & "Sensitivity= " & goLoops(0, nLoop).Sensitivity & vbCrLf _
+            & "Raw Input  = " & goLoops(0, nLoop).RawInput & vbCrLf _
                 & vbCrLf & "Gas Mix Period" & objController(0).GasMixPeriod _
             , MsgBoxStyle.OkOnly)
 
@@ -110,7 +110,7 @@ Partial Public Class frmGauge
 		
 		' These four loop types have no fixed factory gains, so the loop is reconfigured through
 		' frmAddLoop instead.
-		If goLoops(0, m_LoopNumber).LoopType = LpType.ZERO_BLEED Or goLoops(0, m_LoopNumber).LoopType = LpType.PERFUSION Or goLoops(0, m_LoopNumber).LoopType = LpType.FILTRATION Or goLoops(0, m_LoopNumber).LoopType = LpType.FERMENTATION Then 
+		If goLoops(0, m_LoopNumber).LoopType = LpTypes.ZERO_BLEED Or goLoops(0, m_LoopNumber).LoopType = LpTypes.PERFUSION Or goLoops(0, m_LoopNumber).LoopType = LpTypes.FILTRATION Or goLoops(0, m_LoopNumber).LoopType = LpTypes.FERMENTATION Then 
             Dim AddLoopWin As New frmAddLoop
             AddLoopWin.Visible = False
 			AddLoopWin.Unit = m_UnitNumber
@@ -120,7 +120,7 @@ Partial Public Class frmGauge
 			AddLoopWin.ShowDialog()
 			' The type is read again after the dialog. When it is -1 or FERMENTATION, the gauge
 			' controls are not refreshed.
-			If goLoops(0, m_LoopNumber).LoopType <> - 1 And goLoops(0, m_LoopNumber).LoopType <> LpType.FERMENTATION Then
+			If goLoops(0, m_LoopNumber).LoopType <> - 1 And goLoops(0, m_LoopNumber).LoopType <> LpTypes.FERMENTATION Then
 				MainForm.ChangeScreenDisp(RM.Rs("GAUGE"))
 				ShowCtlButtons(goLoops(0, m_LoopNumber).LoopType)
 				ShowAddDelButton()
@@ -128,28 +128,28 @@ Partial Public Class frmGauge
 				ShowLimits()
 				ShowGains()
 			End If
-		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.DO Then 
+		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.LT_DO Then 
 			ChangePGain(m_UnitNumber, m_LoopNumber, 1.25)
 			ChangeIGain(m_UnitNumber, m_LoopNumber, 15)
 			ChangeDGain(m_UnitNumber, m_LoopNumber, 0)
 			ChangeNormConst(m_UnitNumber, m_LoopNumber, 100)
 			ChangeDeadBand(m_UnitNumber, m_LoopNumber, 0)
 			FillGains()
-		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.RPM Then 
+		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.LT_AGIT Then 
 			ChangePGain(m_UnitNumber, m_LoopNumber, 0.01)
 			ChangeIGain(m_UnitNumber, m_LoopNumber, 6)
 			ChangeDGain(m_UnitNumber, m_LoopNumber, 0)
 			ChangeNormConst(m_UnitNumber, m_LoopNumber, 1200)
 			ChangeDeadBand(m_UnitNumber, m_LoopNumber, 0)
 			FillGains()
-		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.TEMPERATURE Then 
+		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.LT_TEMP Then 
 			ChangePGain(m_UnitNumber, m_LoopNumber, 20)
 			ChangeIGain(m_UnitNumber, m_LoopNumber, 3)
 			ChangeDGain(m_UnitNumber, m_LoopNumber, 0)
 			ChangeNormConst(m_UnitNumber, m_LoopNumber, 14)
 			ChangeDeadBand(m_UnitNumber, m_LoopNumber, 0)
 			FillGains()
-		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.PWM_TC_TEMPERATURE Then 
+		ElseIf goLoops(0, m_LoopNumber).LoopType = LpTypes.PWM_TC_TEMPERATURE Then 
 			' Uses the same gains as TEMPERATURE.
 			ChangePGain(m_UnitNumber, m_LoopNumber, 20)
 			ChangeIGain(m_UnitNumber, m_LoopNumber, 3)
@@ -157,7 +157,7 @@ Partial Public Class frmGauge
 			ChangeNormConst(m_UnitNumber, m_LoopNumber, 14)
 			ChangeDeadBand(m_UnitNumber, m_LoopNumber, 0)
 			FillGains()
-		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.PH Then 
+		ElseIf goLoops(0, m_LoopNumber).LoopType = LpType.LT_PH Then 
 			ChangePGain(m_UnitNumber, m_LoopNumber, 2)
 			ChangeIGain(m_UnitNumber, m_LoopNumber, 0.09)
 			ChangeDGain(m_UnitNumber, m_LoopNumber, 0)
@@ -296,7 +296,7 @@ Partial Public Class frmGauge
             If NewTot < UnitIni(m_UnitNumber).TMFCRange * 0.002 Then NewTot = UnitIni(m_UnitNumber).TMFCRange * 0.002
             'maximum cannot be set above 3 x FS
             If NewTot > UnitIni(m_UnitNumber).TMFCRange * 3.0F Then NewTot = UnitIni(m_UnitNumber).TMFCRange * 3.0F
-            If goLoops(0, m_LoopNumber).LoopType = LpType.TMFC Or goLoops(0, m_LoopNumber).LoopType = LpType.CULTURE_GRO Then
+            If goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Or goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
                 ' Saving only on a real change keeps a repeated value from rewriting the ini file
                 ' and reconfiguring the cascade.
                 If NewTot <> UnitIni(m_UnitNumber).MixFlow Then
@@ -386,7 +386,7 @@ Partial Public Class frmGauge
         ' On a CULTURE_GRO gauge the four boxes act as one choice, so the others are cleared
         ' first. This happens even in Fermentation mode, where the handler then stops without
         ' setting Air.
-        If goLoops(0, m_LoopNumber).LoopType = LpType.CULTURE_GRO Then '17 June 2008 was bug 1272
+        If goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then '17 June 2008 was bug 1272
             chkO2.Checked = False
             chkN2.Checked = False
             chkCO2.Checked = False
@@ -399,10 +399,10 @@ Partial Public Class frmGauge
             SaveControlIniValue(m_UnitNumber, "GasMixMode", "1")
             Call ConfigureGasFloCascade(m_UnitNumber, UnitIni(m_UnitNumber).MixFlow, UnitIni(m_UnitNumber).MixMinFlow)
             'change control buttons only if gas lps are present
-            ShowCtlButtons(LpType.CULTURE_GRO)
+            ShowCtlButtons(LpType.LT_ANALOG)
             ' SetGasMixMode runs only when this loop isn't OFF. The mode is saved and the cascade
             ' set up either way.
-            If goLoops(0, m_LoopNumber).ControlMode <> ContMode.OFF Then SetGasMixMode()
+            If goLoops(0, m_LoopNumber).ControlMode <> ContMode.CM_OFF Then SetGasMixMode()
             SetGasFlowLabels()
         Else
             ' With no TMFCs the click changes only the box itself.
@@ -413,7 +413,7 @@ Partial Public Class frmGauge
             For W = 0 To 31
                 ' The air controller is the first TMFC loop among the 32 slots whose InputModule
                 ' is 10. If none is found nothing changes, and SetTMFCMixMode is not called.
-                If goLoops(0, W).LoopType = LpType.TMFC And goLoops(0, W).InputModule = 10 Then
+                If goLoops(0, W).LoopType = LpType.LT_ANALOG And goLoops(0, W).InputModule = 10 Then
                     MyMuxAir = W
                     Exit For
                 End If
@@ -424,7 +424,7 @@ Partial Public Class frmGauge
                 ' reads 3-Gas/Auto or 4-Gas/Auto. The buttons are recolored only when that
                 ' controller is the loop shown on this gauge.
                 If chkAir.Checked Then
-                    ChangeControlMode(m_UnitNumber, MyMuxAir, ContMode.AUTO)
+                    ChangeControlMode(m_UnitNumber, MyMuxAir, ContMode.CM_AUTO)
                     If (MyMuxAir = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = clrCmdBack
@@ -434,7 +434,7 @@ Partial Public Class frmGauge
                         cmdManual.ForeColor = clrCmdFore
                     End If
                 Else
-                    ChangeControlMode(m_UnitNumber, MyMuxAir, ContMode.OFF)
+                    ChangeControlMode(m_UnitNumber, MyMuxAir, ContMode.CM_OFF)
                     If (MyMuxAir = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = System.Drawing.Color.Red
@@ -459,7 +459,7 @@ Partial Public Class frmGauge
 
         MyMuxCO2 = -1
 
-        If goLoops(0, m_LoopNumber).LoopType = LpType.CULTURE_GRO Then
+        If goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
             chkAir.Checked = False
             chkO2.Checked = False
             chkN2.Checked = False
@@ -483,15 +483,15 @@ Partial Public Class frmGauge
 
             SaveControlIniValue(m_UnitNumber, "GasMixMode", "5")
             'change control buttons only if gas lps are present
-            ShowCtlButtons(LpType.CULTURE_GRO)
-            If goLoops(0, m_LoopNumber).ControlMode <> ContMode.OFF Then SetGasMixMode()
+            ShowCtlButtons(LpType.LT_ANALOG)
+            If goLoops(0, m_LoopNumber).ControlMode <> ContMode.CM_OFF Then SetGasMixMode()
             SetGasFlowLabels()
         Else
             MyMuxCO2 = -1
             For W = 0 To 31
                 ' The CO2 controller is found only when the unit has exactly 3 TMFCs and the
                 ' loop's InputModule is 12. Otherwise the click changes only the box.
-                If goLoops(0, W).LoopType = LpType.TMFC And goLoops(0, W).InputModule = 12 And UnitIni(m_UnitNumber).NumTMFCs = 3 Then
+                If goLoops(0, W).LoopType = LpType.LT_ANALOG And goLoops(0, W).InputModule = 12 And UnitIni(m_UnitNumber).NumTMFCs = 3 Then
                     MyMuxCO2 = W
                     Exit For
                 End If
@@ -499,7 +499,7 @@ Partial Public Class frmGauge
             'Set loop type to Manual if checked otherwise to LOOPOFF
             If (MyMuxCO2 >= 0) Then
                 If chkCO2.Checked Then
-                    ChangeControlMode(m_UnitNumber, MyMuxCO2, ContMode.AUTO)
+                    ChangeControlMode(m_UnitNumber, MyMuxCO2, ContMode.CM_AUTO)
                     If (MyMuxCO2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = clrCmdBack
@@ -509,7 +509,7 @@ Partial Public Class frmGauge
                         cmdManual.ForeColor = clrCmdFore
                     End If
                 Else
-                    ChangeControlMode(m_UnitNumber, MyMuxCO2, ContMode.OFF)
+                    ChangeControlMode(m_UnitNumber, MyMuxCO2, ContMode.CM_OFF)
                     If (MyMuxCO2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = System.Drawing.Color.Red
@@ -534,7 +534,7 @@ Partial Public Class frmGauge
 		
 		MyMuxN2 = -1
 		
-		If goLoops(0, m_LoopNumber).LoopType = LpType.CULTURE_GRO Then
+		If goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
 			chkAir.Checked = False
 			chkO2.Checked = False
 			chkCO2.Checked = False
@@ -546,7 +546,7 @@ Partial Public Class frmGauge
             UnitIni(m_UnitNumber).GasMixMode = MIX_MODE.N2_MODE
             SaveControlIniValue(m_UnitNumber, "GasMixMode", "4")
             'change control buttons only if gas lps are present
-            ShowCtlButtons(LpType.CULTURE_GRO)
+            ShowCtlButtons(LpType.LT_ANALOG)
             ' Unlike Air and CO2, SetGasMixMode runs here whatever the loop's control mode, and
             ' the flow labels are not refreshed.
             SetGasMixMode()
@@ -558,7 +558,7 @@ Partial Public Class frmGauge
             For W = 0 To 31
                 ' The N2 and O2 controllers share InputModule 11 and differ by InputDevice, which
                 ' is 1 for N2 and 0 for O2. N2 also needs an SSDOPort above 0.
-                If (goLoops(0, W).LoopType = LpType.TMFC And goLoops(0, W).InputModule = 11 And goLoops(0, W).InputDevice = 1 And UnitIni(m_UnitNumber).SSDOPort > 0) Then
+                If (goLoops(0, W).LoopType = LpType.LT_ANALOG And goLoops(0, W).InputModule = 11 And goLoops(0, W).InputDevice = 1 And UnitIni(m_UnitNumber).SSDOPort > 0) Then
                     MyMuxN2 = W
                     Exit For
                 End If
@@ -567,7 +567,7 @@ Partial Public Class frmGauge
             'Set loop type to Manual if checked otherwise to LOOPOFF
             If (MyMuxN2 >= 0) Then
                 If chkN2.Checked Then
-                    ChangeControlMode(m_UnitNumber, MyMuxN2, ContMode.AUTO)
+                    ChangeControlMode(m_UnitNumber, MyMuxN2, ContMode.CM_AUTO)
                     If (MyMuxN2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = clrCmdBack
@@ -577,7 +577,7 @@ Partial Public Class frmGauge
                         cmdManual.ForeColor = clrCmdFore
                     End If
                 Else
-                    ChangeControlMode(m_UnitNumber, MyMuxN2, ContMode.OFF)
+                    ChangeControlMode(m_UnitNumber, MyMuxN2, ContMode.CM_OFF)
                     If (MyMuxN2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = System.Drawing.Color.Red
@@ -602,7 +602,7 @@ Partial Public Class frmGauge
 		
 		MyMuxO2 = -1
 		
-		If goLoops(0, m_LoopNumber).LoopType = LpType.CULTURE_GRO Then
+		If goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
 			chkAir.Checked = False
 			chkN2.Checked = False
 			chkCO2.Checked = False
@@ -614,7 +614,7 @@ Partial Public Class frmGauge
             UnitIni(m_UnitNumber).GasMixMode = MIX_MODE.O2_MODE
             SaveControlIniValue(m_UnitNumber, "GasMixMode", "3")
             'change control buttons only if gas lps are present
-            ShowCtlButtons(LpType.CULTURE_GRO)
+            ShowCtlButtons(LpType.LT_ANALOG)
             SetGasMixMode()
         Else
             ' O2 needs at least 2 TMFCs. Fewer ends the handler with the box left as clicked.
@@ -622,7 +622,7 @@ Partial Public Class frmGauge
             MyMuxO2 = -1
             Dim W As Integer
             For W = 0 To 31
-                If goLoops(0, W).LoopType = LpType.TMFC And goLoops(0, W).InputModule = 11 And goLoops(0, W).InputDevice = 0 Then
+                If goLoops(0, W).LoopType = LpType.LT_ANALOG And goLoops(0, W).InputModule = 11 And goLoops(0, W).InputDevice = 0 Then
                     MyMuxO2 = W
                     Exit For
                 End If
@@ -631,7 +631,7 @@ Partial Public Class frmGauge
             'Set loop type to Manual if checked otherwise to LOOPOFF
             If (MyMuxO2 >= 0) Then
                 If chkO2.Checked Then
-                    ChangeControlMode(m_UnitNumber, MyMuxO2, ContMode.AUTO)
+                    ChangeControlMode(m_UnitNumber, MyMuxO2, ContMode.CM_AUTO)
                     If (MyMuxO2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = clrCmdBack
@@ -641,7 +641,7 @@ Partial Public Class frmGauge
                         cmdManual.ForeColor = clrCmdFore
                     End If
                 Else
-                    ChangeControlMode(m_UnitNumber, MyMuxO2, ContMode.OFF)
+                    ChangeControlMode(m_UnitNumber, MyMuxO2, ContMode.CM_OFF)
                     If (MyMuxO2 = m_LoopNumber) Then
                         cmdOFF.ForeColor = clrCmdFore
                         cmdOFF.BackColor = System.Drawing.Color.Red

@@ -297,7 +297,7 @@ Partial Public Class frmGauge
 	Private Sub chkO2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkO2.CheckedChanged
 		'this is the gasflo control for a batch control unit 
         If Globals.UnitIni(m_UnitNumber).ControlMode = "Fermentation" And _
-        goLoops(0, m_LoopNumber).LoopType = LpType.GasFlo Then
+        goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
 
 			Call OverrideGasLps()
 		End If
@@ -306,7 +306,7 @@ Partial Public Class frmGauge
 	Private Sub chkN2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkN2.CheckedChanged
         'For fermentation
         If Globals.UnitIni(m_UnitNumber).ControlMode = "Fermentation" And _
-        goLoops(0, m_LoopNumber).LoopType = LpType.GasFlo Then
+        goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
             Call OverrideGasLps()
         Else
             ' Only N2 has a fallback outside fermentation GasFlo. O2, CO2 and Air changes do
@@ -317,14 +317,14 @@ Partial Public Class frmGauge
 
 	Private Sub chkCO2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkCO2.CheckedChanged
         If Globals.UnitIni(m_UnitNumber).ControlMode = "Fermentation" And _
-        goLoops(0, m_LoopNumber).LoopType = LpType.GasFlo Then
+        goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
             Call OverrideGasLps()
         End If
     End Sub
 
 	Private Sub chkAir_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAir.CheckedChanged
         If Globals.UnitIni(m_UnitNumber).ControlMode = "Fermentation" And _
-            goLoops(0, m_LoopNumber).LoopType = LpType.GasFlo Then
+            goLoops(0, m_LoopNumber).LoopType = LpType.LT_ANALOG Then
             Call OverrideGasLps()
         End If
 
@@ -426,8 +426,8 @@ Partial Public Class frmGauge
 			fTemp = CSng(Me.txtMinFlow.Text)
             ' Min flow applies only to GasMix and GasFlo loops. For other loop types the entry
             ' stays in the box and is neither saved nor sent.
-            If goLoops(0, Me.m_LoopNumber).LoopType = LpType.GasMix _
-									Or goLoops(0, Me.m_LoopNumber).LoopType = LpType.GasFlo Then
+            If goLoops(0, Me.m_LoopNumber).LoopType = LpType.LT_GAS _
+									Or goLoops(0, Me.m_LoopNumber).LoopType = LpType.LT_ANALOG Then
 
 
 
@@ -462,8 +462,8 @@ Partial Public Class frmGauge
 
             ' Boost is editable only for Linearity and Fermentation loops. This handler sends
             ' nothing itself; the change item given to the dialog names the setting.
-            If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.Linearity Then
-                If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.Fermentation Then
+            If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Linearity Then
+                If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Fermentation Then
                     Exit Sub
                 End If
             End If
@@ -476,7 +476,7 @@ Partial Public Class frmGauge
 			frmT.SetMasterCtl(Me.txtBoost)
 			frmT.SetUnitLoop(Me.m_UnitNumber, Me.m_LoopNumber)
 
-            If goLoops(0, Me.m_LoopNumber).LoopType = LpType.Fermentation Then
+            If goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Fermentation Then
                 sTitle = "O2 Linearity"
             Else
                 sTitle = "Integral Boost"
@@ -503,10 +503,10 @@ Partial Public Class frmGauge
 
             ' Cutoff is editable only for Linearity, Fermentation, FlowCascade and OxygenCascade
             ' loops. Clicks on any other loop type do nothing.
-            If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.Linearity Then
-                If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.Fermentation Then
-                    If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.FlowCascade Then
-                        If Not goLoops(0, Me.m_LoopNumber).LoopType = LpType.OxygenCascade Then
+            If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Linearity Then
+                If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Fermentation Then
+                    If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.FlowCascade Then
+                        If Not goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.OxygenCascade Then
                             Exit Sub
                         End If
                     End If
@@ -521,10 +521,10 @@ Partial Public Class frmGauge
 			frmT.SetMasterCtl(Me.txtCutOff)
 			frmT.SetUnitLoop(Me.m_UnitNumber, Me.m_LoopNumber)
 
-            If goLoops(0, Me.m_LoopNumber).LoopType = LpType.Fermentation Then
+            If goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.Fermentation Then
                 sTitle = "GasFlo Linearity"
-            ElseIf (goLoops(0, Me.m_LoopNumber).LoopType = LpType.FlowCascade _
-                     Or goLoops(0, Me.m_LoopNumber).LoopType = LpType.OxygenCascade) Then
+            ElseIf (goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.FlowCascade _
+                     Or goLoops(0, Me.m_LoopNumber).LoopType = LpTypes.OxygenCascade) Then
                 sTitle = "GasFlo Linearity"
                 ' For the two cascade loop types this replaces the CascLinCutoff item set above,
                 ' so the value goes to FermLinearity. Fermentation loops keep CascLinCutoff even

@@ -92,7 +92,7 @@ Public Class frmMain
                 Next
             Next
 
-            EvLogger = New clsQUAVOVEXEventLogger("D:\Active\EventLog.log", "NORLATIA event log")
+            EvLogger = New clsQUAVOVEXEventLogger(WRITEDRIVE & "Active\EventLog.log", "NORLATIA event log")
             If EvLogger IsNot Nothing Then
                 EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.LOG_TRACE, clsQUAVOVEXEventLogger.LogTargets.LOG_FILE, "frmMain Created")
             End If
@@ -1174,7 +1174,7 @@ Public Class frmMain
                             ' named by path and plays without blocking the timer tick. An
                             ' exception here shows a message and the rest of the update still
                             ' runs.
-                            iRet = PlaySound("C:\DORVONIA\Locked\Alarm.wav", 0, &H20001)
+                            iRet = PlaySound(READDRIVE & "DORVONIA\Locked\Alarm.wav", 0, &H20001)
                         Catch excpt As Exception
                             MsgBox("Error Playing alarm sound file.")
                         End Try
@@ -1657,7 +1657,7 @@ Public Class frmMain
                         ' Only the first SmartPMT loop is configured. PWMPeriod 370 is both
                         ' written to the loop and saved to its database.
                         For iLp = 0 To 31
-                            If goLoops(0, iLp).LoopType = clsB310Loop.LpType.SmartPMT Then
+                            If goLoops(0, iLp).LoopType = clsB310Loop.LpType.LT_SSPH Then
                                 goLoops(0, iLp).SendSSpHCalParams(goLoops(0, iLp).AgitBoostInc / 100, goLoops(0, iLp).AgitBoostStart / 100, goLoops(0, iLp).Sensitivity / 100, CSng(goLoops(0, iLp).OnModeScale) / 100.0, goLoops(0, iLp).PumpMode / 1, 37)
                                 goLoops(0, iLp).PWMPeriod = 370
                                 SaveDBValue(0, iLp, "PWMPeriod", "370", True)
@@ -1680,7 +1680,7 @@ Public Class frmMain
                     ' Byte, which easily holds 32 loops.
                     Dim iincr As Integer
                     For iincr = 0 To 31
-                        If goLoops(0, iincr).InputType = clsB310Loop.InType.TMFC And goLoops(0, iincr).InputDevice = 0 And goLoops(0, iincr).InputModule < 13 Then
+                        If goLoops(0, iincr).InputType = clsB310Loop.InType.IT_DTMFC And goLoops(0, iincr).InputDevice = 0 And goLoops(0, iincr).InputModule < 13 Then
                             iiCount += 1
                         End If
                     Next
@@ -1757,48 +1757,48 @@ Public Class frmMain
     ''' </summary>
     Private Sub LoadIcons()
         Try
-            picSummary.Image = Image.FromFile("C:\DORVONIA\Icons\Summary.Ico")
+            picSummary.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Summary.Ico")
         Catch excp As Exception
         End Try
 
         Try
-            picSynoptic.Image = Image.FromFile("C:\DORVONIA\Icons\Synoptic.Ico")
+            picSynoptic.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Synoptic.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnCal.Image = Image.FromFile("C:\DORVONIA\Icons\Calib.Ico")
+            btnCal.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Calib.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnCasc.Image = Image.FromFile("C:\DORVONIA\Icons\Cascade.Ico")
+            btnCasc.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Cascade.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnTrend.Image = Image.FromFile("C:\DORVONIA\Icons\Trend.Ico")
+            btnTrend.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Trend.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnPumps.Image = Image.FromFile("C:\DORVONIA\Icons\Pump.Ico")
+            btnPumps.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Pump.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnAlarm.Image = Image.FromFile("C:\DORVONIA\Icons\Alarm.Ico")
+            btnAlarm.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Alarm.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnSteril.Image = Image.FromFile("C:\DORVONIA\Icons\Ster.Ico")
+            btnSteril.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Ster.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnSetup.Image = Image.FromFile("C:\DORVONIA\Icons\Setup.Ico")
+            btnSetup.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Setup.Ico")
         Catch excp As Exception
         End Try
         Try
-            btnSec.Image = Image.FromFile("C:\DORVONIA\Icons\User.Ico")
+            btnSec.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\User.Ico")
         Catch excp As Exception
         End Try
         Try
-            picGauge.Image = Image.FromFile("C:\DORVONIA\Icons\Gauge.Ico")
+            picGauge.Image = Image.FromFile(READDRIVE & "DORVONIA\Icons\Gauge.Ico")
         Catch excp As Exception
         End Try
     End Sub

@@ -186,7 +186,7 @@ Public Class frmService
         ' remaining rows keep their design-time tags.
         For i = 0 To 31
 
-            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.FSPump Then
+            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.LT_FS_PUMP Then
 
 
                 j += 1
@@ -341,7 +341,7 @@ Public Class frmService
         ' further ones get no row.
         For i = 0 To 31
 
-            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.TMFC Then
+            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.LT_ANALOG Then
 
 
                 j += 1
@@ -472,7 +472,7 @@ Public Class frmService
 
         For i = 0 To 31 'all
 
-            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.VSPump Then
+            If goLoops(mUnit, i).LoopType = B310CTRL.clsB310Loop.LpType.LT_VSPUMP Then
 
 
                 j += 1

@@ -158,7 +158,7 @@ Partial Public Class frmTabSetup
         Try
 
 
-            sFile = "D:\RECIPES\" & SelectedRecipe
+            sFile = WRITEDRIVE & "RECIPES\" & SelectedRecipe
 
             lblRecipeFile.Text = SelectedRecipe
             UnitIni(miUnitNumber).RecipeFile = SelectedRecipe
@@ -198,9 +198,9 @@ Partial Public Class frmTabSetup
             Else
                 'Save recipe in memory with existing file name at current directory
 
-                sTarget = "D:\RECIPES\" & lblRecipeFile.Text
+                sTarget = WRITEDRIVE & "RECIPES\" & lblRecipeFile.Text
 
-                sSource = (("D:\Active\CONTROL") & CStr(miUnitNumber) & ".CFG")
+                sSource = ((WRITEDRIVE & "Active\CONTROL") & CStr(miUnitNumber) & ".CFG")
 
                 If Dir(sTarget) <> "" Then
                     DeleteFile(sTarget)
@@ -254,7 +254,7 @@ Partial Public Class frmTabSetup
         iAns = MsgBox(RM.Rs("CFDEL") & " " & SelectedRecipe & "?", MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "Confirm Delete")
         Try
             If iAns = MsgBoxResult.Yes Then
-                sFile = "D:\RECIPES\" & SelectedRecipe
+                sFile = WRITEDRIVE & "RECIPES\" & SelectedRecipe
                 DeleteFile(sFile)
                 FillRecipeLst()
                 If lblRecipeFile.Text = SelectedRecipe Then
@@ -287,7 +287,7 @@ Partial Public Class frmTabSetup
         Try
             lstRecipes.Items.Clear()
 
-            Directory = "D:\RECIPES\"
+            Directory = WRITEDRIVE & "RECIPES\"
 
             FilePath = Directory & "*.rcp"
 
@@ -356,7 +356,7 @@ Partial Public Class frmTabSetup
                 sBuffer = ReadTextFile(sFileName)
 
                 'Look for unit name in new file
-                FileAddress = "D:\Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
+                FileAddress = WRITEDRIVE & "Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
 
                 sActiveBuffer = ReadTextFile(FileAddress)
 
@@ -407,7 +407,7 @@ Partial Public Class frmTabSetup
             gobjLogger.InitializeTrendSettings(miUnitNumber)
 
             'Copy file to memory and fill process data from file
-            FileAddress = "D:\Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
+            FileAddress = WRITEDRIVE & "Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
 
             DeleteFile(FileAddress)
             FileCopy(sFileName, FileAddress)
@@ -514,15 +514,15 @@ Partial Public Class frmTabSetup
         frmWait.Refresh()
 
         FileSource = CStr(lstUpdateFiles.SelectedItem) & "\"
-        System.IO.Directory.CreateDirectory("D:\UPDATE\")
+        System.IO.Directory.CreateDirectory(WRITEDRIVE & "UPDATE\")
         frmWait.pbProgress.Value = 2
         frmWait.Refresh()
 
-        CopyFilesRecursive(FileSource, "D:\UPDATE\")
+        CopyFilesRecursive(FileSource, WRITEDRIVE & "UPDATE\")
 
 
         'Copy the file to load to root directory of D drive
-        ExeTarget = "D:\NBSSOFTUPDATE.EXE"
+        ExeTarget = WRITEDRIVE & "NBSSOFTUPDATE.EXE"
 
         If System.IO.File.Exists(ExeTarget) Then System.IO.File.Delete(ExeTarget)
         With frmWait
@@ -530,14 +530,14 @@ Partial Public Class frmTabSetup
             .Refresh()
         End With
 
-        If System.IO.File.Exists("D:\UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE") Then
-            FileSource = "D:\UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE"
+        If System.IO.File.Exists(WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE") Then
+            FileSource = WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE"
         Else
             'Look for a file in the base directory
-            FileSource = "C:\DORVONIA\NBSSOFTUPDATE.EXE"
+            FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE.EXE"
             iVersion = 1
-            Do While System.IO.File.Exists("C:\DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE")
-                FileSource = "C:\DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE"
+            Do While System.IO.File.Exists(READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE")
+                FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE"
                 iVersion = iVersion + 1
             Loop
 
@@ -662,7 +662,7 @@ Partial Public Class frmTabSetup
                         If Not Directory.Exists(Drive & "RECIPES") Then
                             Directory.CreateDirectory(Drive & "RECIPES")
                         End If
-                        CopyFilesRecursive("D:\RECIPES\", Drive & "RECIPES\")
+                        CopyFilesRecursive(WRITEDRIVE & "RECIPES\", Drive & "RECIPES\")
                     End If
                     If chkConfig.Checked Then
                         frmWait.lblStatus.Text = "Saving Active Configuration"
@@ -671,7 +671,7 @@ Partial Public Class frmTabSetup
                         If Not Directory.Exists(Drive & "ACTIVECFG") Then
                             Directory.CreateDirectory(Drive & "ACTIVECFG")
                         End If
-                        CopyFilesRecursive("D:\Active\", Drive & "ACTIVECFG\")
+                        CopyFilesRecursive(WRITEDRIVE & "Active\", Drive & "ACTIVECFG\")
                     End If
                     If chkBkupAll.Checked Then
                         frmWait.lblStatus.Text = "Saving Complete System Image"
@@ -680,7 +680,7 @@ Partial Public Class frmTabSetup
                         If Not Directory.Exists(Drive & "NBSCTLDIR") Then
                             Directory.CreateDirectory(Drive & "NBSCTLDIR")
                         End If
-                        CopyFilesRecursive("C:\DORVONIA\", Drive & "NBSCTLDIR\")
+                        CopyFilesRecursive(READDRIVE & "DORVONIA\", Drive & "NBSCTLDIR\")
                     End If
                     SaveOccured = True
                     frmWait.Hide()

@@ -185,7 +185,7 @@ Partial Public Class frmTabSetup
         oldfilename = gsDefFile
         ' Source is this unit's active configuration, e.g. unit 1 gives "D:\Active\CONTROL1.CFG".
         ' It overwrites the factory default file.
-        newfilename = "D:\Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
+        newfilename = WRITEDRIVE & "Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
         If Dir(oldfilename) <> "" Then DeleteFile(oldfilename) 'if the default file exists, destroy it
         FileCopy(newfilename, oldfilename)
         ' The copy is flushed before the commit so the new default file is on disk when the volume
@@ -225,7 +225,7 @@ Partial Public Class frmTabSetup
         If a = vbYes Then
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.SOFTWARE, clsQUAVOVEXEventLogger.LogTargets.BOTH, "frmSetup Exit Button")
             ' The utility is started without waiting, before this program shuts down.
-            Shell("C:\DORVONIA\QUAVOVEXUtility.exe", vbNormalFocus)
+            Shell(READDRIVE & "DORVONIA\QUAVOVEXUtility.exe", vbNormalFocus)
             MainForm.Timer1.Enabled = False ' Stop timer...
             Me.Timer1.Enabled = False
             ' The 250 ms pause comes after both timers stop and before the bus thread is paused
@@ -318,8 +318,8 @@ Partial Public Class frmTabSetup
                 lblRecipeFile.Text = ""
             End If
             If lblRecipeFile.Text = "" Then Exit Sub
-            DestPath = "D:\RECIPES\" & lblRecipeFile.Text
-            RcpPath = "D:\Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
+            DestPath = WRITEDRIVE & "RECIPES\" & lblRecipeFile.Text
+            RcpPath = WRITEDRIVE & "Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
 
             'take care of the recipe files
             If Dir(DestPath) <> "" Then

@@ -137,7 +137,7 @@ Module modForms
     End Sub
 
     ''' <summary>
-    ''' Always sets gsMainDir to "C:\DORVONIA\". The end-character check adds a backslash only when
+    ''' Always sets gsMainDir to READDRIVE &amp; "DORVONIA\". The end-character check adds a backslash only when
     ''' one is missing.
     ''' </summary>
     Public Sub SetMainDirectory()
@@ -148,7 +148,7 @@ Module modForms
             Dim sPath As String = ""
             Dim end_ch As String
 
-            sPath = "C:\DORVONIA"
+            sPath = READDRIVE & "DORVONIA"
 
             ' Mid$ at position Len(sPath) gives the last character. An empty path would give
             ' position 0, which Mid$ rejects.

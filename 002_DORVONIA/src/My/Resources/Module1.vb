@@ -97,7 +97,7 @@ Partial Module Module1
             ItemHeading = ""
 
             ' Locate the backup file
-            CalFilePath = "D:\Active\CalibrationBackup" & CStr(Unit) & ".dat"
+            CalFilePath = WRITEDRIVE & "Active\CalibrationBackup" & CStr(Unit) & ".dat"
             If (Not System.IO.File.Exists(CalFilePath)) Then
                 Dim objWriter As System.IO.StreamWriter
                 objWriter = System.IO.File.CreateText(CalFilePath)
@@ -209,7 +209,7 @@ Partial Module Module1
         ' Copy static controller calibration values
         Dim ControlINIPath As String       ' Full file name of control ini
         ControlINIPath = "CONTROL" & CStr(Unit) & ".CFG"
-        Dim devData As String = LoadIniFile("D:\Active\" & ControlINIPath)
+        Dim devData As String = LoadIniFile(WRITEDRIVE & "Active\" & ControlINIPath)
 
         For LoopIndex = 0 To 4
             Dim LoopStr As String
@@ -246,7 +246,7 @@ Partial Module Module1
         Dim Val As String          'String Values
         Dim ControlINIPath As String       ' Full file name of control ini
         ControlINIPath = "CONTROL" & CStr(Unit) & ".CFG"
-        Dim devData As String = LoadIniFile("D:\Active\" & ControlINIPath)
+        Dim devData As String = LoadIniFile(WRITEDRIVE & "Active\" & ControlINIPath)
 
         ' Copy Fermentor configuration to backup
         Val = GetString(devData, "PressureControl")
@@ -378,8 +378,8 @@ Partial Module Module1
             If IsNumeric(LoopTypeStr) Then
                 LoopType = CInt(LoopTypeStr)
                 If UCase(LoopName) = "NONE" Then
-                ElseIf LoopType = clsB310Loop.LpType.LT_AGITREGWEIGHT Then
-                ElseIf LoopType = clsB310Loop.LpType.LT_PHREGWEIGHT Then
+                ElseIf LoopType = LpTypes.LT_AGITREGWEIGHT Then
+                ElseIf LoopType = LpTypes.LT_PHREGWEIGHT Then
                 Else
                     ' Copy loop specific variables to backup
                     Val = GetCalibrationItem(Unit, LoopName, "CalFlowRate")
@@ -401,7 +401,7 @@ Partial Module Module1
 
                     ' Only temperature loops get these four fields restored, although
                     ' CopyLoopCalToBackup saves them for every named loop.
-                    If LoopType = clsB310Loop.LpType.LT_TEMPREGWEIGHT Then
+                    If LoopType = clsB310Loop.LpType.LT_TEMP Then
                         Val = GetCalibrationItem(Unit, LoopName, "OnModeScale")
                         If Not IsNumeric(Val) Then Val = "700"
                         SaveDBValue(Unit, LoopIndex, "OnModeScale", Val, False)
@@ -442,7 +442,7 @@ Partial Module Module1
             SaveCalibrationValue(Unit, "CONTROLLER", "DOAgitCascLinearity", CStr(Linearity))
             For LoopIndex = 0 To 31 '0 base
                 ' change DO cascade Linearity in loop objects
-                If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DOREGWEIGHT Then
+                If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DO Then
                     goLoops(Unit, LoopIndex).CascadeLinearity = Linearity
                 End If
             Next LoopIndex
@@ -472,7 +472,7 @@ Partial Module Module1
         Next LoopIndex
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_PROCFLO Then ProcFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then ProcFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         ' if insufficient critiria return
@@ -503,7 +503,7 @@ Partial Module Module1
         o2FloLooIndex = -1
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_PROCFLO Then procFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then procFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         For LoopIndex = 0 To 31
