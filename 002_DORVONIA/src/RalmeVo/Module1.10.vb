@@ -471,10 +471,11 @@ Partial Module Module1
     Public Function isProcessRunning() As Boolean
         Dim _result As Boolean = False
 
-        Dim pc As String = System.Diagnostics.Process.GetCurrentProcess.MainModule.ModuleName
+        Dim pc As String = System.Reflection.Assembly.GetExecutingAssembly().Location
         Dim pname As String = System.IO.Path.GetFileNameWithoutExtension(pc)
-        ' Processes are matched by executable name without extension, and the current process is
-        ' one of them, so more than one means another process of that name is running.
+        ' Processes are matched by the program's own executable name without extension, whatever
+        ' host (Mono, a test host) runs it. A running program is one of them, so more than one
+        ' means another copy of the program is running.
         Dim pgss() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName(pname)
         If pgss.Length > 1 Then
             _result = True

@@ -93,6 +93,7 @@ Public Class frmMain
             Next
 
             EvLogger = New clsQUAVOVEXEventLogger(WRITEDRIVE & "Active\EventLog.log", "NORLATIA event log")
+            ActivityLog.Logger = EvLogger
             If EvLogger IsNot Nothing Then
                 EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.LOG_TRACE, clsQUAVOVEXEventLogger.LogTargets.LOG_FILE, "frmMain Created")
             End If
@@ -559,7 +560,7 @@ Public Class frmMain
             If objController(0) IsNot Nothing Then
                 objController(0).UnitName = UnitIni(0).UnitName
                 objController(0).MainVersion = "Rev CGBLU50  02.02.0005"
-                If objController(0).Active Then ChangeUnit(0)
+                If objController(0).Active Then ConfigureMainButtons()
 
             End If
 
