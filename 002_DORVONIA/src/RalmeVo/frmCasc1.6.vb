@@ -295,7 +295,7 @@ Partial Public Class frmCasc1
         WrkgUnit = NewUnit
         FillAllcasc1()
         FillLpFrom()
-        cboLpFrom.SelectedIndex = 0
+        If cboLpFrom.Items.Count > 0 Then cboLpFrom.SelectedIndex = 0
 
         ' The flags are cleared after the boxes are refilled for the new unit. A TextChanged
         ' raised by that refill therefore does not count as an operator edit.
@@ -436,7 +436,7 @@ Partial Public Class frmCasc1
         ' Force cascade 1 settings to appear.
         '
         FillLpFrom()
-        cboLpFrom.SelectedIndex = 0
+        If cboLpFrom.Items.Count > 0 Then cboLpFrom.SelectedIndex = 0
     End Sub
 
 End Class
