@@ -59,7 +59,7 @@ Partial Public Class frmGauge
                     End If
                 Next
                 ' When no match is found the flow fields keep their previous text.
-                If nGasLp > 0 Then
+                If nGasLp >= 0 Then
                     txtMixFlow.Text = FormatDecimal(m_UnitNumber, m_LoopNumber, goLoops(0, nGasLp).CascadeHiLim)
                     txtMinFlow.Text = FormatDecimal(m_UnitNumber, m_LoopNumber, goLoops(0, nGasLp).CascadeLoLim)
                 End If
