@@ -279,7 +279,7 @@ Partial Public Class frmCasc1
     Public Sub ChangeUnitUpdate(ByVal NewUnit As Integer)
         ' A locked unit closes the screen before anything is saved here. Me.Close still raises
         ' Closing, which saves any changed cascades of the current unit.
-        If objController.Item(NewUnit).OITLocked Then
+        If objController(NewUnit).OITLocked Then
             Me.Close()
             MainForm.ChangeScreen(0)
             Return
@@ -295,7 +295,7 @@ Partial Public Class frmCasc1
         WrkgUnit = NewUnit
         FillAllcasc1()
         FillLpFrom()
-        cboLpFrom.SelectedIndex = 0
+        If cboLpFrom.Items.Count > 0 Then cboLpFrom.SelectedIndex = 0
 
         ' The flags are cleared after the boxes are refilled for the new unit. A TextChanged
         ' raised by that refill therefore does not count as an operator edit.
@@ -436,7 +436,7 @@ Partial Public Class frmCasc1
         ' Force cascade 1 settings to appear.
         '
         FillLpFrom()
-        cboLpFrom.SelectedIndex = 0
+        If cboLpFrom.Items.Count > 0 Then cboLpFrom.SelectedIndex = 0
     End Sub
 
 End Class
