@@ -255,6 +255,9 @@ Public Class frmCGSynoptic
         Dim Gauge As Control
 
         Me.Visible = False
+        ' The Disposed handler finds colGauges cleared below and leaves Timer1 as it is, so the
+        ' refresh is stopped here; otherwise each visit left a timer updating a closed screen.
+        Timer1.Enabled = False
 
         If Not colGauges Is Nothing Then
             For Each Gauge In colGauges
