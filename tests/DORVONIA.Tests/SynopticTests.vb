@@ -58,6 +58,7 @@ Public Class SynopticTests
     Public Sub OverlayTileOpensTheOverlayScreenWhoseSetpointAndModeReachTheLoops()
         Dim sCfg = App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG"
         Dim sSaved = IO.File.ReadAllText(sCfg)
+        Dim oIni = App.OnUi(Function() UnitIni(0))
         Try
             App.OnUi(Sub()
                          UnitIni(0).OvlyMix = 1
@@ -91,7 +92,8 @@ Public Class SynopticTests
         Finally
             IO.File.WriteAllText(sCfg, sSaved)
             App.OnUi(Sub()
-                         UnitIni(0).OvlyMix = 0
+                         UnitIni(0) = oIni
+                         SendUnitIniToDLL(0)
                          For i = 0 To 31
                              SendFileDBtoDLL(0, i)
                          Next
