@@ -71,7 +71,7 @@ Partial Class frmAddLoop
         '
         'frmAddLoop
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 15)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.LightGray
         Me.ClientSize = New System.Drawing.Size(320, 184)
         Me.ControlBox = False

@@ -237,7 +237,7 @@ Partial Class frmAlarmSettings
         '
         'frmAlarmSettings
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 15)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.LightGray
         Me.ClientSize = New System.Drawing.Size(400, 308)
         Me.ControlBox = False

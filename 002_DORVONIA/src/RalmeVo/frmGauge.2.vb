@@ -19,6 +19,22 @@ Partial Public Class frmGauge
             Me.cmdFactory.Font = stbFont
             Me.cmdFactory.ForeColor = clrCmdFore
             Me.cmdFactory.BackColor = clrCmdBack
+            ' Temperature and DO loops use no deadband: that box edits their D gain (item 71), and
+            ' the normal box their sensitivity band (item 22). Only those loops and the auxiliary
+            ' ones (types 10 to 12) edit the normal box at all (txtNormal_Click).
+            Select Case goLoops(0, m_LoopNumber).LoopType
+                Case B310CTRL.clsB310Loop.LpType.LT_TEMP, B310CTRL.clsB310Loop.LpType.LT_DO
+                    Me.lblDeadBand.Text = "D"
+                    Me.lblNormal.Text = "Sensitivity"
+                    Me.lblNormal.Visible = True
+                    Me.txtNormal.Visible = True
+                Case 10, 11, 12
+                    Me.lblNormal.Visible = True
+                    Me.txtNormal.Visible = True
+                Case Else
+                    Me.lblNormal.Visible = False
+                    Me.txtNormal.Visible = False
+            End Select
             Me.opnlGains.Visible = True
             FillGains()
         Catch ex As Exception
@@ -181,8 +197,13 @@ Partial Public Class frmGauge
         With goLoops(0, m_LoopNumber)
             txtProportional.Text = Format(.PGain, "0.0##")
             txtIntegral.Text = Format(.IGain, "0.0##")
-            txtDeadband.Text = Format(.DeadBand, "0.0##")
-            txtNormal.Text = Format(.NormConst, "0.0##")
+            If .LoopType = B310CTRL.clsB310Loop.LpType.LT_TEMP Or .LoopType = B310CTRL.clsB310Loop.LpType.LT_DO Then
+                txtDeadband.Text = Format(.DGain, "0.0##")
+                txtNormal.Text = Format(.Sensitivity, "0.0##")
+            Else
+                txtDeadband.Text = Format(.DeadBand, "0.0##")
+                txtNormal.Text = Format(.NormConst, "0.0##")
+            End If
         End With
     End Sub
 

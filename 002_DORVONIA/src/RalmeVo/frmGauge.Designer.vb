@@ -200,9 +200,9 @@ Partial Class frmGauge
         'lblLpName
         '
         Me.lblLpName.Font = New System.Drawing.Font("Arial", 15.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblLpName.Location = New System.Drawing.Point(4, 4)
+        Me.lblLpName.Location = New System.Drawing.Point(4, 2)
         Me.lblLpName.Name = "lblLpName"
-        Me.lblLpName.Size = New System.Drawing.Size(276, 30)
+        Me.lblLpName.Size = New System.Drawing.Size(276, 28)
         Me.lblLpName.TabIndex = 0
         Me.lblLpName.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
@@ -224,7 +224,7 @@ Partial Class frmGauge
         Me.Panel4.Controls.Add(Me.lblOutLowLim)
         Me.Panel4.Controls.Add(Me.lblOut2)
         Me.Panel4.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.Panel4.Location = New System.Drawing.Point(4, 38)
+        Me.Panel4.Location = New System.Drawing.Point(4, 32)
         Me.Panel4.Name = "Panel4"
         Me.Panel4.Size = New System.Drawing.Size(276, 300)
         Me.Panel4.TabIndex = 1
@@ -369,7 +369,7 @@ Partial Class frmGauge
         Me.lblCurrVal.BackColor = System.Drawing.Color.White
         Me.lblCurrVal.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.lblCurrVal.Font = New System.Drawing.Font("Arial", 21.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblCurrVal.Location = New System.Drawing.Point(4, 344)
+        Me.lblCurrVal.Location = New System.Drawing.Point(4, 338)
         Me.lblCurrVal.Name = "lblCurrVal"
         Me.lblCurrVal.Size = New System.Drawing.Size(160, 40)
         Me.lblCurrVal.TabIndex = 17
@@ -378,7 +378,7 @@ Partial Class frmGauge
         'lblUnits
         '
         Me.lblUnits.Font = New System.Drawing.Font("Arial", 12!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblUnits.Location = New System.Drawing.Point(168, 352)
+        Me.lblUnits.Location = New System.Drawing.Point(168, 346)
         Me.lblUnits.Name = "lblUnits"
         Me.lblUnits.Size = New System.Drawing.Size(112, 24)
         Me.lblUnits.TabIndex = 18
@@ -388,7 +388,7 @@ Partial Class frmGauge
         '
         Me.pnlAddDel.Controls.Add(Me.cmdAdd)
         Me.pnlAddDel.Controls.Add(Me.cmdDel)
-        Me.pnlAddDel.Location = New System.Drawing.Point(4, 390)
+        Me.pnlAddDel.Location = New System.Drawing.Point(4, 380)
         Me.pnlAddDel.Name = "pnlAddDel"
         Me.pnlAddDel.Size = New System.Drawing.Size(276, 40)
         Me.pnlAddDel.TabIndex = 19
@@ -417,7 +417,7 @@ Partial Class frmGauge
         'cmdConfiguration
         '
         Me.cmdConfiguration.BackColor = System.Drawing.Color.LightBlue
-        Me.cmdConfiguration.Location = New System.Drawing.Point(214, 394)
+        Me.cmdConfiguration.Location = New System.Drawing.Point(214, 384)
         Me.cmdConfiguration.Name = "cmdConfiguration"
         Me.cmdConfiguration.Size = New System.Drawing.Size(66, 32)
         Me.cmdConfiguration.TabIndex = 22
@@ -427,7 +427,7 @@ Partial Class frmGauge
         '
         'picFwd
         '
-        Me.picFwd.Location = New System.Drawing.Point(150, 396)
+        Me.picFwd.Location = New System.Drawing.Point(150, 384)
         Me.picFwd.Name = "picFwd"
         Me.picFwd.Size = New System.Drawing.Size(32, 32)
         Me.picFwd.TabIndex = 23
@@ -435,7 +435,7 @@ Partial Class frmGauge
         '
         'picRev
         '
-        Me.picRev.Location = New System.Drawing.Point(186, 396)
+        Me.picRev.Location = New System.Drawing.Point(186, 384)
         Me.picRev.Name = "picRev"
         Me.picRev.Size = New System.Drawing.Size(32, 32)
         Me.picRev.TabIndex = 24
@@ -493,7 +493,7 @@ Partial Class frmGauge
         Me.Panel2.Controls.Add(Me.cmdSparge)
         Me.Panel2.Location = New System.Drawing.Point(286, 26)
         Me.Panel2.Name = "Panel2"
-        Me.Panel2.Size = New System.Drawing.Size(128, 310)
+        Me.Panel2.Size = New System.Drawing.Size(128, 208)
         Me.Panel2.TabIndex = 29
         '
         'cmdOFF
@@ -591,7 +591,7 @@ Partial Class frmGauge
         Me.Panel1.Controls.Add(Me.lblSetpoint)
         Me.Panel1.Controls.Add(Me.txtSetpoint)
         Me.Panel1.Controls.Add(Me.lblSetptUnits)
-        Me.Panel1.Location = New System.Drawing.Point(286, 340)
+        Me.Panel1.Location = New System.Drawing.Point(286, 238)
         Me.Panel1.Name = "Panel1"
         Me.Panel1.Size = New System.Drawing.Size(128, 94)
         Me.Panel1.TabIndex = 39
@@ -900,9 +900,9 @@ Partial Class frmGauge
         'cmdAlarmSettings
         '
         Me.cmdAlarmSettings.BackColor = System.Drawing.Color.LightBlue
-        Me.cmdAlarmSettings.Location = New System.Drawing.Point(420, 398)
+        Me.cmdAlarmSettings.Location = New System.Drawing.Point(286, 340)
         Me.cmdAlarmSettings.Name = "cmdAlarmSettings"
-        Me.cmdAlarmSettings.Size = New System.Drawing.Size(200, 36)
+        Me.cmdAlarmSettings.Size = New System.Drawing.Size(128, 40)
         Me.cmdAlarmSettings.TabIndex = 70
         Me.cmdAlarmSettings.Text = "Alarms"
         Me.cmdAlarmSettings.UseVisualStyleBackColor = False
@@ -1240,9 +1240,9 @@ Partial Class frmGauge
         'cmdTare
         '
         Me.cmdTare.BackColor = System.Drawing.Color.LightBlue
-        Me.cmdTare.Location = New System.Drawing.Point(626, 410)
+        Me.cmdTare.Location = New System.Drawing.Point(626, 380)
         Me.cmdTare.Name = "cmdTare"
-        Me.cmdTare.Size = New System.Drawing.Size(78, 26)
+        Me.cmdTare.Size = New System.Drawing.Size(78, 28)
         Me.cmdTare.TabIndex = 104
         Me.cmdTare.Text = "Tare"
         Me.cmdTare.UseVisualStyleBackColor = False
@@ -1251,9 +1251,9 @@ Partial Class frmGauge
         'cmdZero
         '
         Me.cmdZero.BackColor = System.Drawing.Color.LightBlue
-        Me.cmdZero.Location = New System.Drawing.Point(710, 410)
+        Me.cmdZero.Location = New System.Drawing.Point(710, 380)
         Me.cmdZero.Name = "cmdZero"
-        Me.cmdZero.Size = New System.Drawing.Size(78, 26)
+        Me.cmdZero.Size = New System.Drawing.Size(78, 28)
         Me.cmdZero.TabIndex = 105
         Me.cmdZero.Text = "Zero"
         Me.cmdZero.UseVisualStyleBackColor = False
@@ -1280,9 +1280,9 @@ Partial Class frmGauge
         '
         'frmGauge
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 15)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.LightGray
-        Me.ClientSize = New System.Drawing.Size(792, 438)
+        Me.ClientSize = New System.Drawing.Size(792, 414)
         Me.ControlBox = False
         Me.Controls.Add(Me.Panel3)
         Me.Controls.Add(Me.btnReverse)
