@@ -1,0 +1,196 @@
+''' <summary>
+''' The jobs of the loop gauge (frmGauge), opened as the synoptic tiles open it
+''' (frmMain.CallGaugeScreen) in the program AppFixture starts. Loops of the stand-in's unit: Agit 0,
+''' Temp 1, Pump1-3 2-4, DO 5, pH-Std 6, GasFlo 7.
+''' </summary>
+<Collection("App")>
+Public Class GaugeTests
+    Private ReadOnly App As AppFixture
+
+    Public Sub New(ByVal oFixture As AppFixture)
+        App = oFixture
+        App.OnUi(Sub() CurrentPrivilegeLevel = PL_ADMIN)
+    End Sub
+
+    Private Function Open(ByVal iLp As Integer) As frmGauge
+        App.OnUi(Sub() App.Main.CallGaugeScreen(iLp))
+        Assert.True(App.WaitFor(Function() TypeOf CurrentForm Is frmGauge AndAlso CType(CurrentForm, frmGauge).LoopNumber = iLp AndAlso CurrentForm.Visible))
+        Return App.OnUi(Function() CType(CurrentForm, frmGauge))
+    End Function
+
+    ' Taps a field, enters sValue on the number pad it opens and returns the pad (closed unless
+    ' the value was refused).
+    Private Function Pad(ByVal oField As Control, ByVal sValue As String) As frmInNumber
+        App.OnUiLater(Sub() AppFixture.Tap(oField))
+        Dim oPad = App.WaitForForm(Of frmInNumber)()
+        App.OnUi(Sub()
+                     oPad.txtNumber.Text = sValue
+                     AppFixture.Tap(oPad.btnEnter)
+                 End Sub)
+        Return oPad
+    End Function
+
+    ' The value of sKey in loop iLp's block of CONTROL0.CFG.
+    Private Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
+        Dim sFile = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
+        Dim sBlock = sFile.Substring(sFile.IndexOf("[" & iLp.ToString("00") & "]"))
+        sBlock = sBlock.Substring(0, sBlock.IndexOf("[", 1))
+        Return sBlock.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
+    End Function
+
+    <Fact>
+    Public Sub ValueSetpointAndOutputRefresh()
+        Dim g = Open(1)
+        Assert.True(App.WaitFor(Function() g.lblCV2.Text = "37.0" And g.lblLpName.Text = "Temp" And g.lblUnits.Text = "DegC"))
+        App.OnUi(Sub() goLoops(0, 1).SetPoint = 41.5)
+        Assert.True(App.WaitFor(Function() g.lblSet2.Text = "41.5" And g.txtSetpoint.Text = "41.5" And g.lblOut2.Text = Format(goLoops(0, 1).OutPercent, "####0.0")))
+    End Sub
+
+    <Fact>
+    Public Sub SetpointPadStoresAValueInsideTheLimitsAndRefusesOneOutside()
+        Dim g = Open(1)
+        App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
+        Dim oPad = Pad(g.txtSetpoint, "95")
+        Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(s) s.Contains("Value out of range: 0 ... 80"))))
+        SyncLock App.Boxes
+            App.Boxes.RemoveAll(Function(s) s.Contains("Value out of range"))
+        End SyncLock
+        App.OnUi(Sub() AppFixture.Tap(oPad.btnCancel))
+        Assert.NotEqual(95.0F, App.OnUi(Function() goLoops(0, 1).SetPoint))
+        Pad(g.txtSetpoint, "38")
+        Assert.Equal(38.0F, App.OnUi(Function() goLoops(0, 1).SetPoint))
+        Assert.Equal("38", Cfg(1, "Setpoint"))
+        g = Open(1)
+        Assert.True(App.WaitFor(Function() g.txtSetpoint.Text = "38.0"))
+    End Sub
+
+    <Fact>
+    Public Sub OffAutoAndManualReachTheLoopAndStandAfterReopening()
+        Dim g = Open(1)
+        App.OnUi(Sub() AppFixture.Tap(g.cmdAuto))
+        Assert.Equal(1, App.OnUi(Function() CInt(goLoops(0, 1).ControlMode)))
+        Assert.Equal("1", Cfg(1, "ControlMode"))
+        g = Open(1)
+        Assert.True(App.WaitFor(Function() g.cmdAuto.BackColor = Drawing.Color.LimeGreen And g.cmdOFF.BackColor <> Drawing.Color.Red))
+        ' Manual: the setpoint is the output and the setpoint limits are locked.
+        App.OnUi(Sub() AppFixture.Tap(g.cmdManual))
+        Assert.Equal("2", Cfg(1, "ControlMode"))
+        Assert.True(App.WaitFor(Function() g.txtSetLow.BackColor = Drawing.Color.LightGray And g.lblSetptUnits.Text = "( % )"))
+        App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
+        Assert.Equal(0, App.OnUi(Function() CInt(goLoops(0, 1).ControlMode)))
+        Assert.Equal("0", Cfg(1, "ControlMode"))
+        Assert.Equal(Drawing.Color.Red, App.OnUi(Function() Open(1).cmdOFF.BackColor))
+    End Sub
+
+    <Fact>
+    Public Sub SetpointAndDisplayLimitsStandAfterReopening()
+        Dim g = Open(6)
+        Pad(g.txtSetHigh, "11")
+        Pad(g.txtSetLow, "3")
+        Pad(g.txtDspHigh, "13")
+        Pad(g.txtDspLow, "1")
+        Assert.Equal({"3", "11", "1", "13"}, {Cfg(6, "SetpointLowLimit"), Cfg(6, "SetpointHighLimit"), Cfg(6, "DisplayLowLimit"), Cfg(6, "DisplayHighLimit")})
+        Assert.Equal(11.0F, App.OnUi(Function() goLoops(0, 6).SPHighLimit))
+        g = Open(6)
+        Assert.True(App.WaitFor(Function() g.txtSetLow.Text = "3.00" And g.txtSetHigh.Text = "11.00" And g.txtDspLow.Text = "1.00" And g.txtDspHigh.Text = "13.00"))
+    End Sub
+
+    <Fact>
+    Public Sub TuningPwmAndDecimalPlacesReachTheLoopAndFile()
+        ' Agit: P, I and deadband.
+        Dim g = Open(0)
+        Pad(g.txtProportional, "0.02")
+        Pad(g.txtIntegral, "7")
+        Pad(g.txtDeadband, "2")
+        Assert.Equal({"0.02", "7", "2"}, {Cfg(0, "PGain"), Cfg(0, "IGain"), Cfg(0, "Deadband")})
+        ' Temp: its deadband box is the D gain, its normal box the sensitivity; PWM in seconds.
+        g = Open(1)
+        Assert.Equal("Sensitivity", App.OnUi(Function() g.lblNormal.Text))
+        Pad(g.txtDeadband, "0.5")
+        Pad(g.txtNormal, "4")
+        Pad(g.txtPWM, "6")
+        App.OnUi(Sub() AppFixture.Tap(g.cmdDec2))
+        Assert.Equal({"0.5", "4", "6000", "2"}, {Cfg(1, "DGain"), Cfg(1, "Sensitivity"), Cfg(1, "PWMPeriod"), Cfg(1, "DecimalPlaces")})
+        ' Filter band and gain show in maintenance mode only.
+        App.OnUi(Sub() MaintModeTimer = 100)
+        g = Open(1)
+        Assert.True(App.WaitFor(Function() g.txtFBand.Visible))
+        Pad(g.txtFBand, "1.5")
+        Pad(g.txtFGain, "0.25")
+        App.OnUi(Sub() MaintModeTimer = 0)
+        Assert.Equal({"1.5", "0.25"}, {Cfg(1, "FilterBand"), Cfg(1, "FilterGain")})
+        g = Open(1)
+        Assert.True(App.WaitFor(Function() g.txtDeadband.Text = "0.5" And g.txtNormal.Text = "4.0" And g.txtPWM.Text = "6" And g.cmdDec2.BackColor = clrInnerButtonSelBack And Not g.txtFBand.Visible))
+        App.OnUi(Sub() ChangeDecimalPlaces(0, 1, 1))
+    End Sub
+
+    <Fact>
+    Public Sub MixCycleAndOffTimeAreSavedForTheUnit()
+        ' GasFlo (air TMFC, module 10) is a mix loop of a unit with two TMFCs in 4-gas mode.
+        Dim iTMFCs = App.OnUi(Function() UnitIni(0).NumTMFCs)
+        Dim iMix = App.OnUi(Function() UnitIni(0).GasMixMode)
+        App.OnUi(Sub()
+                     UnitIni(0).NumTMFCs = 2
+                     UnitIni(0).GasMixMode = 5
+                 End Sub)
+        Try
+            Dim g = Open(7)
+            Assert.True(App.OnUi(Function() g.txtCyTime.Visible And g.cmdManual.Text = "4-Gas/Auto"))
+            Pad(g.txtOffTime, "20")
+            Pad(g.txtCyTime, "100")
+            Assert.Equal(120, App.OnUi(Function() objController(0).GasMixCycleTime))
+            Assert.Equal(20, App.OnUi(Function() objController(0).GasMixOffTime))
+            Dim sFile = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
+            Assert.Contains("GasMixCycleTime=120", sFile)
+            Assert.Contains("GasMixOffTime=20", sFile)
+            g = Open(7)
+            Assert.Equal({"100", "20"}, App.OnUi(Function() {g.txtCyTime.Text, g.txtOffTime.Text}))
+        Finally
+            App.OnUi(Sub()
+                         UnitIni(0).NumTMFCs = iTMFCs
+                         UnitIni(0).GasMixMode = iMix
+                     End Sub)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ResetTotalZeroesThePumpTotal()
+        Dim g = Open(1)
+        Assert.True(App.WaitFor(Function() g.cmdRstTotal.Visible And goLoops(0, 1).PumpTotalFlowRate > 0))
+        App.OnUi(Sub() AppFixture.Tap(g.cmdRstTotal))
+        Assert.True(App.OnUi(Function() goLoops(0, 1).PumpTotalFlowRate) < 1)
+        Assert.Equal("0", Cfg(1, "TotalFlowRate"))
+    End Sub
+
+    <Fact>
+    Public Sub FactoryGainsOfTheLoopType()
+        Dim g = Open(0)
+        Pad(g.txtProportional, "3")
+        App.OnUi(Sub() AppFixture.Tap(g.cmdFactory))
+        Assert.Equal({"0.01", "6", "0", "1200", "0"}, {Cfg(0, "PGain"), Cfg(0, "IGain"), Cfg(0, "DGain"), Cfg(0, "NormConst"), Cfg(0, "Deadband")})
+        Assert.True(App.WaitFor(Function() g.txtProportional.Text = "0.01"))
+    End Sub
+
+    <Fact>
+    Public Sub AlarmLimitsOfTheLoopAreEditedAndStand()
+        Dim g = Open(6)
+        App.OnUiLater(Sub() AppFixture.Tap(g.cmdAlarmSettings))
+        Dim dlg = App.WaitForForm(Of frmAlarmSettings)()
+        Assert.Equal("pH-Std", App.OnUi(Function() dlg.lblLoop.Text))
+        App.OnUi(Sub() AppFixture.Tap(dlg.chkDEVEnable))
+        Pad(dlg.txtABSHigh, "9")
+        Pad(dlg.txtABSLow, "10")
+        Pad(dlg.txtDEVHigh, "0.5")
+        App.OnUi(Sub() AppFixture.Tap(dlg.cmdClose))
+        ' The low limit is held at or below the high limit by ChangeAlarmABSLowLimit.
+        Assert.Equal({"9", "9", "1", "0.5"}, {Cfg(6, "ABSHigh"), Cfg(6, "ABSLow"), Cfg(6, "DEVEnable"), Cfg(6, "DEVHigh")})
+        Assert.True(App.OnUi(Function() goLoops(0, 6).DEVEnable And goLoops(0, 6).ABSHighLimit = 9))
+        App.OnUiLater(Sub() AppFixture.Tap(g.cmdAlarmSettings))
+        dlg = App.WaitForForm(Of frmAlarmSettings)()
+        Assert.True(App.OnUi(Function() dlg.chkDEVEnable.Checked And dlg.txtABSHigh.Text = "9.00"))
+        App.OnUi(Sub()
+                     AppFixture.Tap(dlg.chkDEVEnable)
+                     AppFixture.Tap(dlg.cmdClose)
+                 End Sub)
+    End Sub
+End Class
