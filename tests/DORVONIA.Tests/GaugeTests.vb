@@ -12,21 +12,32 @@ Public Class GaugeTests
         App.OnUi(Sub() CurrentPrivilegeLevel = PL_ADMIN)
     End Sub
 
-    Private Function Open(ByVal iLp As Integer) As frmGauge
-        App.OnUi(Sub() App.Main.CallGaugeScreen(iLp))
-        Assert.True(App.WaitFor(Function() TypeOf CurrentForm Is frmGauge AndAlso CType(CurrentForm, frmGauge).LoopNumber = iLp AndAlso CurrentForm.Visible))
-        Return App.OnUi(Function() CType(CurrentForm, frmGauge))
+    Private Function Open(ByVal iLp As Integer, Optional ByVal oBefore As Action = Nothing) As frmGauge
+        App.OnUi(Sub()
+                     If oBefore IsNot Nothing Then oBefore.Invoke()
+                     App.Main.CallGaugeScreen(iLp)
+                 End Sub)
+        Dim g = App.OnUi(Function() TryCast(CurrentForm, frmGauge))
+        Assert.Equal(iLp, g.LoopNumber)
+        ' Loaded and refreshed once: the loop's name is up.
+        Assert.True(App.WaitFor(Function() g.lblLpName.Text = goLoops(0, iLp).LpName))
+        Return g
     End Function
 
-    ' Taps a field, enters sValue on the number pad it opens and returns the pad (closed unless
-    ' the value was refused).
-    Private Function Pad(ByVal oField As Control, ByVal sValue As String) As frmInNumber
-        App.OnUiLater(Sub() AppFixture.Tap(oField))
+    ' Taps a field, enters sValue on the number pad it opens and, unless the value is refused (the
+    ' pad stays open and is returned), waits until the field's Click handler has finished.
+    Private Function Pad(ByVal oField As Control, ByVal sValue As String, Optional ByVal bRefused As Boolean = False) As frmInNumber
+        Dim oDone As New Threading.ManualResetEvent(False)
+        App.OnUiLater(Sub()
+                          AppFixture.Tap(oField)
+                          oDone.Set()
+                      End Sub)
         Dim oPad = App.WaitForForm(Of frmInNumber)()
         App.OnUi(Sub()
                      oPad.txtNumber.Text = sValue
                      AppFixture.Tap(oPad.btnEnter)
                  End Sub)
+        If Not bRefused Then Assert.True(oDone.WaitOne(10000))
         Return oPad
     End Function
 
@@ -50,7 +61,7 @@ Public Class GaugeTests
     Public Sub SetpointPadStoresAValueInsideTheLimitsAndRefusesOneOutside()
         Dim g = Open(1)
         App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
-        Dim oPad = Pad(g.txtSetpoint, "95")
+        Dim oPad = Pad(g.txtSetpoint, "95", True)
         Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(s) s.Contains("Value out of range: 0 ... 80"))))
         SyncLock App.Boxes
             App.Boxes.RemoveAll(Function(s) s.Contains("Value out of range"))
@@ -79,7 +90,33 @@ Public Class GaugeTests
         App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
         Assert.Equal(0, App.OnUi(Function() CInt(goLoops(0, 1).ControlMode)))
         Assert.Equal("0", Cfg(1, "ControlMode"))
-        Assert.Equal(Drawing.Color.Red, App.OnUi(Function() Open(1).cmdOFF.BackColor))
+        g = Open(1)
+        Assert.Equal(Drawing.Color.Red, App.OnUi(Function() g.cmdOFF.BackColor))
+    End Sub
+
+    <Fact>
+    Public Sub GasLoopOffersManualO2Enrich4GasAndSparge()
+        ' No configuration of the stand-in's unit holds a gas (process flow) loop, so pH-Std plays one.
+        App.OnUi(Sub() goLoops(0, 6).LoopType = clsB310Loop.LpType.LT_GAS)
+        Try
+            Dim g = Open(6)
+            Assert.Equal({False, True, True, True, True}, App.OnUi(Function() {g.cmdAuto.Visible, g.cmdManual.Visible, g.cmdO2Enrh.Visible, g.cmd4Gas.Visible, g.cmdSparge.Visible}))
+            App.OnUi(Sub() AppFixture.Tap(g.cmd4Gas))
+            Assert.Equal({"7", "11"}, {Cfg(6, "ControlMode"), Cfg(7, "ControlMode")})
+            App.OnUi(Sub() AppFixture.Tap(g.cmdO2Enrh))
+            Assert.Equal("6", Cfg(6, "ControlMode"))
+            ' Sparge follows the unit's gas mix mode (1: mode 18).
+            App.OnUi(Sub() AppFixture.Tap(g.cmdSparge))
+            Assert.Equal("18", Cfg(6, "ControlMode"))
+            Assert.True(App.WaitFor(Function() g.cmdSparge.BackColor = Drawing.Color.LimeGreen))
+            App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
+            Assert.Equal({"0", "0"}, {Cfg(6, "ControlMode"), Cfg(7, "ControlMode")})
+        Finally
+            App.OnUi(Sub()
+                         goLoops(0, 6).LoopType = clsB310Loop.LpType.LT_PH
+                         ChangeSetPoint(0, 6, 7)
+                     End Sub)
+        End Try
     End Sub
 
     <Fact>
@@ -111,13 +148,19 @@ Public Class GaugeTests
         Pad(g.txtPWM, "6")
         App.OnUi(Sub() AppFixture.Tap(g.cmdDec2))
         Assert.Equal({"0.5", "4", "6000", "2"}, {Cfg(1, "DGain"), Cfg(1, "Sensitivity"), Cfg(1, "PWMPeriod"), Cfg(1, "DecimalPlaces")})
-        ' Filter band and gain show in maintenance mode only.
-        App.OnUi(Sub() MaintModeTimer = 100)
+        ' Filter band and gain show in maintenance mode only (while its key file is there).
+        App.OnUi(Sub()
+                     MaintKeyFile = App.Inputs
+                     MaintModeTimer = 100
+                 End Sub)
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.txtFBand.Visible))
         Pad(g.txtFBand, "1.5")
         Pad(g.txtFGain, "0.25")
-        App.OnUi(Sub() MaintModeTimer = 0)
+        App.OnUi(Sub()
+                     MaintModeTimer = 0
+                     MaintKeyFile = ""
+                 End Sub)
         Assert.Equal({"1.5", "0.25"}, {Cfg(1, "FilterBand"), Cfg(1, "FilterGain")})
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.txtDeadband.Text = "0.5" And g.txtNormal.Text = "4.0" And g.txtPWM.Text = "6" And g.cmdDec2.BackColor = clrInnerButtonSelBack And Not g.txtFBand.Visible))
@@ -126,15 +169,15 @@ Public Class GaugeTests
 
     <Fact>
     Public Sub MixCycleAndOffTimeAreSavedForTheUnit()
-        ' GasFlo (air TMFC, module 10) is a mix loop of a unit with two TMFCs in 4-gas mode.
-        Dim iTMFCs = App.OnUi(Function() UnitIni(0).NumTMFCs)
+        ' GasFlo (air TMFC, module 10) is a mix loop of a unit with two TMFCs in 4-gas mode (the
+        ' main window counts the TMFCs again every second, so the count is set as the gauge opens).
         Dim iMix = App.OnUi(Function() UnitIni(0).GasMixMode)
-        App.OnUi(Sub()
-                     UnitIni(0).NumTMFCs = 2
-                     UnitIni(0).GasMixMode = 5
-                 End Sub)
+        Dim TwoTMFCs As Action = Sub()
+                                     UnitIni(0).NumTMFCs = 2
+                                     UnitIni(0).GasMixMode = 5
+                                 End Sub
         Try
-            Dim g = Open(7)
+            Dim g = Open(7, TwoTMFCs)
             Assert.True(App.OnUi(Function() g.txtCyTime.Visible And g.cmdManual.Text = "4-Gas/Auto"))
             Pad(g.txtOffTime, "20")
             Pad(g.txtCyTime, "100")
@@ -143,13 +186,10 @@ Public Class GaugeTests
             Dim sFile = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
             Assert.Contains("GasMixCycleTime=120", sFile)
             Assert.Contains("GasMixOffTime=20", sFile)
-            g = Open(7)
+            g = Open(7, TwoTMFCs)
             Assert.Equal({"100", "20"}, App.OnUi(Function() {g.txtCyTime.Text, g.txtOffTime.Text}))
         Finally
-            App.OnUi(Sub()
-                         UnitIni(0).NumTMFCs = iTMFCs
-                         UnitIni(0).GasMixMode = iMix
-                     End Sub)
+            App.OnUi(Sub() UnitIni(0).GasMixMode = iMix)
         End Try
     End Sub
 
