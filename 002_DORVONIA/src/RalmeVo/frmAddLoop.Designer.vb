@@ -85,7 +85,7 @@ Partial Class frmAddLoop
         Me.MinimizeBox = False
         Me.Name = "frmAddLoop"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Loop"
+        Me.Text = ""
         Me.ResumeLayout(False)
 
     End Sub

@@ -251,7 +251,7 @@ Partial Class frmAlarmSettings
         Me.MinimizeBox = False
         Me.Name = "frmAlarmSettings"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Alarm Settings"
+        Me.Text = ""
         Me.grpABS.ResumeLayout(False)
         Me.grpABS.PerformLayout()
         Me.grpDEV.ResumeLayout(False)
