@@ -194,6 +194,18 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
+    Public Sub GasFloMixFlowsReachTheCascadeFromDOAndStandAfterReopening()
+        Dim g = Open(7)
+        ' The unit's TMFC range is 1 SLPM
+        Pad(g.txtMixFlow, "0.8")
+        Pad(g.txtMinFlow, "0.1")
+        Assert.Equal({5, 0.1, 0.8}, {Cfg(7, "CascadeFrom"), Cfg(7, "CascadeLowLimit"), Cfg(7, "CascadeHighLimit")}.Select(Function(v) Math.Round(Val(v), 3)))
+        Assert.True(App.OnUi(Function() objController(0).MixTotalFlow = 0.8F And goLoops(0, 7).CascadeHiLim = 0.8F))
+        g = Open(7)
+        Assert.Equal({"0.800", "0.100"}, App.OnUi(Function() {g.txtMixFlow.Text, g.txtMinFlow.Text}))
+    End Sub
+
+    <Fact>
     Public Sub ResetTotalZeroesThePumpTotal()
         Dim g = Open(1)
         Assert.True(App.WaitFor(Function() g.cmdRstTotal.Visible And goLoops(0, 1).PumpTotalFlowRate > 0))

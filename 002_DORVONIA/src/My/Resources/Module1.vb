@@ -472,7 +472,7 @@ Partial Module Module1
         Next LoopIndex
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then ProcFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DO Then ProcFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         ' if insufficient critiria return
@@ -503,7 +503,7 @@ Partial Module Module1
         o2FloLooIndex = -1
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then procFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DO Then procFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         For LoopIndex = 0 To 31
