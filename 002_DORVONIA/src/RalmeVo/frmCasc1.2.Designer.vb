@@ -487,7 +487,7 @@ Partial Class frmCasc1
         '
         'frmCasc1
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(778, 478)
         Me.ControlBox = False
         Me.Controls.Add(Me.Pnlcasc)

@@ -386,7 +386,8 @@ Partial Public Class frmCasc1
 
 
             For i = 0 To MINOUT
-                ' Only these types can drive a cascade. A NonPrim loop named "ExhstHtr" is left
+                ' Only these types can drive a cascade. A basic loop (the source types FillLp1 has
+                ' follower lists for) named "ExhstHtr" is left
                 ' out, and a pressure loop qualifies only when its input is a flow-cascade input.
                 ' Only entries 0 to 31 are scanned, so NONE is not added here.
                 If AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
@@ -394,7 +395,10 @@ Partial Public Class frmCasc1
                  Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
                  Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
                  Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_ANALOG _
-                 Or (AllCasc(i).LoopType = LpTypes.NonPrim And AllCasc(i).LoopName <> "ExhstHtr") _
+                 Or ((AllCasc(i).LoopType = clsB310Loop.LpType.LT_TEMP Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_AGIT _
+                     Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_PH Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_DO _
+                     Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_GAS Or AllCasc(i).LoopType = clsB310Loop.LpType.LT_LEVEL) _
+                     And AllCasc(i).LoopName <> "ExhstHtr") _
                  Or (AllCasc(i).LoopType = LpTypes.PressLoop And AllCasc(i).InpType = InTypes.FlowCascInput) Then
 
                     Lp = New SimpleLpItems
