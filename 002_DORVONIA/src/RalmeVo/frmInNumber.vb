@@ -98,8 +98,8 @@ Public Class frmInNumber
     End Sub
 
     ''' <summary>
-    ''' The cascade row's start and end output: a start output above the end output, or an end
-    ''' output below the start output, is refused (0, 0: no check).
+    ''' The cascade row's present start and end output (0, 0 for a setpoint item). A start output
+    ''' above the end output is allowed: the cascade save turns it into a negative gain.
     ''' </summary>
     Public Sub SetCascOut(ByVal dMin As Double, ByVal dMax As Double)
         m_CascMin = dMin
@@ -141,12 +141,6 @@ Public Class frmInNumber
             If m_HasLimits AndAlso (dValue < m_Min Or dValue > m_Max) Then
                 MsgBox("Value out of range: " & lblLimits.Text, MsgBoxStyle.Exclamation, lblCaption.Text)
                 Exit Sub
-            End If
-            If Not (m_CascMin = 0 And m_CascMax = 0) Then
-                If (m_Item = 31 And dValue > m_CascMax) Or (m_Item = 33 And dValue < m_CascMin) Then
-                    MsgBox("The start output must not be above the end output.", MsgBoxStyle.Exclamation, lblCaption.Text)
-                    Exit Sub
-                End If
             End If
             If m_Master IsNot Nothing Then m_Master.Text = txtNumber.Text
             StoreItem(dValue)
