@@ -433,6 +433,7 @@ Module Globals
         OxygenCascade
         LT_AGITREGWEIGHT
         LT_PHREGWEIGHT
+        LT_TEMPREGWEIGHT
         PWM_TC_TEMPERATURE
         Main_Heater
         Skin_Heater

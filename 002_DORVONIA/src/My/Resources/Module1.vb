@@ -399,9 +399,9 @@ Partial Module Module1
                     ' ZeroStandard is the only common field saved with True as the last argument.
                     SaveDBValue(Unit, LoopIndex, "ZeroStandard", Val, True)
 
-                    ' Only temperature loops get these four fields restored, although
+                    ' Only weight-regulated temperature loops get these four fields restored, although
                     ' CopyLoopCalToBackup saves them for every named loop.
-                    If LoopType = clsB310Loop.LpType.LT_TEMP Then
+                    If LoopType = LpTypes.LT_TEMPREGWEIGHT Then
                         Val = GetCalibrationItem(Unit, LoopName, "OnModeScale")
                         If Not IsNumeric(Val) Then Val = "700"
                         SaveDBValue(Unit, LoopIndex, "OnModeScale", Val, False)
