@@ -237,7 +237,7 @@ Partial Class frmAlarmSettings
         '
         'frmAlarmSettings
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(6, 15)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.LightGray
         Me.ClientSize = New System.Drawing.Size(400, 308)
         Me.ControlBox = False
@@ -251,7 +251,7 @@ Partial Class frmAlarmSettings
         Me.MinimizeBox = False
         Me.Name = "frmAlarmSettings"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Alarm Settings"
+        Me.Text = ""
         Me.grpABS.ResumeLayout(False)
         Me.grpABS.PerformLayout()
         Me.grpDEV.ResumeLayout(False)

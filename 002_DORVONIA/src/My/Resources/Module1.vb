@@ -399,9 +399,9 @@ Partial Module Module1
                     ' ZeroStandard is the only common field saved with True as the last argument.
                     SaveDBValue(Unit, LoopIndex, "ZeroStandard", Val, True)
 
-                    ' Only temperature loops get these four fields restored, although
+                    ' Only weight-regulated temperature loops get these four fields restored, although
                     ' CopyLoopCalToBackup saves them for every named loop.
-                    If LoopType = clsB310Loop.LpType.LT_TEMP Then
+                    If LoopType = LpTypes.LT_TEMPREGWEIGHT Then
                         Val = GetCalibrationItem(Unit, LoopName, "OnModeScale")
                         If Not IsNumeric(Val) Then Val = "700"
                         SaveDBValue(Unit, LoopIndex, "OnModeScale", Val, False)
@@ -472,7 +472,7 @@ Partial Module Module1
         Next LoopIndex
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then ProcFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DO Then ProcFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         ' if insufficient critiria return
@@ -503,7 +503,7 @@ Partial Module Module1
         o2FloLooIndex = -1
 
         For LoopIndex = 0 To 31
-            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_GAS Then procFloLooIndex = LoopIndex : Exit For
+            If goLoops(Unit, LoopIndex).LoopType = clsB310Loop.LpType.LT_DO Then procFloLooIndex = LoopIndex : Exit For
         Next LoopIndex
 
         For LoopIndex = 0 To 31
