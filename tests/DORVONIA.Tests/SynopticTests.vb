@@ -53,7 +53,9 @@ Public Class SynopticTests
     End Sub
 
     ' The overlay loops come as a user gets them: Setup's save turns the overlay mix on and
-    ' builds the unit's loops again (BuildCfgInfo). The unit's loops are put back afterwards.
+    ' builds the unit's loops again (BuildCfgInfo), here saved once with the scale option and once
+    ' without, so OvlAir takes the slot where GasFlo (a TMFC input) was. The unit's loops are put
+    ' back afterwards.
     <Fact>
     Public Sub OverlayTileOpensTheOverlayScreenWhoseSetpointAndModeReachTheLoops()
         Dim sCfg = App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG"
@@ -62,6 +64,7 @@ Public Class SynopticTests
         Try
             App.OnUi(Sub()
                          UnitIni(0).OvlyMix = 1
+                         BuildCfgInfo(0, True)
                          BuildCfgInfo(0, False)
                      End Sub)
             Dim aOvl = App.OnUi(Function() Enumerable.Range(0, 32).Where(Function(i) goLoops(0, i).Active And goLoops(0, i).LoopType = 13).ToList())

@@ -99,9 +99,10 @@ Partial Module Module1
                 .LpName = GetString(sSect, "Loopname")
                 .Units = GetString(sSect, "Units")
                 .LoopType = CInt(GetString(sSect, "LoopType"))
-                ' A type of 255 or 0 leaves the device unassigned, as in SendDBtoDLL.
+                ' A type of 255 or 0 leaves the device unassigned, as in SendDBtoDLL; an input the
+                ' slot's earlier loop held is released, so a loop with no input shows its own value.
                 iType = CInt(GetString(sSect, "InputType"))
-                If iType <> 255 And iType <> 0 Then .AssignInputDev(CInt(GetString(sSect, "InputModule")), CInt(GetString(sSect, "InputDevice")), iType)
+                If iType <> 255 And iType <> 0 Then .AssignInputDev(CInt(GetString(sSect, "InputModule")), CInt(GetString(sSect, "InputDevice")), iType) Else .ReleaseInputDevice()
                 iType = CInt(GetString(sSect, "OutputTypeA"))
                 If iType <> 255 And iType <> 0 Then .AssignOutputDevA(CInt(GetString(sSect, "OutputModuleA")), CInt(GetString(sSect, "OutputADevice")), iType)
                 iType = CInt(GetString(sSect, "OutputTypeB"))
