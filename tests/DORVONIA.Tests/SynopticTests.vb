@@ -52,10 +52,10 @@ Public Class SynopticTests
         Assert.False(App.OnUi(Function() syn.Timer1.Enabled))
     End Sub
 
-    ' The overlay loops come as a user gets them: Setup's save turns the overlay mix on and
-    ' builds the unit's loops again (BuildCfgInfo), here saved once with the scale option and once
-    ' without, so OvlAir takes the slot where GasFlo (a TMFC input) was. The unit's loops are put
-    ' back afterwards.
+    ' The overlay loops come as a user gets them: Setup's save turns the overlay mix on, removes
+    ' the loops and builds them again (SaveSettings), here once with the scale option and once
+    ' without, so each overlay loop takes a slot whose earlier loop held a device. The unit's loops
+    ' are put back afterwards, as a recipe load does.
     <Fact>
     Public Sub OverlayTileOpensTheOverlayScreenWhoseSetpointAndModeReachTheLoops()
         Dim sCfg = App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG"
@@ -64,7 +64,9 @@ Public Class SynopticTests
         Try
             App.OnUi(Sub()
                          UnitIni(0).OvlyMix = 1
+                         RemoveLoops()
                          BuildCfgInfo(0, True)
+                         RemoveLoops()
                          BuildCfgInfo(0, False)
                      End Sub)
             Dim aOvl = App.OnUi(Function() Enumerable.Range(0, 32).Where(Function(i) goLoops(0, i).Active And goLoops(0, i).LoopType = 13).ToList())
@@ -89,12 +91,15 @@ Public Class SynopticTests
             Assert.Contains("Setpoint=30" & vbCrLf, IO.File.ReadAllText(sCfg))
             ' The manual share runs: the loop's value follows its setpoint in the control pass.
             Assert.True(App.WaitFor(Function() ovl.lvLoops.Items(0).SubItems(1).Text = "30.0", 5))
+            ' The air share reaches the overlay air valve of the gas mix module (slot 3, device 4).
+            Assert.True(App.WaitFor(Function() App.Unit.FindModule(0, 3).Describe().Contains(" SPWM4=600/2000"), 5), App.Unit.FindModule(0, 3).Describe())
 
             App.OnUi(Sub() AppFixture.Tap(ovl.cmdOFF))
             Assert.All(aOvl, Sub(i) Assert.Equal(0, App.OnUi(Function() CInt(goLoops(0, i).ControlMode))))
         Finally
-            IO.File.WriteAllText(sCfg, sSaved)
             App.OnUi(Sub()
+                         RemoveLoops()
+                         IO.File.WriteAllText(sCfg, sSaved)
                          UnitIni(0) = oIni
                          SendUnitIniToDLL(0)
                          For i = 0 To 31
@@ -103,5 +108,11 @@ Public Class SynopticTests
                      End Sub)
             Main(Of Formcolor)()
         End Try
+    End Sub
+
+    Private Shared Sub RemoveLoops()
+        For i = 0 To 31
+            RemoveLoop(0, i, i = 31)
+        Next
     End Sub
 End Class

@@ -99,10 +99,9 @@ Partial Module Module1
                 .LpName = GetString(sSect, "Loopname")
                 .Units = GetString(sSect, "Units")
                 .LoopType = CInt(GetString(sSect, "LoopType"))
-                ' A type of 255 or 0 leaves the device unassigned, as in SendDBtoDLL; an input the
-                ' slot's earlier loop held is released, so a loop with no input shows its own value.
+                ' A type of 255 or 0 leaves the device unassigned, as in SendDBtoDLL.
                 iType = CInt(GetString(sSect, "InputType"))
-                If iType <> 255 And iType <> 0 Then .AssignInputDev(CInt(GetString(sSect, "InputModule")), CInt(GetString(sSect, "InputDevice")), iType) Else .ReleaseInputDevice()
+                If iType <> 255 And iType <> 0 Then .AssignInputDev(CInt(GetString(sSect, "InputModule")), CInt(GetString(sSect, "InputDevice")), iType)
                 iType = CInt(GetString(sSect, "OutputTypeA"))
                 If iType <> 255 And iType <> 0 Then .AssignOutputDevA(CInt(GetString(sSect, "OutputModuleA")), CInt(GetString(sSect, "OutputADevice")), iType)
                 iType = CInt(GetString(sSect, "OutputTypeB"))
@@ -297,11 +296,17 @@ Partial Module Module1
 
     ''' <summary>
     ''' Takes a loop out of service: mode Off and inactive, in the loop object and in the CONTROL
-    ''' file (Flush is passed on to the last write).
+    ''' file (Flush is passed on to the last write). Its module devices are given back, so that the
+    ''' loops loaded into the slots next can take them.
     ''' </summary>
     Public Sub RemoveLoop(ByVal iUnit As Integer, ByVal iLoop As Integer, ByVal Flush As Boolean)
         Try
             If bHasHdw Then goLoops(iUnit, iLoop).ControlMode = ContMode.CM_OFF
+            If bHasHdw Then
+                goLoops(iUnit, iLoop).ReleaseInputDevice()
+                goLoops(iUnit, iLoop).ReleaseOutputDevA()
+                goLoops(iUnit, iLoop).ReleaseOutputDevB()
+            End If
             SaveDBValue(iUnit, iLoop, "ControlMode", CStr(ContMode.CM_OFF), False)
             ChangeLoopActive(iUnit, iLoop, 0, Flush)
         Catch ex As Exception
