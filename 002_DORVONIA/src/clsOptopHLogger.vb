@@ -15,9 +15,9 @@ Public Class clsOptopHLogger
             Dim strDrive() As String
             Dim one As String
 
-            strDrive = System.IO.Directory.GetLogicalDrives()
+            strDrive = RalmeVo.GetDriveList()
             For Each one In strDrive
-                If GetDriveType(one) = DRIVE_REMOVABLE AndAlso one <> "C:\" And one <> "D:\" And one <> "A:\" Then
+                If RalmeVo.GetDriveType(one) = DRIVE_REMOVABLE AndAlso one <> "C:\" And one <> "D:\" And one <> "A:\" Then
                     logFilePath = one & "OptoPHLog.csv"
                     Exit For
                 End If

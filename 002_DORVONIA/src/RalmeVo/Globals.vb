@@ -16,6 +16,11 @@ Module Globals
     ''' </summary>
     Public ReadOnly READDRIVE As String = DriveSetting("DORVONIA_READDRIVE", "C:\") 'Primary read-only drive
     Public ReadOnly WRITEDRIVE As String = DriveSetting("DORVONIA_WRITEDRIVE", "D:\") 'Primary writable drive
+    ''' <summary>
+    ''' The removable (USB) drive's folder, from the setting DORVONIA_USBDRIVE; "" where the drive
+    ''' letters are searched (GetDriveList).
+    ''' </summary>
+    Public ReadOnly USBDRIVE As String = DriveSetting("DORVONIA_USBDRIVE", "")
 
     Private Function DriveSetting(ByVal sName As String, ByVal sDefault As String) As String
         Dim sValue As String = Environment.GetEnvironmentVariable(sName)

@@ -34,7 +34,23 @@ Partial Module Module1
     Public Const SPIF_SENDCHANGE As Integer = &H2
     Public Const SPIF_UPDATEINIFILE As Integer = &H1
     Private MsgFlag As Boolean = False
-    Public Declare Function GetDriveType Lib "kernel32" Alias "GetDriveTypeA" (ByVal nDrive As String) As Integer 'WINBASEAPI UINT WINAPI GetDriveType( LPCTSTR lpRootPathName);
+    Public Declare Function GetDriveTypeA Lib "kernel32" (ByVal nDrive As String) As Integer 'WINBASEAPI UINT WINAPI GetDriveType( LPCTSTR lpRootPathName);
+    ''' <summary>
+    ''' The type of a drive (2 = removable). The folder named by the setting DORVONIA_USBDRIVE
+    ''' (USBDRIVE) is the removable drive; any other drive is asked of Windows.
+    ''' </summary>
+    Public Function GetDriveType(ByVal nDrive As String) As Integer
+        If USBDRIVE <> "" And nDrive = USBDRIVE Then Return 2
+        Return GetDriveTypeA(nDrive)
+    End Function
+    ''' <summary>
+    ''' The drives to search for a removable one: the USBDRIVE folder where the setting names one
+    ''' (a machine without drive letters), else the logical drives.
+    ''' </summary>
+    Public Function GetDriveList() As String()
+        If USBDRIVE <> "" Then Return New String() {USBDRIVE}
+        Return Directory.GetLogicalDrives()
+    End Function
     <DllImport("User32.dll", EntryPoint:="ExitWindowsEx")>
     Public Function ExitWindowsEx(ByVal Flags As Integer, ByVal Reason As Integer) As Boolean
     End Function

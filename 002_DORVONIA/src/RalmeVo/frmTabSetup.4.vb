@@ -308,7 +308,12 @@ Partial Public Class frmTabSetup
         nBufferSize = 256
         ' The name is read as single bytes up to the first zero byte, with at most 256 bytes
         ' scanned. Each byte becomes one character through Chr.
-        Result = GetComputerName(ipBuffer, nBufferSize)
+        ' The kernel32 call can't run off Windows; it then counts as failed (logged below).
+        Try
+            Result = GetComputerName(ipBuffer, nBufferSize)
+        Catch ex As Exception
+            Result = False
+        End Try
 
         If Result = True Then
             ComputerName = ""

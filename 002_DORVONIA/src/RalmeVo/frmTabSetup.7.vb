@@ -370,6 +370,7 @@ Partial Public Class frmTabSetup
             ' out-of-range values are clamped.
             CS.SetLimits(10, 10000)
             CS.ShowDialog()
+            bChanged = True
             If IsNumeric(txtCyTime.Text) = False Then
                 txtCyTime.Text = "120"
             Else
@@ -400,6 +401,7 @@ Partial Public Class frmTabSetup
             ' numeric, CInt throws and the catch below reports it.
             CS.SetLimits(0, CInt(txtCyTime.Text))
             CS.ShowDialog()
+            bChanged = True
             If IsNumeric(txtOffTime.Text) = False Then
                 txtOffTime.Text = "0"
             Else

@@ -47,6 +47,8 @@ Partial Public Class frmTabSetup
         UnitIni(miUnitNumber).VesselSize = cmbVesselSize.SelectedIndex
         SaveControlIniValue(miUnitNumber, "VesselSize", cmbVesselSize.SelectedIndex)
         UnitIni(miUnitNumber).NumTMFCs = NumTMFC
+        UnitIni(miUnitNumber).GasMixCycleTime = CInt(txtCyTime.Text)
+        UnitIni(miUnitNumber).GasMixOffTime = CInt(txtOffTime.Text)
         ' The control mode is always stored as "Cell Culture", whatever is shown on the form.
         UnitIni(miUnitNumber).ControlMode = "Cell Culture"
         SaveControlIniValue(miUnitNumber, "ControlMode", UnitIni(miUnitNumber).ControlMode)

@@ -386,7 +386,7 @@ Namespace RalmeVo
                 MaintKeyFile = ""
 
                 ' Get the drive information
-                drives = Directory.GetLogicalDrives()
+                drives = GetDriveList()
 
                 For Each strDrive In drives
 
@@ -466,7 +466,7 @@ SkipFromError:
                 MaintKeyFile = ""
 
                 ' Get the drive information
-                drives = Directory.GetLogicalDrives()
+                drives = GetDriveList()
 
                 For Each strDrive In drives
 
