@@ -88,9 +88,9 @@ Partial Module Module1
             End If
             MainIni.Language = GetString(sLine, "Language")
             MainIni.SCADAMode = GetString(sLine, "SCADAMode")
-            ' Any SCADAMode other than 1 is overwritten both in memory and in the file, so later
-            ' loads also read 1.
-            If MainIni.SCADAMode <> 1 Then
+            ' Any SCADAMode other than 1 (serial) or 2 (socket) is overwritten both in memory and
+            ' in the file, so later loads also read 1.
+            If MainIni.SCADAMode <> 1 And MainIni.SCADAMode <> 2 Then
                 MainIni.SCADAMode = 1
                 SaveIniValue("SCADAMode", "1")
             End If

@@ -1434,7 +1434,7 @@ Partial Class frmService
         '
         'frmService
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(8, 19)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.BackColor = System.Drawing.Color.LightGray
         Me.ClientSize = New System.Drawing.Size(784, 438)
         Me.ControlBox = False

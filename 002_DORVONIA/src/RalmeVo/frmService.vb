@@ -1196,7 +1196,7 @@ Public Class frmService
 
         ' Tag holds the loop index, plus 100 while the loop is in a non-zero control mode (set in
         ' FillTMFCs). The offset must be removed before the tag is used as an index.
-        If source.Tag > 100 Then 'turn local min ctl off
+        If source.Tag >= 100 Then 'turn local min ctl off
 
             source.Tag -= 100   'puts to zero base from 100 base
             source.BackColor = Color.Red
@@ -1225,7 +1225,7 @@ Public Class frmService
     ''' </summary>
     Private Sub ProcessVSPumpClick(ByVal source As Object)
 
-        If source.Tag > 100 Then
+        If source.Tag >= 100 Then
 
             source.Tag -= 100
             source.BackColor = Color.Red

@@ -73,7 +73,12 @@ Partial Public Class frmTabSetup
 
         Dim rc As Boolean
         If Not (txtCompName.Text = "") Then
-            rc = SetComputerName(txtCompName.Text)
+            ' The kernel32 call can't run off Windows; it then counts as failed.
+            Try
+                rc = SetComputerName(txtCompName.Text)
+            Catch ex As Exception
+                rc = False
+            End Try
             If rc Then
                 MsgBox("The Master Station name has been changed." &
                         "  The system will restart to complete the change.",

@@ -417,6 +417,9 @@ Partial Public Class frmTabSetup
             iX = cmbLanguage.SelectedIndex
             cmbLanguage.Items.Clear()
             cmbLanguage.Items.Add(RM.Rs("LAN1"))
+            cmbLanguage.Items.Add(RM.Rs("LAN2"))
+            cmbLanguage.Items.Add(RM.Rs("LAN3"))
+            cmbLanguage.Items.Add(RM.Rs("LAN4"))
             cmbLanguage.SelectedIndex = iX
 
             iX = cmbMode.SelectedIndex
@@ -444,8 +447,8 @@ Partial Public Class frmTabSetup
             iX = cmbSCADAMode.SelectedIndex
             cmbSCADAMode.Items.Clear()
             cmbSCADAMode.Items.Add("Modbus")
-            ' The SCADA mode is always forced to Modbus here, whatever was selected before.
-            cmbSCADAMode.SelectedIndex = 0
+            cmbSCADAMode.Items.Add(RM.Rs("MBSOCK"))
+            cmbSCADAMode.SelectedIndex = iX
 
             RefreshIPAddr()
 

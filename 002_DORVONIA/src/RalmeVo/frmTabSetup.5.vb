@@ -308,9 +308,9 @@ Partial Public Class frmTabSetup
         If MainIni.Language = "English" Then
             cmbLanguage.SelectedIndex = 0
         ElseIf MainIni.Language = "French" Then
-            cmbLanguage.SelectedIndex = 1
-        ElseIf MainIni.Language = "German" Then
             cmbLanguage.SelectedIndex = 2
+        ElseIf MainIni.Language = "German" Then
+            cmbLanguage.SelectedIndex = 1
         ElseIf MainIni.Language = "Spanish" Then
             cmbLanguage.SelectedIndex = 3
         Else
@@ -583,7 +583,7 @@ Partial Public Class frmTabSetup
                     MainIni.SCADATCPPort = 3590 'default
                     SaveIniValue("SCADATCPPort", "3590")
                     UnitIni(0).ModbusAddress = 1
-                    SaveControlIniValue(0, "ModbusAddress", CStr(0))
+                    SaveControlIniValue(0, "ModbusAddress", CStr(1))
                     SetBioCmd(0)
                 End If
 

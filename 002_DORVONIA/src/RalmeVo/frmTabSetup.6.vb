@@ -43,6 +43,7 @@ Partial Public Class frmTabSetup
                 cmdMaint.ForeColor = System.Drawing.Color.Black
                 cmdMaint.Text = "Exit Maint. Mode"
                 lblDLLRev.Visible = True
+                btnStatus.Visible = True
                 If MainForm.StatusOn Then
                     btnStatus.Text = "Hide Status"
                 Else
@@ -599,7 +600,7 @@ Partial Public Class frmTabSetup
             lstUpdateFiles.Items.Clear()
             cmdUpdate.Enabled = False
 
-            Drives = Directory.GetLogicalDrives()
+            Drives = GetDriveList()
             For Each Drive In Drives
                 If GetDriveType(Drive) = DRIVE_REMOVABLE AndAlso _
                 (Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\") Then
@@ -641,7 +642,7 @@ Partial Public Class frmTabSetup
 
         Try
             Dim SaveOccured As Boolean = False
-            Drives = Directory.GetLogicalDrives()
+            Drives = GetDriveList()
             For Each Drive In Drives
                 If GetDriveType(Drive) = DRIVE_REMOVABLE And _
                 Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\" AndAlso _

@@ -198,7 +198,13 @@ Partial Public Class frmTabSetup
         oldfilename = "\\.\C:"
         BuildUnicodeArray(oldfilename, fileNamePtr)
 
-        Dim Ptr As Integer = EwfMgrOpenProtected(fileNamePtr)
+        Dim Ptr As Integer = -1
+        ' ewfapi exists only on Windows Embedded; elsewhere the volume counts as not opened.
+        Try
+            Ptr = EwfMgrOpenProtected(fileNamePtr)
+        Catch ex As Exception
+            If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.File, "cmdSvDef: " & ex.Message)
+        End Try
 
         If Ptr = -1 Then
             MsgBox("EwfMgrOpenProtected failed - make sure volume exists.")
@@ -225,7 +231,11 @@ Partial Public Class frmTabSetup
         If a = vbYes Then
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.SOFTWARE, clsQUAVOVEXEventLogger.LogTargets.BOTH, "frmSetup Exit Button")
             ' The utility is started without waiting, before this program shuts down.
-            Shell(READDRIVE & "DORVONIA\QUAVOVEXUtility.exe", vbNormalFocus)
+            Try
+                Shell(READDRIVE & "DORVONIA\QUAVOVEXUtility.exe", vbNormalFocus)
+            Catch ex As Exception
+                If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.File, "frmSetup Exit: " & ex.Message)
+            End Try
             MainForm.Timer1.Enabled = False ' Stop timer...
             Me.Timer1.Enabled = False
             ' The 250 ms pause comes after both timers stop and before the bus thread is paused
@@ -519,7 +529,11 @@ Partial Public Class frmTabSetup
     End Sub
 
     Private Sub cmdVol_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdVol.Click
-        Shell("sndvol32.exe", vbNormalFocus)
+        Try
+            Shell("sndvol32.exe", vbNormalFocus)
+        Catch ex As Exception
+            MsgBox("Error in Volume Control: " & ex.Message)
+        End Try
     End Sub
 
     Private Sub tabController_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tabController.Click
