@@ -74,7 +74,7 @@ Public Class frmkbd
         For i As Integer = 0 To 2
             lblField(i).Text = sNames(i)
             lblField(i).Visible = (i = 0 Or sNames(i) <> "")
-            txtField(i).Visible = lblField(i).Visible
+            txtField(i).Visible = (i = 0 Or sNames(i) <> "")
             txtField(i).UseSystemPasswordChar = False
         Next
     End Sub
