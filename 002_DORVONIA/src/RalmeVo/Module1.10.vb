@@ -203,11 +203,11 @@ Partial Module Module1
             imax = GetFileCurAlarms(iunit, 200, oStruct)
             For ibytes = 0 To imax - 1
                 If oStruct(ibytes).idx = idx Then
-                    ' Each matching record gets an index one past the value GetFileHisAlarms
-                    ' returns, read again after every append, so several matches get increasing
+                    ' Each matching record gets an index one past the highest in the unit's
+                    ' history, read again after every append, so several matches get increasing
                     ' indexes.
-                    oidx = GetFileHisAlarms(iunit, 200, aryNew)
-                    oStruct(ibytes).idx = oidx + 1
+                    oidx = GetNewHisAlarmIndex(Choose(iunit + 1, Globals.gsAlmHisFile00, Globals.gsAlmHisFile01, Globals.gsAlmHisFile02, Globals.gsAlmHisFile03))
+                    oStruct(ibytes).idx = oidx
                     dt = Now
                     ' Invariant culture keeps month names the same on every locale; the three
                     ' spaces between date and time are part of the stored text.

@@ -159,6 +159,7 @@ Partial Module Module1
                 .CascLinear = CInt(GetString(sSect, "CascadeLinear")) <> 0
                 .CascadeEnable = CInt(GetString(sSect, "CascadeEnable")) <> 0
                 gAlmShut(iUnit, iLoop) = GetString(sSect, "ShutDown")
+                BuildShutDnMask(iUnit, iLoop)
                 .Active = CInt(GetString(sSect, "Active")) <> 0
                 .ControlMode = CInt(GetString(sSect, "ControlMode"))
             End With
