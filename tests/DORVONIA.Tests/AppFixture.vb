@@ -35,6 +35,9 @@ Public Class AppFixture
         Environment.SetEnvironmentVariable("B310_BUS", "127.0.0.1:" & Unit.Port)
         Environment.SetEnvironmentVariable("DORVONIA_READDRIVE", sReadDrive)
         Environment.SetEnvironmentVariable("DORVONIA_WRITEDRIVE", WriteDrive)
+        ' The removable (USB) drive is a folder of the write drive.
+        IO.Directory.CreateDirectory(WriteDrive & "USB")
+        Environment.SetEnvironmentVariable("DORVONIA_USBDRIVE", WriteDrive & "USB")
         oUiThread = New Thread(AddressOf RunProgram)
         oUiThread.SetApartmentState(ApartmentState.STA)
         oUiThread.IsBackground = True
