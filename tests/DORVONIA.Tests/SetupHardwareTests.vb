@@ -22,8 +22,8 @@ Public Class SetupHardwareTests
                          f.txtUnitName.Text = "R7"
                          AppFixture.Tap(f.chkScale)
                      End Sub)
-            KeyIn(f, f.txtCyTime, "300")
-            KeyIn(f, f.txtOffTime, "60")
+            KeyIn(f.txtCyTime, "300")
+            KeyIn(f.txtOffTime, "60")
             App.OnUiLater(Sub() AppFixture.Tap(f.cmdDone))
             Assert.True(App.WaitFor(Function() UnitLoops().Contains("Volume"), 30), "scale loop")
             Dim sCfg As String = IO.File.ReadAllText(sActive & "CONTROL0.CFG")
@@ -143,7 +143,7 @@ Public Class SetupHardwareTests
     End Function
 
     ' A number entered on the pad that a text box of the page opens.
-    Private Sub KeyIn(ByVal f As frmTabSetup, ByVal oBox As Control, ByVal sValue As String)
+    Private Sub KeyIn(ByVal oBox As Control, ByVal sValue As String)
         App.OnUiLater(Sub() AppFixture.Tap(oBox))
         Dim pad = App.WaitForForm(Of frmInNumber)()
         App.OnUi(Sub()
