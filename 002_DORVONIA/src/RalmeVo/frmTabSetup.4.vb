@@ -308,7 +308,12 @@ Partial Public Class frmTabSetup
         nBufferSize = 256
         ' The name is read as single bytes up to the first zero byte, with at most 256 bytes
         ' scanned. Each byte becomes one character through Chr.
-        Result = GetComputerName(ipBuffer, nBufferSize)
+        ' The kernel32 call can't run off Windows; it then counts as failed (logged below).
+        Try
+            Result = GetComputerName(ipBuffer, nBufferSize)
+        Catch ex As Exception
+            Result = False
+        End Try
 
         If Result = True Then
             ComputerName = ""
@@ -412,6 +417,9 @@ Partial Public Class frmTabSetup
             iX = cmbLanguage.SelectedIndex
             cmbLanguage.Items.Clear()
             cmbLanguage.Items.Add(RM.Rs("LAN1"))
+            cmbLanguage.Items.Add(RM.Rs("LAN2"))
+            cmbLanguage.Items.Add(RM.Rs("LAN3"))
+            cmbLanguage.Items.Add(RM.Rs("LAN4"))
             cmbLanguage.SelectedIndex = iX
 
             iX = cmbMode.SelectedIndex
@@ -439,8 +447,8 @@ Partial Public Class frmTabSetup
             iX = cmbSCADAMode.SelectedIndex
             cmbSCADAMode.Items.Clear()
             cmbSCADAMode.Items.Add("Modbus")
-            ' The SCADA mode is always forced to Modbus here, whatever was selected before.
-            cmbSCADAMode.SelectedIndex = 0
+            cmbSCADAMode.Items.Add(RM.Rs("MBSOCK"))
+            cmbSCADAMode.SelectedIndex = iX
 
             RefreshIPAddr()
 
