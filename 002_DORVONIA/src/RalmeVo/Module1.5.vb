@@ -48,8 +48,8 @@ Partial Module Module1
             lModule = goLoops(iUnit, iLoop).InputModule
             lDevice = goLoops(iUnit, iLoop).InputDevice
             ' Modules 10 to 12 map to ini keys "TMFC1" to "TMFC3" and module 13 to "TMFCOvl", so
-            ' module 11 writes TMFC2Offset and TMFC2ZeroStd. Only device 0 qualifies, so UnitIni
-            ' is always indexed at 0.
+            ' module 11 writes TMFC2Offset and TMFC2ZeroStd. UnitIni keeps them in the same slot as
+            ' the ini key: 1 to 3, and 0 for the overlay (Val("Ovl") is 0).
             If (lModule >= 10 And lModule <= 13 And lDevice = 0) Then
                 Dim sMod As String
                 If lModule = 13 Then
@@ -60,9 +60,9 @@ Partial Module Module1
                 SaveControlIniValue(iUnit, "TMFC" & sMod & "Offset", CStr(dValue(1)))
                 ' CInt rounds the offset to a whole number, with halves going to the even number
                 ' (2.5 becomes 2), while the ini text above keeps the full value.
-                UnitIni(iUnit).TMFCOffset(lDevice) = CInt(dValue(1))
+                UnitIni(iUnit).TMFCOffset(Val(sMod)) = CInt(dValue(1))
                 SaveControlIniValue(iUnit, "TMFC" & sMod & "ZeroStd", CStr(dValue(2)))
-                UnitIni(iUnit).TMFCZeroStd(lDevice) = CSng(dValue(2))
+                UnitIni(iUnit).TMFCZeroStd(Val(sMod)) = CSng(dValue(2))
 
                 'Create CAL RECORD
                 SaveCalibrationValue(iUnit, "CONTROLLER", "TMFC" & sMod & "Offset", CStr(dValue(1)))
@@ -139,9 +139,9 @@ Partial Module Module1
                     sMod = CStr(lModule - 9)
                 End If
                 SaveControlIniValue(iUnit, "TMFC" & sMod & "Offset", CStr(dValue(1)))
-                UnitIni(iUnit).TMFCOffset(lDevice) = CInt(dValue(1))
+                UnitIni(iUnit).TMFCOffset(Val(sMod)) = CInt(dValue(1))
                 SaveControlIniValue(iUnit, "TMFC" & sMod & "ZeroStd", CStr(dValue(2)))
-                UnitIni(iUnit).TMFCZeroStd(lDevice) = CSng(dValue(2))
+                UnitIni(iUnit).TMFCZeroStd(Val(sMod)) = CSng(dValue(2))
 
                 'Create CAL RECORD
                 SaveCalibrationValue(iUnit, "CONTROLLER", "TMFC" & sMod & "Offset", CStr(dValue(1)))
