@@ -77,25 +77,20 @@ Public Class CalibTests
         Return App.OnUi(Function() GetDBValue(0, iLp, sKey))
     End Function
 
-    ' Puts a loop into slot iLp of CONTROL0.CFG and loads it; returns the slot's old section.
-    Private Function Place(ByVal iLp As Integer, ByVal oLoop As clsLoopConfig) As String
+    ' Puts sBody into loop iLp's section of CONTROL0.CFG and loads the loop as the program does;
+    ' returns the section's old body.
+    Private Function Swap(ByVal iLp As Integer, ByVal sBody As String) As String
         Return App.OnUi(Function()
                             Dim sFile = ReadTextFile(sCfgFile)
-                            Dim sOld = GetLoopSection(sFile, iLp)
-                            SaveIniFile(sCfgFile, sFile.Replace(sOld, "[" & iLp & "]" & vbCrLf & oLoop.LpCfgString()))
+                            Dim iStart = sFile.IndexOf("[" & iLp.ToString("00") & "]") + 6
+                            Dim iEnd = sFile.IndexOf("[", iStart)
+                            SaveIniFile(sCfgFile, sFile.Substring(0, iStart) & sBody & sFile.Substring(iEnd))
+                            goLoops(0, iLp).ReleaseInputDevice()
+                            goLoops(0, iLp).SerialConfigFile = ""
                             SendFileDBtoDLL(0, iLp)
-                            Return sOld
+                            Return sFile.Substring(iStart, iEnd - iStart)
                         End Function)
     End Function
-
-    Private Sub Restore(ByVal iLp As Integer, ByVal sOld As String)
-        App.OnUi(Sub()
-                     goLoops(0, iLp).ReleaseInputDevice()
-                     goLoops(0, iLp).SerialConfigFile = ""
-                     SaveIniFile(sCfgFile, ReadTextFile(sCfgFile).Replace(GetLoopSection(ReadTextFile(sCfgFile), iLp), sOld))
-                     SendFileDBtoDLL(0, iLp)
-                 End Sub)
-    End Sub
 
     Private Shared Function OptopH() As clsLoopConfig
         ' The optical pH loop as BuildCfgInfo makes it when the opto pH module (slot 8) is there.
@@ -130,6 +125,22 @@ Public Class CalibTests
                      MaintKeyFile = ""
                  End Sub)
     End Sub
+
+    ' The scale stand-in's load cell reads fRaw; a scale left by an earlier test is opened again
+    ' uncalibrated (the program itself opens it for a unit with a scale loop).
+    Private Sub ScaleReads(ByVal sRaw As String, Optional ByVal bFresh As Boolean = False)
+        IO.File.WriteAllText(App.WriteDrive & "scale.txt", sRaw)
+        If Not bFresh Then Return
+        IO.File.Delete(App.WriteDrive & "scale.ini")
+        App.OnUi(Sub() If objController(0).GSEScaleObj IsNot Nothing Then objController(0).StartGSEScaleIF(4))
+        Assert.True(App.WaitFor(Function() objController(0).GSEScaleObj IsNot Nothing, 15), "scale opened")
+    End Sub
+
+    Private Function Gauge(ByVal iLp As Integer) As frmGauge
+        App.OnUi(Sub() App.Main.CallGaugeScreen(iLp))
+        Assert.True(App.WaitFor(Function() TypeOf CurrentForm Is frmGauge AndAlso CurrentForm.Visible))
+        Return App.OnUi(Function() CType(CurrentForm, frmGauge))
+    End Function
 
     <Fact>
     Public Sub PickedLoopShowsItsLiveValueRawCountsOffsetZeroStandardAndSlope()
@@ -217,6 +228,147 @@ Public Class CalibTests
                          SendFileDBtoDLL(0, 7)
                      End Sub)
             SetInput("tmfc1", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ProbeDataIsCheckedSavedAndSentToTheOptopHModule()
+        Dim sOld = Swap(20, OptopH().LpCfgString())
+        Try
+            Dim c = Open()
+            Pick(c, "pH-Opt")
+            Assert.Equal("Probe Data", App.OnUi(Function() c.cmdSpan.Text))
+            App.OnUi(Sub() AppFixture.Tap(c.cmdSpan))
+            Assert.True(App.WaitFor(Function() c.Panel4.Visible And c.txtIMax.Text = "15.00" And c.txtpH0.Text = "7.00" And c.txtCompT.Text = "37.0"))
+            Pad(c.txtIMax, "12.5")
+            Pad(c.txtpH0, "7.1")
+            Pad(c.txtCompT, "90")
+            App.OnUi(Sub() AppFixture.Tap(c.cmdPrbSet))
+            Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(b) b.Contains("CompT value must be between 0 and 80"))))
+            Assert.Equal(1500.0F, App.OnUi(Function() goLoops(0, 20).AgitBoostInc))
+            Pad(c.txtCompT, "36.5")
+            App.OnUi(Sub() AppFixture.Tap(c.cmdPrbSet))
+            Assert.Equal({1250.0F, 710.0F, 365.0F}, App.OnUi(Function() {goLoops(0, 20).AgitBoostInc, goLoops(0, 20).OnModeScale, CSng(goLoops(0, 20).PWMPeriod)}))
+            Assert.Equal({"1250", "710", "365"}, {Cfg(20, "AgitBoostInc"), Cfg(20, "OnModeScale"), Cfg(20, "PWMPeriod")})
+            Assert.Equal("710", App.OnUi(Function() GetCalibrationItem(0, "pH-Opt", "OnModeScale")))
+            ' The six values reach the opto pH module (IMax, IMin, dpH, pH0 x100, Cal T, Comp T x10).
+            Dim oMod = App.Unit.FindModule(0, 8)
+            Assert.True(App.WaitFor(Function() oMod.CalBytes IsNot Nothing AndAlso Enumerable.Range(0, 6).Select(Function(i) oMod.CalBytes(2 * i) + 256 * oMod.CalBytes(2 * i + 1)).SequenceEqual({1250, 200, 100, 710, 20, 365})))
+        Finally
+            SyncLock App.Boxes
+                App.Boxes.RemoveAll(Function(b) b.Contains("CompT value"))
+            End SyncLock
+            Dispose()
+            Swap(20, sOld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OptopHPanelReadsAndWritesTheModuleRegistersAndExportsThem()
+        Dim sKeyDrive = MaintKey()
+        Dim sOld = Swap(20, OptopH().LpCfgString())
+        Try
+            Dim c = Open()
+            Pick(c, "pH-Opt")
+            Assert.True(App.WaitFor(Function() c.btnPSMaint.Visible))
+            App.OnUi(Sub() AppFixture.Tap(c.btnPSMaint))
+            Assert.True(App.WaitFor(Function() c.Panel6.Visible And c.txtSCur.Text = "50" And c.txtModF.Text = "40" And Not c.txtSCur.ReadOnly))
+            Pad(c.txtSCur, "60")
+            Assert.True(App.WaitFor(Function() App.Unit.FindModule(0, 8).Regs(0) = 60 And c.txtSCur.Text = "60"))
+            App.CloseDialogs.Remove("frmkbd")
+            App.OnUiLater(Sub() AppFixture.Tap(c.btnExport))
+            Dim kbd = App.WaitForForm(Of frmkbd)()
+            App.OnUi(Sub()
+                         kbd.txtField(0).Text = "optoph"
+                         AppFixture.Tap(kbd.btnEnter)
+                     End Sub)
+            Assert.True(App.WaitFor(Function() IO.File.Exists(sKeyDrive & "optoph.txt")))
+            Dim sReport = IO.File.ReadAllText(sKeyDrive & "optoph.txt")
+            Assert.Contains("Sensor Current: 60" & vbCrLf & "Reference Current: 30" & vbCrLf & "Modulation Freq: 40", sReport)
+        Finally
+            App.OnUi(Sub() objController(0).HdwModules(8).WriteOptopHRegister(0, 50))
+            EndMaint()
+            Dispose()
+            Swap(20, sOld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ScaleZeroSpanMenuKeysAndDefaultsOnTheCalibrationScreen()
+        ScaleReads("2.0")
+        Dim sOld = Swap(21, ScaleLoop().LpCfgString())
+        Try
+            ScaleReads("2.0", True)
+            Assert.True(App.WaitFor(Function() goLoops(0, 21).CurrValue = 2.0F))
+            MaintKey()
+            Dim c = Open()
+            Pick(c, "Scale")
+            Assert.True(App.OnUi(Function() c.cmdGSESetup.Visible And c.cmdGSEDef.Visible And Not c.txtZero.Visible))
+            TapOk(c.cmdZero)
+            Assert.True(App.WaitFor(Function() c.txtCV.Text = "0"))
+            ScaleReads("7.0")
+            Pad(c.txtSpan, "10")
+            TapOk(c.cmdSpan)
+            Assert.True(App.WaitFor(Function() c.txtCV.Text = "10" And goLoops(0, 21).CurrValue = 10.0F))
+            ' The scale's own menu: CONFIG, item UNITS, edit, next value (g), OK, exit.
+            App.OnUi(Sub() AppFixture.Tap(c.cmdGSESetup))
+            Assert.True(App.WaitFor(Function() c.pnlGSESetup.Visible And Not c.Panel3.Visible And c.lblRawDisp.Text = "CONFIG DEC PL 3"))
+            App.OnUi(Sub()
+                         For Each b In {c.btnItm, c.btnItm, c.btnItm, c.btnEdt, c.btnSel}
+                             AppFixture.Tap(b)
+                         Next
+                     End Sub)
+            Assert.True(App.WaitFor(Function() c.lblRawDisp.Text = "CONFIG UNITS [g]"))
+            App.OnUi(Sub()
+                         AppFixture.Tap(c.btnOK)
+                         AppFixture.Tap(c.btnExit)
+                     End Sub)
+            Assert.True(App.WaitFor(Function() c.txtCV.Text = "10000" And Not c.pnlGSESetup.Visible And c.Panel3.Visible))
+            App.OnUi(Sub() AppFixture.Tap(c.cmdGSEDef))
+            Assert.True(App.WaitFor(Function() c.txtCV.Text = "10"))
+            Assert.Contains("Units=2", IO.File.ReadAllText(App.WriteDrive & "scale.ini"))
+        Finally
+            EndMaint()
+            Dispose()
+            Swap(21, sOld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ScaleLoopShowsTheWeightOnTheGaugeAndTareAndZeroActOnIt()
+        ScaleReads("2.5")
+        Dim sOld = Swap(21, ScaleLoop().LpCfgString())
+        Try
+            ScaleReads("2.5", True)
+            Dim g = Gauge(21)
+            Assert.True(App.WaitFor(Function() g.cmdTare.Visible And g.cmdZero.Visible And g.lblCV2.Text = "2.500"))
+            App.OnUi(Sub() AppFixture.Tap(g.cmdTare))
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.000"))
+            ScaleReads("3.25")
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.750"))
+            App.OnUi(Sub() AppFixture.Tap(g.cmdZero))
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.000"))
+        Finally
+            Dispose()
+            Swap(21, sOld)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SerialLoopShowsThePVItsInstrumentGives()
+        Dim sReading = sSerialDir & "Instrument.txt"
+        Dim sWas = IO.File.ReadAllText(sReading)
+        Dim sOld = Swap(22, New clsLoopConfig("Serial") With {.Units = "pH", .Active = 1, .DecimalPlaces = 2, .LoopType = clsB310Loop.LpType.LT_SERIAL,
+                                                              .InputModule = 0, .InputDevice = 0, .InputType = clsB310Loop.InType.IT_SERIAL, .SerialConfigFile = "Instrument.cfg"}.LpCfgString())
+        Try
+            Dim g = Gauge(22)
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "7.25"))
+            IO.File.WriteAllText(sReading, "6.8")
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "6.80"))
+        Finally
+            IO.File.WriteAllText(sReading, sWas)
+            Dispose()
+            Swap(22, sOld)
         End Try
     End Sub
 End Class

@@ -555,7 +555,7 @@ Partial Module Module1
                     .InputModule = 8     ' Optical pH module 8
                     .InputDevice = 0  ' pH sensor device 0
                     .InputType = 9 ' optical pH sensor
-                    .LoopType = 14  ' Optical pH loop type
+                    .LoopType = clsB310Loop.LpType.LT_SSPH  ' Optical pH loop type
                     .OutputAction = 4 ' Ratio
                     .NormConst = 14
                     .SetpointLowLimit = 6

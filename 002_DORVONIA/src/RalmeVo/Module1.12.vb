@@ -133,6 +133,8 @@ Partial Module Module1
                 .PumpMode = CInt(GetString(sSect, "PumpMode"))
                 .PumpAssign = CInt(GetString(sSect, "PumpAsgn"))
                 .PWMPeriod = CInt(GetString(sSect, "PWMPeriod"))
+                ' A serial loop's instrument: its config file in the program drive's SERIALCFG folder.
+                If GetString(sSect, "SerialConfigFile") <> "" Then .SerialConfigFile = READDRIVE & "DORVONIA\SERIALCFG\" & GetString(sSect, "SerialConfigFile")
                 .mAmp0To20 = CInt(GetString(sSect, "mAmp0To20")) = 1
                 .EnableCalibration = CInt(GetString(sSect, "EnableCalibration")) <> 0
                 .SPHighLimit = CSng(GetString(sSect, "SetpointHighLimit"))

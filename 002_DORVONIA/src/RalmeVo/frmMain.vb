@@ -1680,10 +1680,12 @@ Public Class frmMain
                     ' Counts loops with a TMFC input on device 0 and module below 13. iiCount is a
                     ' Byte, which easily holds 32 loops.
                     Dim iincr As Integer
+                    Dim bScaleLoop As Boolean = False
                     For iincr = 0 To 31
                         If goLoops(0, iincr).InputType = clsB310Loop.InType.IT_DTMFC And goLoops(0, iincr).InputDevice = 0 And goLoops(0, iincr).InputModule < 13 Then
                             iiCount += 1
                         End If
+                        If goLoops(0, iincr).InputType = clsB310Loop.InType.IT_GSESCALE Then bScaleLoop = True
                     Next
                     UnitIni(0).NumTMFCs = iiCount
 
@@ -1693,11 +1695,11 @@ Public Class frmMain
                         ChangeErrorMsg("Communications Restored with Unit " & ii + 1)
                     End If
                     ControllerStatus(ii) = 1
-                    If Not objController(0).GSEScaleObj() Is Nothing Then
-                        ' The scale interface is restarted on every call while its status is
-                        ' neither Active nor MenuMode. The argument is 2 on a PCM-9562 board and 4
+                    If bScaleLoop Then
+                        ' The scale interface is (re)started on every call while it is missing or
+                        ' its status is neither Active nor MenuMode. The argument is 2 on a PCM-9562 board and 4
                         ' otherwise.
-                        If Not objController(0).GSEScaleObj.Status = "Active" And Not objController(0).GSEScaleObj.Status = "MenuMode" Then
+                        If objController(0).GSEScaleObj Is Nothing OrElse (Not objController(0).GSEScaleObj.Status = "Active" And Not objController(0).GSEScaleObj.Status = "MenuMode") Then
                             If gSBCType = "PCM-9562" Then
                                 objController(0).StartGSEScaleIF(2)
                             Else
