@@ -100,8 +100,9 @@ Public Class CalibTests
     End Function
 
     Private Shared Function ScaleLoop() As clsLoopConfig
-        Return New clsLoopConfig("Scale") With {.Units = "kg", .Active = 1, .DecimalPlaces = 3, .EnableCalibration = 1,
-            .LoopType = clsB310Loop.LpType.LT_GSESCALE, .InputModule = 0, .InputDevice = 0, .InputType = clsB310Loop.InType.IT_GSESCALE}
+        ' The volume loop BuildCfgInfo adds when the setup page's Scale option is ticked.
+        Return New clsLoopConfig("Volume") With {.Units = "L", .Active = 1, .DecimalPlaces = 2, .EnableCalibration = 1,
+            .LoopType = clsB310Loop.LpType.LT_GSESCALE, .InputType = clsB310Loop.InType.IT_GSESCALE}
     End Function
 
     ' Maintenance mode as a maintenance key on a USB stick gives it (the key file's folder takes
@@ -302,7 +303,7 @@ Public Class CalibTests
             Assert.True(App.WaitFor(Function() goLoops(0, 21).CurrValue = 2.0F))
             MaintKey()
             Dim c = Open()
-            Pick(c, "Scale")
+            Pick(c, "Volume")
             Assert.True(App.OnUi(Function() c.cmdGSESetup.Visible And c.cmdGSEDef.Visible And Not c.txtZero.Visible))
             TapOk(c.cmdZero)
             Assert.True(App.WaitFor(Function() c.txtCV.Text = "0"))
@@ -341,13 +342,13 @@ Public Class CalibTests
         Try
             ScaleReads("2.5", True)
             Dim g = Gauge(21)
-            Assert.True(App.WaitFor(Function() g.cmdTare.Visible And g.cmdZero.Visible And g.lblCV2.Text = "2.500"))
+            Assert.True(App.WaitFor(Function() g.cmdTare.Visible And g.cmdZero.Visible And g.lblCV2.Text = "2.50"))
             App.OnUi(Sub() AppFixture.Tap(g.cmdTare))
-            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.000"))
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.00"))
             ScaleReads("3.25")
-            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.750"))
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.75"))
             App.OnUi(Sub() AppFixture.Tap(g.cmdZero))
-            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.000"))
+            Assert.True(App.WaitFor(Function() g.lblCV2.Text = "0.00"))
         Finally
             Dispose()
             Swap(21, sOld)

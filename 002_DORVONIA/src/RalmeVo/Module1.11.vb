@@ -602,7 +602,7 @@ Partial Module Module1
                 ' moves with how many DO and pH loops come before it.
                 .CalFlowRate = GoLoops(Unit, LpNum).PumpCalFlowRate
                 .TotalFlowRate = GoLoops(Unit, LpNum).PumpTotalFlowRate
-                .LoopType = 16   ' Volume Loop
+                .LoopType = clsB310Loop.LpType.LT_GSESCALE   ' Volume Loop
                 .InputType = 11     ' Volume Input
                 .SetpointLowLimit = 0
                 .Setpoint = 0

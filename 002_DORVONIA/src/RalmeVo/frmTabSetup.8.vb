@@ -112,9 +112,9 @@ Partial Public Class frmTabSetup
             '1. Save loop configuration settings to a control file based on the
             'loop type.
 
-            If (goLoops(miUnitNumber, UC).LoopType = LpTypes.Probe_Gas And goLoops(miUnitNumber, UC).LpName <> "ExhstHtr") Or goLoops(miUnitNumber, UC).LoopType = LpTypes.Main_Heater Or goLoops(miUnitNumber, UC).LoopType = LpTypes.Skin_Heater Or goLoops(miUnitNumber, UC).LoopType = clsB310Loop.LpType.LT_GSESCALE Then
+            If (goLoops(miUnitNumber, UC).LoopType = LpTypes.Probe_Gas And goLoops(miUnitNumber, UC).LpName <> "ExhstHtr") Or goLoops(miUnitNumber, UC).LoopType = LpTypes.Main_Heater Or goLoops(miUnitNumber, UC).LoopType = LpTypes.Skin_Heater Or goLoops(miUnitNumber, UC).LoopType = clsB310Loop.LpType.LT_SERIAL Then
                 ' Only probe or gas loops other than "ExhstHtr", main heater, skin heater and
-                ' scale loops are copied into UserLoops. Every other loop type is still removed
+                ' serial instrument loops are copied into UserLoops. Every other loop type is still removed
                 ' below without being saved.
                 UserLoops(UserLpCount) = New clsLoopConfig(goLoops(miUnitNumber, UC).LpName)
                 UserLoops(UserLpCount).ABSAudible = goLoops(miUnitNumber, UC).ABSAudible
