@@ -55,7 +55,7 @@ Public Class CalibTests
         App.CloseDialogs.Remove("MessageBoxForm")
         Try
             App.OnUiLater(Sub() AppFixture.Tap(oButton))
-            Dim oBox = App.WaitForForm(Of Form)()
+            Dim oBox As Form = Nothing
             Assert.True(App.WaitFor(Function()
                                         oBox = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" And f.Visible)
                                         Return oBox IsNot Nothing
@@ -127,14 +127,12 @@ Public Class CalibTests
                  End Sub)
     End Sub
 
-    ' The scale stand-in's load cell reads fRaw; a scale left by an earlier test is opened again
-    ' uncalibrated (the program itself opens it for a unit with a scale loop).
+    ' The scale stand-in's load cell reads sRaw. With bFresh a scale an earlier test left is opened
+    ' again uncalibrated; the first one the program opens itself for the unit's scale loop.
     Private Sub ScaleReads(ByVal sRaw As String, Optional ByVal bFresh As Boolean = False)
         IO.File.WriteAllText(App.WriteDrive & "scale.txt", sRaw)
-        If Not bFresh Then Return
-        IO.File.Delete(App.WriteDrive & "scale.ini")
-        App.OnUi(Sub() If objController(0).GSEScaleObj IsNot Nothing Then objController(0).StartGSEScaleIF(4))
-        Assert.True(App.WaitFor(Function() objController(0).GSEScaleObj IsNot Nothing, 15), "scale opened")
+        If bFresh Then IO.File.Delete(App.WriteDrive & "scale.ini")
+        If bFresh Then App.OnUi(Sub() If objController(0).GSEScaleObj IsNot Nothing Then objController(0).StartGSEScaleIF(4))
     End Sub
 
     Private Function Gauge(ByVal iLp As Integer) As frmGauge
@@ -222,7 +220,7 @@ Public Class CalibTests
         Finally
             EndMaint()
             App.OnUi(Sub()
-                             SaveCalibrationValue(0, "CONTROLLER", "TMFC1Offset", "0")
+                         SaveCalibrationValue(0, "CONTROLLER", "TMFC1Offset", "0")
                          SaveControlIniValue(0, "TMFC1Offset", "0")
                          UnitIni(0).TMFCOffset(1) = 0
                          SaveDBValue(0, 7, "InputOffset", "0", True)
@@ -284,8 +282,7 @@ Public Class CalibTests
                          AppFixture.Tap(kbd.btnEnter)
                      End Sub)
             Assert.True(App.WaitFor(Function() IO.File.Exists(sKeyDrive & "optoph.txt")))
-            Dim sReport = IO.File.ReadAllText(sKeyDrive & "optoph.txt")
-            Assert.Contains("Sensor Current: 60" & vbCrLf & "Reference Current: 30" & vbCrLf & "Modulation Freq: 40", sReport)
+            Assert.Contains("Sensor Current: 60" & vbCrLf & "Reference Current: 30" & vbCrLf & "Modulation Freq: 40", IO.File.ReadAllText(sKeyDrive & "optoph.txt"))
         Finally
             App.OnUi(Sub() objController(0).HdwModules(8).WriteOptopHRegister(0, 50))
             EndMaint()
@@ -296,11 +293,10 @@ Public Class CalibTests
 
     <Fact>
     Public Sub ScaleZeroSpanMenuKeysAndDefaultsOnTheCalibrationScreen()
-        ScaleReads("2.0")
+        ScaleReads("2.0", True)
         Dim sOld = Swap(21, ScaleLoop().LpCfgString())
         Try
-            ScaleReads("2.0", True)
-            Assert.True(App.WaitFor(Function() goLoops(0, 21).CurrValue = 2.0F))
+            Assert.True(App.WaitFor(Function() goLoops(0, 21).CurrValue = 2.0F, 15))
             MaintKey()
             Dim c = Open()
             Pick(c, "Volume")
@@ -337,10 +333,9 @@ Public Class CalibTests
 
     <Fact>
     Public Sub ScaleLoopShowsTheWeightOnTheGaugeAndTareAndZeroActOnIt()
-        ScaleReads("2.5")
+        ScaleReads("2.5", True)
         Dim sOld = Swap(21, ScaleLoop().LpCfgString())
         Try
-            ScaleReads("2.5", True)
             Dim g = Gauge(21)
             Assert.True(App.WaitFor(Function() g.cmdTare.Visible And g.cmdZero.Visible And g.lblCV2.Text = "2.50"))
             App.OnUi(Sub() AppFixture.Tap(g.cmdTare))
