@@ -17,7 +17,7 @@ Public Class clsOptopHLogger
 
             strDrive = RalmeVo.GetDriveList()
             For Each one In strDrive
-                If RalmeVo.GetDriveType(one) = DRIVE_REMOVABLE AndAlso one <> "C:\" And one <> "D:\" And one <> "A:\" Then
+                If RalmeVo.RemovableDriveType(one) = DRIVE_REMOVABLE AndAlso one <> "C:\" And one <> "D:\" And one <> "A:\" Then
                     logFilePath = one & "OptoPHLog.csv"
                     Exit For
                 End If

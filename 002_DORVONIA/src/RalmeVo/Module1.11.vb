@@ -555,7 +555,7 @@ Partial Module Module1
                     .InputModule = 8     ' Optical pH module 8
                     .InputDevice = 0  ' pH sensor device 0
                     .InputType = 9 ' optical pH sensor
-                    .LoopType = 14  ' Optical pH loop type
+                    .LoopType = clsB310Loop.LpType.LT_SSPH  ' Optical pH loop type
                     .OutputAction = 4 ' Ratio
                     .NormConst = 14
                     .SetpointLowLimit = 6
@@ -602,7 +602,7 @@ Partial Module Module1
                 ' moves with how many DO and pH loops come before it.
                 .CalFlowRate = GoLoops(Unit, LpNum).PumpCalFlowRate
                 .TotalFlowRate = GoLoops(Unit, LpNum).PumpTotalFlowRate
-                .LoopType = 16   ' Volume Loop
+                .LoopType = clsB310Loop.LpType.LT_GSESCALE   ' Volume Loop
                 .InputType = 11     ' Volume Input
                 .SetpointLowLimit = 0
                 .Setpoint = 0

@@ -602,7 +602,7 @@ Partial Public Class frmTabSetup
 
             Drives = GetDriveList()
             For Each Drive In Drives
-                If GetDriveType(Drive) = DRIVE_REMOVABLE AndAlso _
+                If RemovableDriveType(Drive) = DRIVE_REMOVABLE AndAlso _
                 (Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\") Then
                     FillUpdateFilesList(Drive)
                 End If
@@ -644,7 +644,7 @@ Partial Public Class frmTabSetup
             Dim SaveOccured As Boolean = False
             Drives = GetDriveList()
             For Each Drive In Drives
-                If GetDriveType(Drive) = DRIVE_REMOVABLE And _
+                If RemovableDriveType(Drive) = DRIVE_REMOVABLE And _
                 Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\" AndAlso _
                 System.IO.Directory.Exists(Drive) Then
                     If Not frmWait Is Nothing Then

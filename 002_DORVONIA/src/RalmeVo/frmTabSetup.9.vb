@@ -386,7 +386,7 @@ Namespace RalmeVo
                 MaintKeyFile = ""
 
                 ' Get the drive information
-                drives = GetDriveList()
+                drives = Directory.GetLogicalDrives()
 
                 For Each strDrive In drives
 
@@ -466,7 +466,7 @@ SkipFromError:
                 MaintKeyFile = ""
 
                 ' Get the drive information
-                drives = GetDriveList()
+                drives = Directory.GetLogicalDrives()
 
                 For Each strDrive In drives
 
