@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The setup screen's system, admin and maintenance pages through frmTabSetup as frmMain opens it:
 ''' language, date and time, touchscreen calibration, computer name, update and backup from the USB
-''' drive (a folder plugged in as the removable drive), users, maintenance key, status window, log
+''' drive (the folder the fixture names as removable drive), users, maintenance key, status window, log
 ''' filter, volume, exit and factory default. Each test leaves the program as it found it.
 ''' </summary>
 <Collection("App")>
@@ -34,17 +34,10 @@ Public Class SetupSystemTests
         Return App.WaitFor(Function() App.BoxesSeen().Any(Function(s) s.Contains(sText)))
     End Function
 
-    ' Plugs a new folder in as the USB drive (the setting DORVONIA_USBDRIVE, read at start).
-    Private Function PlugUsb() As String
-        Dim sUsb As String = App.WriteDrive & "USB" & Guid.NewGuid().ToString("N") & S
-        IO.Directory.CreateDirectory(sUsb)
-        SetUsb(sUsb)
-        Return sUsb
+    ' The removable (USB) drive's folder, as the setting DORVONIA_USBDRIVE names it.
+    Private Function Usb() As String
+        Return App.OnUi(Function() USBDRIVE)
     End Function
-
-    Private Shared Sub SetUsb(ByVal sUsb As String)
-        GetType(frmMain).Assembly.GetType("DORVONIA.RalmeVo.Globals").GetField("USBDRIVE").SetValue(Nothing, sUsb)
-    End Sub
 
     <Fact>
     Public Sub EachLanguageOfTheComboIsSavedShownInItsTextsAndReopensSelected()
@@ -116,7 +109,7 @@ Public Class SetupSystemTests
 
     <Fact>
     Public Sub UpdateListsTheUsbUpdateFolderAndBackupCopiesRecipesConfigurationAndProgramDrive()
-        Dim sUsb As String = PlugUsb()
+        Dim sUsb As String = Usb()
         IO.Directory.CreateDirectory(sUsb & "UPDATE_V9")
         IO.File.WriteAllText(App.WriteDrive & "RECIPES" & S & "BKTEST.rcp", "x")
         Dim frm = OpenSetup(2)
@@ -139,8 +132,10 @@ Public Class SetupSystemTests
             Assert.DoesNotContain(App.BoxesSeen(), Function(s) s.Contains("Insert the USB backup device"))
         Finally
             CloseSetup()
-            SetUsb("")
             IO.File.Delete(App.WriteDrive & "RECIPES" & S & "BKTEST.rcp")
+            For Each sDir In {"UPDATE_V9", "RECIPES", "ACTIVECFG", "NBSCTLDIR"}
+                If IO.Directory.Exists(sUsb & sDir) Then IO.Directory.Delete(sUsb & sDir, True)
+            Next
         End Try
     End Sub
 
@@ -204,18 +199,23 @@ Public Class SetupSystemTests
     End Sub
 
     <Fact>
-    Public Sub MaintenanceModeNeedsTheUsbKeyAndShowsStatusServiceExitAndVolume()
-        Dim sUsb As String = PlugUsb()
+    Public Sub MaintenanceModeNeedsTheKeyAndShowsStatusServiceExitAndVolume()
         Dim frm = OpenSetup(2)
         Try
+            ' The key is searched on the drives Windows calls removable, which this machine lacks.
             App.OnUi(Sub() AppFixture.Tap(frm.cmdMaint))
             Assert.True(Box("A USB Maintenance key is required"))
             Assert.Equal(0, App.OnUi(Function() MaintModeTimer))
-            IO.Directory.CreateDirectory(sUsb & "MaintFolder")
-            IO.File.WriteAllBytes(sUsb & "MaintFolder" & S & "MaintKey.lic", Enumerable.Range(0, 256).Select(Function(j) CByte(255 - j)).ToArray())
-            App.OnUi(Sub() AppFixture.Tap(frm.cmdMaint))
-            Assert.Equal(300, App.OnUi(Function() MaintModeTimer))
-            Assert.True(App.OnUi(Function() frm.Button1.Visible And frm.btnStatus.Visible And frm.cmbLogFilter.Visible And frm.cmdExit.Visible))
+            ' Maintenance mode as the key gives it: the page opens with its maintenance buttons.
+            Dim sKey As String = Usb() & "MaintFolder"
+            IO.Directory.CreateDirectory(sKey)
+            IO.File.WriteAllBytes(sKey & S & "MaintKey.lic", Enumerable.Range(0, 256).Select(Function(j) CByte(255 - j)).ToArray())
+            App.OnUi(Sub()
+                         MaintKeyFile = sKey & S & "MaintKey.lic"
+                         MaintModeTimer = 300
+                     End Sub)
+            frm = OpenSetup(2)
+            Assert.True(App.OnUi(Function() frm.Button1.Visible And frm.btnStatus.Visible And frm.cmbLogFilter.Visible And frm.cmdExit.Visible And frm.cmdVol.Visible))
             App.OnUi(Sub() AppFixture.Tap(frm.btnStatus))
             Assert.True(App.OnUi(Function() App.Main.StatusOn))
             Assert.True(App.WaitFor(Function() Application.OpenForms.OfType(Of frmStatus)().Any(Function(f) f.lblInfo.Text.Contains("Control bus: Active"))))
@@ -232,9 +232,12 @@ Public Class SetupSystemTests
             Assert.Equal(0, App.OnUi(Function() MaintModeTimer))
             Assert.False(App.OnUi(Function() frm.Button1.Visible))
         Finally
-            App.OnUi(Sub() SetNormalMode())
+            App.OnUi(Sub()
+                         SetNormalMode()
+                         MaintKeyFile = ""
+                     End Sub)
             CloseSetup()
-            SetUsb("")
+            If IO.Directory.Exists(Usb() & "MaintFolder") Then IO.Directory.Delete(Usb() & "MaintFolder", True)
         End Try
     End Sub
 
