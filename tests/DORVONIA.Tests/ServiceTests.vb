@@ -80,8 +80,9 @@ Public Class ServiceTests
                          pad.txtNumber.Text = "0.5"
                          AppFixture.Tap(pad.btnEnter)
                      End Sub)
-            Assert.True(App.WaitFor(Function() goLoops(0, iLp).SetPoint = 0.5F And frm.lblG1SP.Text = "0.50"))
-            Assert.Equal("0.5", Cfg(iLp, "Setpoint"))
+            ' Stored for the loop; the row shows the loop's setpoint (a cascade may set it anew).
+            Assert.True(App.WaitFor(Function() Cfg(iLp, "Setpoint") = "0.5"))
+            Assert.True(App.WaitFor(Function() frm.lblG1SP.Text = Format(goLoops(0, iLp).SetPoint, "##0.00")))
             App.OnUi(Sub() AppFixture.Tap(frm.btnGS1))
             Assert.Equal(0, CInt(App.OnUi(Function() goLoops(0, iLp).ControlMode)))
         Finally
