@@ -105,12 +105,13 @@ Public Class CalibTests
             .LoopType = clsB310Loop.LpType.LT_GSESCALE, .InputType = clsB310Loop.InType.IT_GSESCALE}
     End Function
 
-    ' Maintenance mode as a maintenance key on a USB stick gives it (the key file's folder takes
-    ' the exports).
+    ' Maintenance mode as a maintenance key on a USB stick gives it, begun behind the key check (the
+    ' main window only asks that the key file it was given still exists; its folder takes the
+    ' exports). The file written is not a key.
     Private Function MaintKey() As String
         Dim sDir = App.WriteDrive & "usb" & IO.Path.DirectorySeparatorChar & "MaintFolder"
         IO.Directory.CreateDirectory(sDir)
-        IO.File.WriteAllBytes(sDir & IO.Path.DirectorySeparatorChar & "MaintKey.lic", Enumerable.Range(0, 256).Select(Function(j) CByte(j Xor 85)).ToArray())
+        IO.File.WriteAllText(sDir & IO.Path.DirectorySeparatorChar & "MaintKey.lic", "")
         App.OnUi(Sub()
                      MaintKeyFile = App.WriteDrive & "usb\MaintFolder\MaintKey.lic"
                      EngMaintMode = True

@@ -209,7 +209,9 @@ Public Class SetupSystemTests
             ' Maintenance mode as the key gives it: the page opens with its maintenance buttons.
             Dim sKey As String = Usb() & "MaintFolder"
             IO.Directory.CreateDirectory(sKey)
-            IO.File.WriteAllBytes(sKey & S & "MaintKey.lic", Enumerable.Range(0, 256).Select(Function(j) CByte(255 - j)).ToArray())
+            ' Not a key: the test begins behind the key check, and the main window only asks that
+            ' the file it was given still exists.
+            IO.File.WriteAllText(sKey & S & "MaintKey.lic", "")
             App.OnUi(Sub()
                          MaintKeyFile = sKey & S & "MaintKey.lic"
                          MaintModeTimer = 300
