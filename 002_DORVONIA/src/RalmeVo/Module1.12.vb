@@ -133,6 +133,8 @@ Partial Module Module1
                 .PumpMode = CInt(GetString(sSect, "PumpMode"))
                 .PumpAssign = CInt(GetString(sSect, "PumpAsgn"))
                 .PWMPeriod = CInt(GetString(sSect, "PWMPeriod"))
+                ' A serial loop's instrument: its config file in the program drive's SERIALCFG folder.
+                If GetString(sSect, "SerialConfigFile") <> "" Then .SerialConfigFile = READDRIVE & "DORVONIA\SERIALCFG\" & GetString(sSect, "SerialConfigFile")
                 .mAmp0To20 = CInt(GetString(sSect, "mAmp0To20")) = 1
                 .EnableCalibration = CInt(GetString(sSect, "EnableCalibration")) <> 0
                 .SPHighLimit = CSng(GetString(sSect, "SetpointHighLimit"))
@@ -159,6 +161,7 @@ Partial Module Module1
                 .CascLinear = CInt(GetString(sSect, "CascadeLinear")) <> 0
                 .CascadeEnable = CInt(GetString(sSect, "CascadeEnable")) <> 0
                 gAlmShut(iUnit, iLoop) = GetString(sSect, "ShutDown")
+                BuildShutDnMask(iUnit, iLoop)
                 .Active = CInt(GetString(sSect, "Active")) <> 0
                 .ControlMode = CInt(GetString(sSect, "ControlMode"))
             End With

@@ -43,6 +43,7 @@ Partial Public Class frmTabSetup
                 cmdMaint.ForeColor = System.Drawing.Color.Black
                 cmdMaint.Text = "Exit Maint. Mode"
                 lblDLLRev.Visible = True
+                btnStatus.Visible = True
                 If MainForm.StatusOn Then
                     btnStatus.Text = "Hide Status"
                 Else
@@ -599,9 +600,9 @@ Partial Public Class frmTabSetup
             lstUpdateFiles.Items.Clear()
             cmdUpdate.Enabled = False
 
-            Drives = Directory.GetLogicalDrives()
+            Drives = GetDriveList()
             For Each Drive In Drives
-                If GetDriveType(Drive) = DRIVE_REMOVABLE AndAlso _
+                If RemovableDriveType(Drive) = DRIVE_REMOVABLE AndAlso _
                 (Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\") Then
                     FillUpdateFilesList(Drive)
                 End If
@@ -641,9 +642,9 @@ Partial Public Class frmTabSetup
 
         Try
             Dim SaveOccured As Boolean = False
-            Drives = Directory.GetLogicalDrives()
+            Drives = GetDriveList()
             For Each Drive In Drives
-                If GetDriveType(Drive) = DRIVE_REMOVABLE And _
+                If RemovableDriveType(Drive) = DRIVE_REMOVABLE And _
                 Drive <> "C:\" And Drive <> "D:\" And Drive <> "A:\" AndAlso _
                 System.IO.Directory.Exists(Drive) Then
                     If Not frmWait Is Nothing Then
