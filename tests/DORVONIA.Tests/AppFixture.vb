@@ -102,6 +102,24 @@ Public Class AppFixture
     End Sub
 
     ''' <summary>
+    ''' Starts a on the UI thread without waiting, like OnUiLater, and returns an event that is set
+    ''' once a has returned. Mono hides a closed dialog before the ShowDialog that opened it returns
+    ''' and runs queued calls meanwhile, so a test that reads what a tap stores after its dialog
+    ''' closes waits on this event, not on the dialog's Visible.
+    ''' </summary>
+    Public Function OnUiLaterDone(ByVal a As Action) As ManualResetEvent
+        Dim oDone As New ManualResetEvent(False)
+        Main.BeginInvoke(Sub()
+                             Try
+                                 a()
+                             Finally
+                                 oDone.Set()
+                             End Try
+                         End Sub)
+        Return oDone
+    End Function
+
+    ''' <summary>
     ''' Waits up to iSeconds for cond (checked on the UI thread).
     ''' </summary>
     Public Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean

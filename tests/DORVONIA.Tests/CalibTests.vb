@@ -41,13 +41,13 @@ Public Class CalibTests
 
     ' Taps a field, enters sValue on the number pad it opens.
     Private Sub Pad(ByVal oField As Control, ByVal sValue As String)
-        App.OnUiLater(Sub() AppFixture.Tap(oField))
+        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oField))
         Dim oPad = App.WaitForForm(Of frmInNumber)()
         App.OnUi(Sub()
                      oPad.txtNumber.Text = sValue
                      AppFixture.Tap(oPad.btnEnter)
                  End Sub)
-        Assert.True(App.WaitFor(Function() Not oPad.Visible))
+        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     ' Taps a button that asks OK/Cancel and answers OK.
@@ -107,17 +107,18 @@ Public Class CalibTests
 
     ' Maintenance mode as a maintenance key on a USB stick gives it, begun behind the key check (the
     ' main window only asks that the key file it was given still exists; its folder takes the
-    ' exports). The file written is not a key.
+    ' exports). The file written is not a key. The stick is the fixture's USB folder: a second
+    ' folder named in other letter case would take the program's own USB files under MONO_IOMAP.
     Private Function MaintKey() As String
-        Dim sDir = App.WriteDrive & "usb" & IO.Path.DirectorySeparatorChar & "MaintFolder"
+        Dim sDir = App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder"
         IO.Directory.CreateDirectory(sDir)
         IO.File.WriteAllText(sDir & IO.Path.DirectorySeparatorChar & "MaintKey.lic", "")
         App.OnUi(Sub()
-                     MaintKeyFile = App.WriteDrive & "usb\MaintFolder\MaintKey.lic"
+                     MaintKeyFile = App.WriteDrive & "USB\MaintFolder\MaintKey.lic"
                      EngMaintMode = True
                      MaintModeTimer = 300
                  End Sub)
-        Return App.WriteDrive & "usb" & IO.Path.DirectorySeparatorChar
+        Return App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar
     End Function
 
     Private Sub EndMaint()
@@ -126,6 +127,7 @@ Public Class CalibTests
                      EngMaintMode = False
                      MaintKeyFile = ""
                  End Sub)
+        If IO.Directory.Exists(App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder") Then IO.Directory.Delete(App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder", True)
     End Sub
 
     ' The scale stand-in's load cell reads sRaw. With bFresh a scale an earlier test left is opened

@@ -124,12 +124,13 @@ Public Class CascadeTests
 
     ' Taps a box, types the value on the number pad and presses Enter.
     Private Sub Pad(ByVal txt As TextBox, ByVal sValue As String)
-        App.OnUiLater(Sub() AppFixture.Tap(txt))
+        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(txt))
         Dim oPad As frmInNumber = App.WaitForForm(Of frmInNumber)()
         App.OnUi(Sub()
                      oPad.txtNumber.Text = sValue
                      AppFixture.Tap(oPad.btnEnter)
                  End Sub)
+        Assert.True(oDone.WaitOne(10000))
         Assert.True(App.WaitFor(Function() Not oPad.Visible And Val(txt.Text) = Val(sValue)), txt.Name)
     End Sub
 

@@ -116,14 +116,14 @@ Public Class PumpTests
 
     ' A tap on the box opens the number pad; the value is typed and entered.
     Private Sub EnterNumber(ByVal oBox As Control, ByVal sValue As String)
-        App.OnUiLater(Sub() AppFixture.Tap(oBox))
+        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oBox))
         Dim pad As frmInNumber = App.WaitForForm(Of frmInNumber)()
         Assert.NotNull(pad)
         App.OnUi(Sub()
                      pad.txtNumber.Text = sValue
                      AppFixture.Tap(pad.btnEnter)
                  End Sub)
-        Assert.True(App.WaitFor(Function() Not pad.Visible))
+        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     ' The key's value in the loop's [nn] section of CONTROL0.CFG.
@@ -134,11 +134,16 @@ Public Class PumpTests
         Return sSection.Split({vbCrLf}, StringSplitOptions.None).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
     End Function
 
+    ' The pump is stopped before its total is cleared: the totaliser goes on adding while the
+    ' control pass still has the old output.
     Private Sub Restore(ByVal iLp As Integer)
         App.OnUi(Sub()
                      ChangePumpControlMode(0, iLp, 0)
                      ChangePumpSetPoint(0, iLp, 0)
                      ChangePumpCalibration(0, iLp, 0.016667)
+                 End Sub)
+        Assert.True(App.WaitFor(Function() goLoops(0, iLp).OutPercent = 0), "pump stopped")
+        App.OnUi(Sub()
                      ChangePumpTotalTo0(0, iLp, 0)
                      AppFixture.Tap(App.Main.btnMain)
                  End Sub)

@@ -144,24 +144,25 @@ Public Class SetupHardwareTests
 
     ' A number entered on the pad that a text box of the page opens.
     Private Sub KeyIn(ByVal oBox As Control, ByVal sValue As String)
-        App.OnUiLater(Sub() AppFixture.Tap(oBox))
+        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oBox))
         Dim pad = App.WaitForForm(Of frmInNumber)()
         App.OnUi(Sub()
                      pad.txtNumber.Text = sValue
                      AppFixture.Tap(pad.btnEnter)
                  End Sub)
+        Assert.True(oDone.WaitOne(10000))
         Assert.True(App.WaitFor(Function() oBox.Text = sValue))
     End Sub
 
     ' Text entered on the keyboard that a tap opens.
     Private Sub KeyInText(ByVal aTap As Action, ByVal sValue As String)
-        App.OnUiLater(aTap)
+        Dim oDone = App.OnUiLaterDone(aTap)
         Dim kbd = App.WaitForForm(Of frmkbd)()
         App.OnUi(Sub()
                      kbd.txtField(0).Text = sValue
                      AppFixture.Tap(kbd.btnEnter)
                  End Sub)
-        App.WaitFor(Function() Not kbd.Visible)
+        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     ' Answers Yes to the question box the tap opens.

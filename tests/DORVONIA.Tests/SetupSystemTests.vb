@@ -187,7 +187,7 @@ Public Class SetupSystemTests
     End Sub
 
     Private Sub AddUser(ByVal frm As frmTabSetup, ByVal sName As String)
-        App.OnUiLater(Sub() AppFixture.Tap(frm.btnAddUsr))
+        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(frm.btnAddUsr))
         Dim kbd = App.WaitForForm(Of frmkbd)()
         App.OnUi(Sub()
                      kbd.txtField(0).Text = sName
@@ -195,7 +195,7 @@ Public Class SetupSystemTests
                      kbd.txtField(2).Text = "pw"
                      AppFixture.Tap(kbd.btnEnter)
                  End Sub)
-        Assert.True(App.WaitFor(Function() Not kbd.Visible))
+        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     <Fact>
