@@ -23,7 +23,8 @@ Public Class TrendTests
                          AppFixture.Tap(f.btnPen(5))
                          f.cboLoop.SelectedIndex = f.cboLoop.Items.IndexOf("Temp")
                      End Sub)
-            Assert.True(App.WaitFor(Function() gobjLogger.GetLoggerData(0, 1, 20) = "37.0", 40), "37 logged")
+            ' The last half minute logged at 37 (an earlier test's excursion may still be in it).
+            Assert.True(App.WaitFor(Function() Enumerable.Range(1, 6).All(Function(i) gobjLogger.GetLoggerData(0, 1, i * 5) = "37.0"), 60), "37 logged")
             Dim dChange As Date = Now
             SetRtd("45.0")
             Assert.True(App.WaitFor(Function() gobjLogger.GetLoggerData(0, 1, 5) = "45.0", 20), "45 logged")
