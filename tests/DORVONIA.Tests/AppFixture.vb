@@ -120,6 +120,48 @@ Public Class AppFixture
     End Function
 
     ''' <summary>
+    ''' Taps oField, types sValue on the number pad it opens and presses Enter; unless the value is
+    ''' refused (the pad stays open), waits until the tap's call has returned. Returns the pad.
+    ''' </summary>
+    Public Function Pad(ByVal oField As Control, ByVal sValue As String, Optional ByVal bRefused As Boolean = False) As frmInNumber
+        Dim oDone = OnUiLaterDone(Sub() Tap(oField))
+        Dim oPad = WaitForForm(Of frmInNumber)()
+        Assert.NotNull(oPad)
+        OnUi(Sub()
+                 oPad.txtNumber.Text = sValue
+                 Tap(oPad.btnEnter)
+             End Sub)
+        If Not bRefused Then Assert.True(oDone.WaitOne(10000))
+        Return oPad
+    End Function
+
+    ''' <summary>
+    ''' Runs aTap, fills the first fields of the keyboard it opens with sFields, presses Enter and
+    ''' waits until aTap has returned.
+    ''' </summary>
+    Public Sub Keyboard(ByVal aTap As Action, ByVal ParamArray sFields() As String)
+        Dim oDone = OnUiLaterDone(aTap)
+        Dim kbd = WaitForForm(Of frmkbd)()
+        OnUi(Sub()
+                 For i = 0 To sFields.Length - 1
+                     kbd.txtField(i).Text = sFields(i)
+                 Next
+                 Tap(kbd.btnEnter)
+             End Sub)
+        Assert.True(oDone.WaitOne(10000))
+    End Sub
+
+    ''' <summary>
+    ''' The value of sKey in loop iLp's block of the unit's CONTROL0.CFG, read from the file.
+    ''' </summary>
+    Public Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
+        Dim sFile = IO.File.ReadAllText(WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
+        Dim sBlock = sFile.Substring(sFile.IndexOf("[" & iLp.ToString("00") & "]"))
+        sBlock = sBlock.Substring(0, sBlock.IndexOf("[", 1))
+        Return sBlock.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
+    End Function
+
+    ''' <summary>
     ''' Waits up to iSeconds for cond (checked on the UI thread).
     ''' </summary>
     Public Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean

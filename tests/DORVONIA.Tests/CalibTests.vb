@@ -39,17 +39,6 @@ Public Class CalibTests
         Assert.Equal(sName, App.OnUi(Function() c.lblLoop.Text))
     End Sub
 
-    ' Taps a field, enters sValue on the number pad it opens.
-    Private Sub Pad(ByVal oField As Control, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oField))
-        Dim oPad = App.WaitForForm(Of frmInNumber)()
-        App.OnUi(Sub()
-                     oPad.txtNumber.Text = sValue
-                     AppFixture.Tap(oPad.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
-    End Sub
-
     ' Taps a button that asks OK/Cancel and answers OK.
     Private Sub TapOk(ByVal oButton As Control)
         App.CloseDialogs.Remove("MessageBoxForm")
@@ -178,11 +167,11 @@ Public Class CalibTests
         Try
             SetInput("do_freq", "5200")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "5200"))
-            Pad(c.txtZero, "0")
+            App.Pad(c.txtZero, "0")
             App.OnUi(Sub() AppFixture.Tap(c.cmdZero))
             SetInput("do_freq", "7200")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "7200"))
-            Pad(c.txtSpan, "100")
+            App.Pad(c.txtSpan, "100")
             App.OnUi(Sub() AppFixture.Tap(c.cmdSpan))
             Assert.True(App.WaitFor(Function() c.txtCV.Text = "100.0" And c.txtOffset.Text = "5200" And c.txtSlope.Text = "0.05"))
             Assert.Equal({"5200", "0", "0.05"}, {Cfg(5, "InputOffset"), Cfg(5, "ZeroStandard"), Cfg(5, "CalSpanGain").Substring(0, 4)})
@@ -216,7 +205,7 @@ Public Class CalibTests
             Pick(c, "GasFlo")
             SetInput("tmfc1", "0.5")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "5"))
-            Pad(c.txtZero, "0")
+            App.Pad(c.txtZero, "0")
             App.OnUi(Sub() AppFixture.Tap(c.cmdZero))
             Assert.Equal({5, 0}, App.OnUi(Function() {UnitIni(0).TMFCOffset(1), UnitIni(0).TMFCOffset(0)}))
             Assert.Equal("5", App.OnUi(Function() GetCalibrationItem(0, "CONTROLLER", "TMFC1Offset")))
@@ -242,13 +231,13 @@ Public Class CalibTests
             Assert.Equal("Probe Data", App.OnUi(Function() c.cmdSpan.Text))
             App.OnUi(Sub() AppFixture.Tap(c.cmdSpan))
             Assert.True(App.WaitFor(Function() c.Panel4.Visible And c.txtIMax.Text = "15.00" And c.txtpH0.Text = "7.00" And c.txtCompT.Text = "37.0"))
-            Pad(c.txtIMax, "12.5")
-            Pad(c.txtpH0, "7.1")
-            Pad(c.txtCompT, "90")
+            App.Pad(c.txtIMax, "12.5")
+            App.Pad(c.txtpH0, "7.1")
+            App.Pad(c.txtCompT, "90")
             App.OnUi(Sub() AppFixture.Tap(c.cmdPrbSet))
             Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(b) b.Contains("CompT value must be between 0 and 80"))))
             Assert.Equal(1500.0F, App.OnUi(Function() goLoops(0, 20).AgitBoostInc))
-            Pad(c.txtCompT, "36.5")
+            App.Pad(c.txtCompT, "36.5")
             App.OnUi(Sub() AppFixture.Tap(c.cmdPrbSet))
             Assert.Equal({1250.0F, 710.0F, 365.0F}, App.OnUi(Function() {goLoops(0, 20).AgitBoostInc, goLoops(0, 20).OnModeScale, CSng(goLoops(0, 20).PWMPeriod)}))
             Assert.Equal({"1250", "710", "365"}, {Cfg(20, "AgitBoostInc"), Cfg(20, "OnModeScale"), Cfg(20, "PWMPeriod")})
@@ -275,15 +264,10 @@ Public Class CalibTests
             Assert.True(App.WaitFor(Function() c.btnPSMaint.Visible))
             App.OnUi(Sub() AppFixture.Tap(c.btnPSMaint))
             Assert.True(App.WaitFor(Function() c.Panel6.Visible And c.txtSCur.Text = "50" And c.txtModF.Text = "40" And Not c.txtSCur.ReadOnly))
-            Pad(c.txtSCur, "60")
+            App.Pad(c.txtSCur, "60")
             Assert.True(App.WaitFor(Function() App.Unit.FindModule(0, 8).Regs(0) = 60 And c.txtSCur.Text = "60"))
             App.CloseDialogs.Remove("frmkbd")
-            App.OnUiLater(Sub() AppFixture.Tap(c.btnExport))
-            Dim kbd = App.WaitForForm(Of frmkbd)()
-            App.OnUi(Sub()
-                         kbd.txtField(0).Text = "optoph"
-                         AppFixture.Tap(kbd.btnEnter)
-                     End Sub)
+            App.Keyboard(Sub() AppFixture.Tap(c.btnExport), "optoph")
             Assert.True(App.WaitFor(Function() IO.File.Exists(sKeyDrive & "optoph.txt")))
             Assert.Contains("Sensor Current: 60" & vbCrLf & "Reference Current: 30" & vbCrLf & "Modulation Freq: 40", IO.File.ReadAllText(sKeyDrive & "optoph.txt"))
         Finally
@@ -307,7 +291,7 @@ Public Class CalibTests
             TapOk(c.cmdZero)
             Assert.True(App.WaitFor(Function() c.txtCV.Text = "0"))
             ScaleReads("7.0")
-            Pad(c.txtSpan, "10")
+            App.Pad(c.txtSpan, "10")
             TapOk(c.cmdSpan)
             Assert.True(App.WaitFor(Function() c.txtCV.Text = "10" And goLoops(0, 21).CurrValue = 10.0F))
             ' The scale's own menu: CONFIG, item UNITS, edit, next value (g), OK, exit.

@@ -124,13 +124,7 @@ Public Class CascadeTests
 
     ' Taps a box, types the value on the number pad and presses Enter.
     Private Sub Pad(ByVal txt As TextBox, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(txt))
-        Dim oPad As frmInNumber = App.WaitForForm(Of frmInNumber)()
-        App.OnUi(Sub()
-                     oPad.txtNumber.Text = sValue
-                     AppFixture.Tap(oPad.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
+        Dim oPad As frmInNumber = App.Pad(txt, sValue)
         Assert.True(App.WaitFor(Function() Not oPad.Visible And Val(txt.Text) = Val(sValue)), txt.Name)
     End Sub
 

@@ -24,31 +24,6 @@ Public Class GaugeTests
         Return g
     End Function
 
-    ' Taps a field, enters sValue on the number pad it opens and, unless the value is refused (the
-    ' pad stays open and is returned), waits until the field's Click handler has finished.
-    Private Function Pad(ByVal oField As Control, ByVal sValue As String, Optional ByVal bRefused As Boolean = False) As frmInNumber
-        Dim oDone As New Threading.ManualResetEvent(False)
-        App.OnUiLater(Sub()
-                          AppFixture.Tap(oField)
-                          oDone.Set()
-                      End Sub)
-        Dim oPad = App.WaitForForm(Of frmInNumber)()
-        App.OnUi(Sub()
-                     oPad.txtNumber.Text = sValue
-                     AppFixture.Tap(oPad.btnEnter)
-                 End Sub)
-        If Not bRefused Then Assert.True(oDone.WaitOne(10000))
-        Return oPad
-    End Function
-
-    ' The value of sKey in loop iLp's block of CONTROL0.CFG.
-    Private Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
-        Dim sFile = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
-        Dim sBlock = sFile.Substring(sFile.IndexOf("[" & iLp.ToString("00") & "]"))
-        sBlock = sBlock.Substring(0, sBlock.IndexOf("[", 1))
-        Return sBlock.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
-    End Function
-
     <Fact>
     Public Sub ValueSetpointAndOutputRefresh()
         Dim g = Open(1)
@@ -61,16 +36,16 @@ Public Class GaugeTests
     Public Sub SetpointPadStoresAValueInsideTheLimitsAndRefusesOneOutside()
         Dim g = Open(1)
         App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
-        Dim oPad = Pad(g.txtSetpoint, "95", True)
+        Dim oPad = App.Pad(g.txtSetpoint, "95", True)
         Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(s) s.Contains("Value out of range: 0 ... 80"))))
         SyncLock App.Boxes
             App.Boxes.RemoveAll(Function(s) s.Contains("Value out of range"))
         End SyncLock
         App.OnUi(Sub() AppFixture.Tap(oPad.btnCancel))
         Assert.NotEqual(95.0F, App.OnUi(Function() goLoops(0, 1).SetPoint))
-        Pad(g.txtSetpoint, "38")
+        App.Pad(g.txtSetpoint, "38")
         Assert.Equal(38.0F, App.OnUi(Function() goLoops(0, 1).SetPoint))
-        Assert.Equal("38", Cfg(1, "Setpoint"))
+        Assert.Equal("38", App.Cfg(1, "Setpoint"))
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.txtSetpoint.Text = "38.0"))
     End Sub
@@ -80,16 +55,16 @@ Public Class GaugeTests
         Dim g = Open(1)
         App.OnUi(Sub() AppFixture.Tap(g.cmdAuto))
         Assert.Equal(1, App.OnUi(Function() CInt(goLoops(0, 1).ControlMode)))
-        Assert.Equal("1", Cfg(1, "ControlMode"))
+        Assert.Equal("1", App.Cfg(1, "ControlMode"))
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.cmdAuto.BackColor = Drawing.Color.LimeGreen And g.cmdOFF.BackColor <> Drawing.Color.Red))
         ' Manual: the setpoint is the output and the setpoint limits are locked.
         App.OnUi(Sub() AppFixture.Tap(g.cmdManual))
-        Assert.Equal("2", Cfg(1, "ControlMode"))
+        Assert.Equal("2", App.Cfg(1, "ControlMode"))
         Assert.True(App.WaitFor(Function() g.txtSetLow.BackColor = Drawing.Color.LightGray And g.lblSetptUnits.Text = "( % )"))
         App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
         Assert.Equal(0, App.OnUi(Function() CInt(goLoops(0, 1).ControlMode)))
-        Assert.Equal("0", Cfg(1, "ControlMode"))
+        Assert.Equal("0", App.Cfg(1, "ControlMode"))
         g = Open(1)
         Assert.Equal(Drawing.Color.Red, App.OnUi(Function() g.cmdOFF.BackColor))
     End Sub
@@ -102,15 +77,15 @@ Public Class GaugeTests
             Dim g = Open(6)
             Assert.Equal({False, True, True, True, True}, App.OnUi(Function() {g.cmdAuto.Visible, g.cmdManual.Visible, g.cmdO2Enrh.Visible, g.cmd4Gas.Visible, g.cmdSparge.Visible}))
             App.OnUi(Sub() AppFixture.Tap(g.cmd4Gas))
-            Assert.Equal({"7", "11"}, {Cfg(6, "ControlMode"), Cfg(7, "ControlMode")})
+            Assert.Equal({"7", "11"}, {App.Cfg(6, "ControlMode"), App.Cfg(7, "ControlMode")})
             App.OnUi(Sub() AppFixture.Tap(g.cmdO2Enrh))
-            Assert.Equal("6", Cfg(6, "ControlMode"))
+            Assert.Equal("6", App.Cfg(6, "ControlMode"))
             ' Sparge follows the unit's gas mix mode (1: mode 18).
             App.OnUi(Sub() AppFixture.Tap(g.cmdSparge))
-            Assert.Equal("18", Cfg(6, "ControlMode"))
+            Assert.Equal("18", App.Cfg(6, "ControlMode"))
             Assert.True(App.WaitFor(Function() g.cmdSparge.BackColor = Drawing.Color.LimeGreen))
             App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
-            Assert.Equal({"0", "0"}, {Cfg(6, "ControlMode"), Cfg(7, "ControlMode")})
+            Assert.Equal({"0", "0"}, {App.Cfg(6, "ControlMode"), App.Cfg(7, "ControlMode")})
         Finally
             App.OnUi(Sub()
                          goLoops(0, 6).LoopType = clsB310Loop.LpType.LT_PH
@@ -122,11 +97,11 @@ Public Class GaugeTests
     <Fact>
     Public Sub SetpointAndDisplayLimitsStandAfterReopening()
         Dim g = Open(6)
-        Pad(g.txtSetHigh, "11")
-        Pad(g.txtSetLow, "3")
-        Pad(g.txtDspHigh, "13")
-        Pad(g.txtDspLow, "1")
-        Assert.Equal({"3", "11", "1", "13"}, {Cfg(6, "SetpointLowLimit"), Cfg(6, "SetpointHighLimit"), Cfg(6, "DisplayLowLimit"), Cfg(6, "DisplayHighLimit")})
+        App.Pad(g.txtSetHigh, "11")
+        App.Pad(g.txtSetLow, "3")
+        App.Pad(g.txtDspHigh, "13")
+        App.Pad(g.txtDspLow, "1")
+        Assert.Equal({"3", "11", "1", "13"}, {App.Cfg(6, "SetpointLowLimit"), App.Cfg(6, "SetpointHighLimit"), App.Cfg(6, "DisplayLowLimit"), App.Cfg(6, "DisplayHighLimit")})
         Assert.Equal(11.0F, App.OnUi(Function() goLoops(0, 6).SPHighLimit))
         g = Open(6)
         Assert.True(App.WaitFor(Function() g.txtSetLow.Text = "3.00" And g.txtSetHigh.Text = "11.00" And g.txtDspLow.Text = "1.00" And g.txtDspHigh.Text = "13.00"))
@@ -136,18 +111,18 @@ Public Class GaugeTests
     Public Sub TuningPwmAndDecimalPlacesReachTheLoopAndFile()
         ' Agit: P, I and deadband.
         Dim g = Open(0)
-        Pad(g.txtProportional, "0.02")
-        Pad(g.txtIntegral, "7")
-        Pad(g.txtDeadband, "2")
-        Assert.Equal({"0.02", "7", "2"}, {Cfg(0, "PGain"), Cfg(0, "IGain"), Cfg(0, "Deadband")})
+        App.Pad(g.txtProportional, "0.02")
+        App.Pad(g.txtIntegral, "7")
+        App.Pad(g.txtDeadband, "2")
+        Assert.Equal({"0.02", "7", "2"}, {App.Cfg(0, "PGain"), App.Cfg(0, "IGain"), App.Cfg(0, "Deadband")})
         ' Temp: its deadband box is the D gain, its normal box the sensitivity; PWM in seconds.
         g = Open(1)
         Assert.Equal("Sensitivity", App.OnUi(Function() g.lblNormal.Text))
-        Pad(g.txtDeadband, "0.5")
-        Pad(g.txtNormal, "4")
-        Pad(g.txtPWM, "6")
+        App.Pad(g.txtDeadband, "0.5")
+        App.Pad(g.txtNormal, "4")
+        App.Pad(g.txtPWM, "6")
         App.OnUi(Sub() AppFixture.Tap(g.cmdDec2))
-        Assert.Equal({"0.5", "4", "6000", "2"}, {Cfg(1, "DGain"), Cfg(1, "Sensitivity"), Cfg(1, "PWMPeriod"), Cfg(1, "DecimalPlaces")})
+        Assert.Equal({"0.5", "4", "6000", "2"}, {App.Cfg(1, "DGain"), App.Cfg(1, "Sensitivity"), App.Cfg(1, "PWMPeriod"), App.Cfg(1, "DecimalPlaces")})
         ' Filter band and gain show in maintenance mode only (while its key file is there).
         App.OnUi(Sub()
                      MaintKeyFile = App.Inputs
@@ -155,13 +130,13 @@ Public Class GaugeTests
                  End Sub)
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.txtFBand.Visible))
-        Pad(g.txtFBand, "1.5")
-        Pad(g.txtFGain, "0.25")
+        App.Pad(g.txtFBand, "1.5")
+        App.Pad(g.txtFGain, "0.25")
         App.OnUi(Sub()
                      MaintModeTimer = 0
                      MaintKeyFile = ""
                  End Sub)
-        Assert.Equal({"1.5", "0.25"}, {Cfg(1, "FilterBand"), Cfg(1, "FilterGain")})
+        Assert.Equal({"1.5", "0.25"}, {App.Cfg(1, "FilterBand"), App.Cfg(1, "FilterGain")})
         g = Open(1)
         Assert.True(App.WaitFor(Function() g.txtDeadband.Text = "0.5" And g.txtNormal.Text = "4.0" And g.txtPWM.Text = "6" And g.cmdDec2.BackColor = clrInnerButtonSelBack And Not g.txtFBand.Visible))
         App.OnUi(Sub() ChangeDecimalPlaces(0, 1, 1))
@@ -179,8 +154,8 @@ Public Class GaugeTests
         Try
             Dim g = Open(7, TwoTMFCs)
             Assert.True(App.OnUi(Function() g.txtCyTime.Visible And g.cmdManual.Text = "4-Gas/Auto"))
-            Pad(g.txtOffTime, "20")
-            Pad(g.txtCyTime, "100")
+            App.Pad(g.txtOffTime, "20")
+            App.Pad(g.txtCyTime, "100")
             Assert.Equal(120, App.OnUi(Function() objController(0).GasMixCycleTime))
             Assert.Equal(20, App.OnUi(Function() objController(0).GasMixOffTime))
             Dim sFile = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
@@ -197,9 +172,9 @@ Public Class GaugeTests
     Public Sub GasFloMixFlowsReachTheCascadeFromDOAndStandAfterReopening()
         Dim g = Open(7)
         ' The unit's TMFC range is 1 SLPM
-        Pad(g.txtMixFlow, "0.8")
-        Pad(g.txtMinFlow, "0.1")
-        Assert.Equal({5, 0.1, 0.8}, {Cfg(7, "CascadeFrom"), Cfg(7, "CascadeLowLimit"), Cfg(7, "CascadeHighLimit")}.Select(Function(v) Math.Round(Val(v), 3)))
+        App.Pad(g.txtMixFlow, "0.8")
+        App.Pad(g.txtMinFlow, "0.1")
+        Assert.Equal({5, 0.1, 0.8}, {App.Cfg(7, "CascadeFrom"), App.Cfg(7, "CascadeLowLimit"), App.Cfg(7, "CascadeHighLimit")}.Select(Function(v) Math.Round(Val(v), 3)))
         Assert.True(App.OnUi(Function() objController(0).MixTotalFlow = 0.8F And goLoops(0, 7).CascadeHiLim = 0.8F))
         g = Open(7)
         Assert.Equal({"0.800", "0.100"}, App.OnUi(Function() {g.txtMixFlow.Text, g.txtMinFlow.Text}))
@@ -211,15 +186,15 @@ Public Class GaugeTests
         Assert.True(App.WaitFor(Function() g.cmdRstTotal.Visible And goLoops(0, 1).PumpTotalFlowRate > 0))
         App.OnUi(Sub() AppFixture.Tap(g.cmdRstTotal))
         Assert.True(App.OnUi(Function() goLoops(0, 1).PumpTotalFlowRate) < 1)
-        Assert.Equal("0", Cfg(1, "TotalFlowRate"))
+        Assert.Equal("0", App.Cfg(1, "TotalFlowRate"))
     End Sub
 
     <Fact>
     Public Sub FactoryGainsOfTheLoopType()
         Dim g = Open(0)
-        Pad(g.txtProportional, "3")
+        App.Pad(g.txtProportional, "3")
         App.OnUi(Sub() AppFixture.Tap(g.cmdFactory))
-        Assert.Equal({"0.01", "6", "0", "1200", "0"}, {Cfg(0, "PGain"), Cfg(0, "IGain"), Cfg(0, "DGain"), Cfg(0, "NormConst"), Cfg(0, "Deadband")})
+        Assert.Equal({"0.01", "6", "0", "1200", "0"}, {App.Cfg(0, "PGain"), App.Cfg(0, "IGain"), App.Cfg(0, "DGain"), App.Cfg(0, "NormConst"), App.Cfg(0, "Deadband")})
         Assert.True(App.WaitFor(Function() g.txtProportional.Text = "0.01"))
     End Sub
 
@@ -230,12 +205,12 @@ Public Class GaugeTests
         Dim dlg = App.WaitForForm(Of frmAlarmSettings)()
         Assert.Equal("pH-Std", App.OnUi(Function() dlg.lblLoop.Text))
         App.OnUi(Sub() AppFixture.Tap(dlg.chkDEVEnable))
-        Pad(dlg.txtABSHigh, "9")
-        Pad(dlg.txtABSLow, "10")
-        Pad(dlg.txtDEVHigh, "0.5")
+        App.Pad(dlg.txtABSHigh, "9")
+        App.Pad(dlg.txtABSLow, "10")
+        App.Pad(dlg.txtDEVHigh, "0.5")
         App.OnUi(Sub() AppFixture.Tap(dlg.cmdClose))
         ' The low limit is held at or below the high limit by ChangeAlarmABSLowLimit.
-        Assert.Equal({"9", "9", "1", "0.5"}, {Cfg(6, "ABSHigh"), Cfg(6, "ABSLow"), Cfg(6, "DEVEnable"), Cfg(6, "DEVHigh")})
+        Assert.Equal({"9", "9", "1", "0.5"}, {App.Cfg(6, "ABSHigh"), App.Cfg(6, "ABSLow"), App.Cfg(6, "DEVEnable"), App.Cfg(6, "DEVHigh")})
         Assert.True(App.OnUi(Function() goLoops(0, 6).DEVEnable And goLoops(0, 6).ABSHighLimit = 9))
         App.OnUiLater(Sub() AppFixture.Tap(g.cmdAlarmSettings))
         dlg = App.WaitForForm(Of frmAlarmSettings)()

@@ -47,17 +47,17 @@ Public Class PumpTests
         Dim sOut As String = App.OnUi(Function() " SPWM" & goLoops(0, iLp).OutputADevice & "=")
         Try
             App.OnUi(Sub() AppFixture.Tap(frm.cmdManual(0)))
-            EnterNumber(frm.txtSetpoint(0), "40")
+            App.Pad(frm.txtSetpoint(0), "40")
             Assert.Equal(2, CInt(App.OnUi(Function() goLoops(0, iLp).ControlMode)))
             Assert.Equal(40.0, App.OnUi(Function() goLoops(0, iLp).SetPoint), 3)
-            Assert.Equal("2", Cfg(iLp, "ControlMode"))
-            Assert.Equal("40", Cfg(iLp, "Setpoint"))
+            Assert.Equal("2", App.Cfg(iLp, "ControlMode"))
+            Assert.Equal("40", App.Cfg(iLp, "Setpoint"))
             ' 40 % of the 10 s period is 4000 ms, which the FS pump on device 6 sends as 3900.
             Assert.True(App.WaitFor(Function() frm.lblOut(0).Text = "40.0" And App.Unit.FindModule(0, 0).Describe().Contains(sOut & "3900/10000")), App.Unit.FindModule(0, 0).Describe())
             Assert.Equal(clrInnerButtonSelBack, App.OnUi(Function() frm.cmdManual(0).BackColor))
 
             App.OnUi(Sub() AppFixture.Tap(frm.cmdOff(0)))
-            Assert.Equal("0", Cfg(iLp, "ControlMode"))
+            Assert.Equal("0", App.Cfg(iLp, "ControlMode"))
             Assert.True(App.WaitFor(Function() frm.lblOut(0).Text = "0.0" And App.Unit.FindModule(0, 0).Describe().Contains(sOut & "0/10000")))
         Finally
             Restore(iLp)
@@ -69,9 +69,9 @@ Public Class PumpTests
         Dim frm As frmPump = OpenPumps()
         Dim iLp As Integer = App.OnUi(Function() CInt(frm.lblName(0).Tag))
         Try
-            EnterNumber(frm.txtCalFlow(0), "1.2")
+            App.Pad(frm.txtCalFlow(0), "1.2")
             Assert.Equal(1.2, App.OnUi(Function() goLoops(0, iLp).PumpCalFlowRate), 6)
-            Assert.Equal("1.2", Cfg(iLp, "CalFlowRate"))
+            Assert.Equal("1.2", App.Cfg(iLp, "CalFlowRate"))
             Assert.Equal("1.2", App.OnUi(Function() frm.txtCalFlow(0).Text))
             Assert.Contains("[Pump1]" & vbCrLf & "CalFlowRate=1.2", IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CalibrationBackup0.dat"))
             ' At 50 % output the pump moves 0.6 a second, and the totaliser adds that each tick.
@@ -98,7 +98,7 @@ Public Class PumpTests
             Assert.True(App.WaitFor(Function() frm.lblTotal(0).Text = "25.00"))
             App.OnUi(Sub() AppFixture.Tap(frm.cmdRstTotal(0)))
             Assert.Equal(0.0, App.OnUi(Function() goLoops(0, iLp).PumpTotalFlowRate))
-            Assert.Equal("0", Cfg(iLp, "TotalFlowRate"))
+            Assert.Equal("0", App.Cfg(iLp, "TotalFlowRate"))
             Assert.Equal("0.00", App.OnUi(Function() frm.lblTotal(0).Text))
         Finally
             Restore(iLp)
@@ -112,26 +112,6 @@ Public Class PumpTests
                  End Sub)
         Assert.True(App.WaitFor(Function() TypeOf CurrentForm Is frmPump))
         Return App.OnUi(Function() CType(CurrentForm, frmPump))
-    End Function
-
-    ' A tap on the box opens the number pad; the value is typed and entered.
-    Private Sub EnterNumber(ByVal oBox As Control, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oBox))
-        Dim pad As frmInNumber = App.WaitForForm(Of frmInNumber)()
-        Assert.NotNull(pad)
-        App.OnUi(Sub()
-                     pad.txtNumber.Text = sValue
-                     AppFixture.Tap(pad.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
-    End Sub
-
-    ' The key's value in the loop's [nn] section of CONTROL0.CFG.
-    Private Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
-        Dim sText As String = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
-        Dim iStart As Integer = sText.IndexOf("[" & iLp.ToString("00") & "]")
-        Dim sSection As String = sText.Substring(iStart, sText.IndexOf("[", iStart + 1) - iStart)
-        Return sSection.Split({vbCrLf}, StringSplitOptions.None).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
     End Function
 
     ' The pump is stopped before its total is cleared: the totaliser goes on adding while the

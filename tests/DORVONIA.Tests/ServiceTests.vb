@@ -73,15 +73,10 @@ Public Class ServiceTests
         Try
             App.OnUi(Sub() AppFixture.Tap(frm.btnGS1))
             Assert.Equal(11, CInt(App.OnUi(Function() goLoops(0, iLp).ControlMode)))
-            Assert.Equal("11", Cfg(iLp, "ControlMode"))
-            App.OnUiLater(Sub() AppFixture.Tap(frm.lblG1SP))
-            Dim pad As frmInNumber = App.WaitForForm(Of frmInNumber)()
-            App.OnUi(Sub()
-                         pad.txtNumber.Text = "0.5"
-                         AppFixture.Tap(pad.btnEnter)
-                     End Sub)
+            Assert.Equal("11", App.Cfg(iLp, "ControlMode"))
+            App.Pad(frm.lblG1SP, "0.5")
             ' Stored for the loop; the row shows the loop's setpoint (a cascade may set it anew).
-            Assert.True(App.WaitFor(Function() Cfg(iLp, "Setpoint") = "0.5"))
+            Assert.True(App.WaitFor(Function() App.Cfg(iLp, "Setpoint") = "0.5"))
             Assert.True(App.WaitFor(Function() frm.lblG1SP.Text = Format(goLoops(0, iLp).SetPoint, "##0.00")))
             App.OnUi(Sub() AppFixture.Tap(frm.btnGS1))
             Assert.Equal(0, CInt(App.OnUi(Function() goLoops(0, iLp).ControlMode)))
@@ -118,12 +113,4 @@ Public Class ServiceTests
                      End Sub)
         End Try
     End Sub
-
-    ' The key's value in the loop's [nn] section of CONTROL0.CFG.
-    Private Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
-        Dim sText As String = IO.File.ReadAllText(App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CONTROL0.CFG")
-        Dim iStart As Integer = sText.IndexOf("[" & iLp.ToString("00") & "]")
-        Dim sSection As String = sText.Substring(iStart, sText.IndexOf("[", iStart + 1) - iStart)
-        Return sSection.Split({vbCrLf}, StringSplitOptions.None).First(Function(s) s.StartsWith(sKey & "=")).Substring(sKey.Length + 1)
-    End Function
 End Class

@@ -45,11 +45,11 @@ Public Class SetupHardwareTests
         Dim sRecipe As String = App.WriteDrive & "RECIPES" & IO.Path.DirectorySeparatorChar & "T1.rcp"
         Try
             App.OnUi(Sub() ChangeSetPoint(0, 1, 30.5))
-            KeyInText(Sub() AppFixture.Tap(f.cmdSvAs), "T1")
+            App.Keyboard(Sub() AppFixture.Tap(f.cmdSvAs), "T1")
             Assert.True(App.WaitFor(Function() IO.File.Exists(sRecipe)))
             Assert.Contains("Setpoint=30.5", IO.File.ReadAllText(sRecipe))
             ' A name that is only an extension is refused: nothing is written.
-            KeyInText(Sub() AppFixture.Tap(f.cmdSvAs), ".rcp")
+            App.Keyboard(Sub() AppFixture.Tap(f.cmdSvAs), ".rcp")
             Assert.True(App.WaitFor(Function() f.lblRecipeFile.Text = ""))
             Assert.Single(IO.Directory.GetFiles(App.WriteDrive & "RECIPES"))
 
@@ -120,7 +120,7 @@ Public Class SetupHardwareTests
                          AppFixture.Tap(f.cmdTMFCScan)
                      End Sub)
             Assert.True(App.OnUi(Function() f.grpBrooks.Visible And objController(0).HdwModules(10).TMFCType = "Brooks"))
-            KeyInText(Sub() AppFixture.Tap(f.txtTMFCSN1), "12345678")
+            App.Keyboard(Sub() AppFixture.Tap(f.txtTMFCSN1), "12345678")
             Assert.True(App.WaitFor(Function() UnitIni(0).TMFCCalGain(1) = "12345678"))
         Finally
             App.OnUi(Sub() AppFixture.Tap(f.optBurk))
@@ -144,25 +144,8 @@ Public Class SetupHardwareTests
 
     ' A number entered on the pad that a text box of the page opens.
     Private Sub KeyIn(ByVal oBox As Control, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(oBox))
-        Dim pad = App.WaitForForm(Of frmInNumber)()
-        App.OnUi(Sub()
-                     pad.txtNumber.Text = sValue
-                     AppFixture.Tap(pad.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
+        App.Pad(oBox, sValue)
         Assert.True(App.WaitFor(Function() oBox.Text = sValue))
-    End Sub
-
-    ' Text entered on the keyboard that a tap opens.
-    Private Sub KeyInText(ByVal aTap As Action, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(aTap)
-        Dim kbd = App.WaitForForm(Of frmkbd)()
-        App.OnUi(Sub()
-                     kbd.txtField(0).Text = sValue
-                     AppFixture.Tap(kbd.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     ' Answers Yes to the question box the tap opens.

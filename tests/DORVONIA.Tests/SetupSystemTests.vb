@@ -187,15 +187,7 @@ Public Class SetupSystemTests
     End Sub
 
     Private Sub AddUser(ByVal frm As frmTabSetup, ByVal sName As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(frm.btnAddUsr))
-        Dim kbd = App.WaitForForm(Of frmkbd)()
-        App.OnUi(Sub()
-                     kbd.txtField(0).Text = sName
-                     kbd.txtField(1).Text = "pw"
-                     kbd.txtField(2).Text = "pw"
-                     AppFixture.Tap(kbd.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
+        App.Keyboard(Sub() AppFixture.Tap(frm.btnAddUsr), sName, "pw", "pw")
     End Sub
 
     <Fact>

@@ -81,12 +81,7 @@ Public Class SynopticTests
 
             App.OnUi(Sub() AppFixture.Tap(ovl.cmdManual))
             Assert.All(aOvl, Sub(i) Assert.Equal(2, App.OnUi(Function() CInt(goLoops(0, i).ControlMode))))
-            App.OnUiLater(Sub() AppFixture.Tap(ovl.txtSetpoint))
-            Dim oPad = App.WaitForForm(Of frmInNumber)()
-            App.OnUi(Sub()
-                         oPad.txtNumber.Text = "30"
-                         AppFixture.Tap(oPad.btnEnter)
-                     End Sub)
+            App.Pad(ovl.txtSetpoint, "30")
             Assert.Equal(30.0F, App.OnUi(Function() goLoops(0, aOvl(0)).SetPoint))
             Assert.Contains("Setpoint=30" & vbCrLf, IO.File.ReadAllText(sCfg))
             ' The manual share runs: the loop's value follows its setpoint in the control pass.

@@ -94,13 +94,7 @@ Public Class TrendTests
 
     ' Taps a setting box and enters sValue on the number pad it opens.
     Private Sub EnterNumber(ByVal txtBox As TextBox, ByVal sValue As String)
-        Dim oDone = App.OnUiLaterDone(Sub() AppFixture.Tap(txtBox))
-        Dim pad = App.WaitForForm(Of frmInNumber)()
-        App.OnUi(Sub()
-                     pad.txtNumber.Text = sValue
-                     AppFixture.Tap(pad.btnEnter)
-                 End Sub)
-        Assert.True(oDone.WaitOne(10000))
+        App.Pad(txtBox, sValue)
         Assert.True(App.WaitFor(Function() txtBox.Text = sValue), sValue)
     End Sub
 
