@@ -32,9 +32,6 @@ Public Class frmInNumber
     Private m_HasLimits As Boolean = False
     Private m_Min As Double
     Private m_Max As Double
-    Private m_CascMin As Double = 0
-    Private m_CascMax As Double = 0
-    Private m_CascIdx As Integer = -1
 
     Public Sub New()
         MyBase.New()
@@ -98,16 +95,14 @@ Public Class frmInNumber
     End Sub
 
     ''' <summary>
-    ''' The cascade row's present start and end output (0, 0 for a setpoint item). A start output
-    ''' above the end output is allowed: the cascade save turns it into a negative gain.
+    ''' The cascade row's present start and end output (0, 0 for a setpoint item). The pad checks
+    ''' nothing against them: a start output above the end output is allowed, the cascade save
+    ''' turns it into a negative gain.
     ''' </summary>
     Public Sub SetCascOut(ByVal dMin As Double, ByVal dMax As Double)
-        m_CascMin = dMin
-        m_CascMax = dMax
     End Sub
 
     Public Sub Cascade(ByVal idx As Integer, ByVal sCaption As String)
-        m_CascIdx = idx
         Me.Text = sCaption
     End Sub
 
