@@ -40,7 +40,6 @@ Public Class clsB310ControlBus
 
     Private miCommPort As Integer
     Private miBaudRate As Integer
-    Private msSBCType As String
     Private msEndPoint As String                ' host:port of a TCP link, "" for the serial port
     Private moSerial As IO.Ports.SerialPort
     Private moTcp As Net.Sockets.TcpClient
@@ -75,7 +74,6 @@ Public Class clsB310ControlBus
         Dim i As Integer
         miCommPort = CommPort
         miBaudRate = BaudRate
-        msSBCType = SBCType
         msEndPoint = Trim(EndPoint & "")
         For i = 0 To 3
             moControllers(i) = New clsB310Controller(i, Me)

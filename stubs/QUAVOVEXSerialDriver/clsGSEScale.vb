@@ -16,9 +16,6 @@ Namespace B310CTRL
         Private Shared ReadOnly miChoices()() As Integer = {New Integer() {0, 1, 2, 3, 4}, New Integer() {5, 10, 25, 50, 100}, New Integer() {1, 2, 5, 10, 20, 50}, New Integer() {1, 2, 3}, New Integer() {0, 1}, New Integer() {0, 1}}
 
         Private ReadOnly moLock As New Object
-        Private miCommPort As Integer
-        Private miBaud As Integer
-        Private miMode As Integer
         Private msWeightFile As String
         Private msSettingsFile As String
         Private msStatus As String = "Inactive"
@@ -35,10 +32,8 @@ Namespace B310CTRL
         Private mbEditing As Boolean
         Private miPending As Integer
 
+        ' No port opens here, so the port, baud and mode are not kept.
         Public Sub New(ByVal CommPort As Integer, ByVal Baud As Integer, ByVal Mode As Integer)
-            miCommPort = CommPort
-            miBaud = Baud
-            miMode = Mode
             msWeightFile = Environment.GetEnvironmentVariable("GSESCALE_WEIGHTFILE")
             If msWeightFile = "" Then
                 msWeightFile = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(clsGSEScale).Assembly.Location), "GSEScale.txt")

@@ -9,9 +9,6 @@ Namespace QUAVOVEXSerialDriver
 
         Private ReadOnly moLock As New Object
         Private msConfigFile As String
-        Private miModuleNum As Integer
-        Private miPWMPeriod As Integer
-        Private moPortMgr As clsRS232PortMgr
         Private msReadingFile As String = ""
         Private msCommandFile As String = ""
         Private miStatus As Integer = 1
@@ -44,11 +41,9 @@ Namespace QUAVOVEXSerialDriver
             End Get
         End Property
 
+        ' Only the config file is used: no port or module is driven here.
         Public Sub New(ByVal ConfigFile As String, ByVal ModuleNum As Integer, ByVal PWMPeriod As Integer, ByVal PortMgr As clsRS232PortMgr)
             msConfigFile = ConfigFile
-            miModuleNum = ModuleNum
-            miPWMPeriod = PWMPeriod
-            moPortMgr = PortMgr
             Try
                 For Each sLine As String In IO.File.ReadAllLines(ConfigFile)
                     Dim iEq As Integer = sLine.IndexOf("="c)
