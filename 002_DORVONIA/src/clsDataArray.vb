@@ -120,7 +120,7 @@ Class clsDataArray
                     If idx < 0 Then
                         idx = idx + UBound(masDataArray) + 1
                     End If
-                    idxOld = miLogPosition - ((UBound(masDataArray) + 1 - i) \ inc)
+                    idxOld = miLogPosition - ((UBound(masDataArray) + inc - i) \ inc)
                     If idxOld < 0 Then
                         idxOld = idxOld + UBound(masDataArray) + 1
                     End If

@@ -48,6 +48,18 @@ Public Class TrendTests
     End Sub
 
     <Fact>
+    Public Sub ShorterSampleRateKeepsTheNewestSamples()
+        Assert.True(App.WaitFor(Function() Enumerable.Range(1, 6).All(Function(i) gobjLogger.GetLoggerData(0, 1, i * 5) = "37.0"), 60), "37 logged")
+        ' 5 s to 10 s and back: each 10 s sample stands twice, the newest too (no "No Data" gap).
+        Dim asData As String() = App.OnUi(Function()
+                                              gobjLogger.SetLogInterval(0, 1, 10)
+                                              gobjLogger.SetLogInterval(0, 1, 5)
+                                              Return {gobjLogger.GetLoggerData(0, 1, 5), gobjLogger.GetLoggerData(0, 1, 10)}
+                                          End Function)
+        Assert.Equal({"37.0", "37.0"}, asData)
+    End Sub
+
+    <Fact>
     Public Sub PenSettingsAreStoredAndKeptAfterReopeningAndRestart()
         Dim sOld As String = IO.File.ReadAllText(sCfg)
         Try
