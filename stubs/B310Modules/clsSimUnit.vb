@@ -210,6 +210,8 @@ Public Class clsSimUnit
                 Case CMD_CAL
                     If oMod.ModType <> 8 Then Exit Select
                     oMod.CalBytes = abData
+                    ' A module keeps its calibration in registers 17-28, where the library reads it
+                    Array.Copy(abData, 0, oMod.Regs, 17, Math.Min(abData.Length, 12))
                     Console.WriteLine(Now.ToString("HH:mm:ss") & " calibration received: " & oMod.Describe())
                     Return Frame(iUnit, iSlot, bCmd, Nothing)
                 Case CMD_REGS

@@ -245,6 +245,9 @@ Public Class CalibTests
             ' The six values reach the opto pH module (IMax, IMin, dpH, pH0 x100, Cal T, Comp T x10).
             Dim oMod = App.Unit.FindModule(0, 8)
             Assert.True(App.WaitFor(Function() oMod.CalBytes IsNot Nothing AndAlso Enumerable.Range(0, 6).Select(Function(i) oMod.CalBytes(2 * i) + 256 * oMod.CalBytes(2 * i + 1)).SequenceEqual({1250, 200, 100, 710, 20, 365})))
+            ' The module keeps them: its registers read back (register panel, configuration save) give the six.
+            Dim oHdw = App.OnUi(Function() objController(0).HdwModules(8))
+            Assert.True(App.WaitFor(Function() {oHdw.OptopHCalParam1, oHdw.OptopHCalParam2, oHdw.OptopHCalParam3, oHdw.OptopHCalParam4, oHdw.OptopHCalParam5, oHdw.OptopHCalParam6}.SequenceEqual({1250, 200, 100, 710, 20, 365})), "registers")
         Finally
             SyncLock App.Boxes
                 App.Boxes.RemoveAll(Function(b) b.Contains("CompT value"))
