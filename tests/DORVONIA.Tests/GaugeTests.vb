@@ -95,6 +95,18 @@ Public Class GaugeTests
     End Sub
 
     <Fact>
+    Public Sub ManualSetpointIsTheWholeOutputOfADOLoop()
+        Dim g = Open(5)
+        Try
+            App.OnUi(Sub() AppFixture.Tap(g.cmdManual))
+            App.Pad(g.txtSetpoint, "30")
+            Assert.True(App.WaitFor(Function() goLoops(0, 5).OutPercent = 30 And g.lblOut2.Text = "30.0"))
+        Finally
+            App.OnUi(Sub() AppFixture.Tap(g.cmdOFF))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SetpointAndDisplayLimitsStandAfterReopening()
         Dim g = Open(6)
         App.Pad(g.txtSetHigh, "11")

@@ -25,7 +25,7 @@ Public Class clsLoopConfig
     Public Property OutputModuleB As Integer = 255
     Public Property OutputBDevice As Integer = 255
     Public Property OutputTypeB As Integer = 0
-    Public Property OutputMult As Single = 1
+    Public Property OutputMult As Single = 100
     Public Property AuxOutputModule As Integer = 255
     Public Property AuxOutputDevice As Integer = 255
     Public Property AuxOutType As Integer = 0
