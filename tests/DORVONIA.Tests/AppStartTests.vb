@@ -39,6 +39,14 @@ Public Class AppStartTests
         SecMenu(Function() App.Main.btnLogOff)
         Assert.Equal(PL_NONE, App.OnUi(Function() CurrentPrivilegeLevel))
         Assert.False(App.OnUi(Function() App.Main.btnSetup.Enabled))
+        ' As at start: security on, nobody logged on yet and the level still 0. Cancel is a refusal.
+        App.OnUi(Sub()
+                     CurrentPrivilegeLevel = PL_ADMIN
+                     App.Main.SetMainButtonEnable(True)
+                 End Sub)
+        LogOn(Nothing, Nothing)
+        Assert.Equal(PL_NONE, App.OnUi(Function() CurrentPrivilegeLevel))
+        Assert.False(App.OnUi(Function() App.Main.btnSetup.Enabled))
 
         LogOn("OPER1", "wrong")
         Assert.True(App.WaitFor(Function() App.BoxesSeen().Any(Function(s) s.Contains("Invalid user name or password"))))
@@ -47,6 +55,10 @@ Public Class AppStartTests
 
         LogOn("OPER1", "pw1")
         Assert.True(App.WaitFor(Function() CurrentPrivilegeLevel = PL_OPER))
+        Assert.True(App.OnUi(Function() App.Main.btnCal.Enabled))
+        ' A logged-on user who cancels a later log-on keeps the level.
+        LogOn(Nothing, Nothing)
+        Assert.Equal(PL_OPER, App.OnUi(Function() CurrentPrivilegeLevel))
         Assert.True(App.OnUi(Function() App.Main.btnCal.Enabled))
 
         SecMenu(Function() App.Main.btnChgPW)
@@ -71,23 +83,25 @@ Public Class AppStartTests
     End Sub
 
     ' The security button (shown while security is on) opens the menu of log on, log off and
-    ' change password; the chosen entry starts without waiting for the dialog it may open.
-    Private Sub SecMenu(ByVal fEntry As Func(Of Button))
+    ' change password; the chosen entry starts without waiting for the dialog it may open (the
+    ' event returned is set once the tap has returned).
+    Private Function SecMenu(ByVal fEntry As Func(Of Button)) As ManualResetEvent
         Assert.True(App.WaitFor(Function() App.Main.btnSec.Visible))
         App.OnUi(Sub() If Not fEntry.Invoke().Visible Then AppFixture.Tap(App.Main.btnSec))
-        App.OnUiLater(Sub() AppFixture.Tap(fEntry.Invoke()))
-    End Sub
+        Return App.OnUiLaterDone(Sub() AppFixture.Tap(fEntry.Invoke()))
+    End Function
 
+    ' Logs on as sUser, or cancels the log-on when sUser is Nothing.
     Private Sub LogOn(ByVal sUser As String, ByVal sPW As String)
-        SecMenu(Function() App.Main.btnLogOn)
+        Dim oDone = SecMenu(Function() App.Main.btnLogOn)
         Dim kbd = App.WaitForForm(Of frmkbd)()
         Assert.NotNull(kbd)
         App.OnUi(Sub()
                      kbd.txtField(0).Text = sUser
                      kbd.txtField(1).Text = sPW
-                     AppFixture.Tap(kbd.btnEnter)
+                     AppFixture.Tap(If(sUser Is Nothing, kbd.btnCancel, kbd.btnEnter))
                  End Sub)
-        App.WaitFor(Function() Not kbd.Visible)
+        Assert.True(oDone.WaitOne(10000))
     End Sub
 
     <Fact>

@@ -257,7 +257,8 @@ Partial Module Module1
 
     ''' <summary>
     ''' Asks for user name and password (frmkbd) and logs the user on. A wrong name or password is
-    ''' refused: nobody stays logged on and the protected buttons stay off.
+    ''' refused: nobody stays logged on and the protected buttons stay off. Cancel keeps a logged-on
+    ''' user's level; with nobody logged on it leaves the program as a refusal does.
     ''' </summary>
     Public Sub DoLogonDialog()
         Dim kbdForm As New frmkbd
@@ -268,7 +269,11 @@ Partial Module Module1
             kbdForm.Logon = True
             kbdForm.SetExistingValue("Log On", "")
             kbdForm.ShowDialog()
-            If kbdForm.Cancel Then Exit Sub
+            If kbdForm.Cancel Then
+                If gSecurityObj.CurrentUser Is Nothing Then CurrentPrivilegeLevel = PL_NONE
+                If gSecurityObj.CurrentUser Is Nothing And Not MainForm Is Nothing Then MainForm.SetMainButtonEnable(False)
+                Exit Sub
+            End If
             oUser = gSecurityObj.Logon(kbdForm.UserName, kbdForm.Password)
             LogOffTimer = 0
             If oUser Is Nothing Then
