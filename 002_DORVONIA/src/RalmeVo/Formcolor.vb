@@ -12,7 +12,8 @@ Namespace RalmeVo
 Public Class Formcolor
     Inherits System.Windows.Forms.Form
 
-    Private Shared ReadOnly ModeNames() As String = {"OFF", "AUTO", "MANUAL", "FOAM", "WET ON", "WET OFF", "O2 ENRH", "4GAS", "SPARGE", _
+    ' Off, Auto and Manual are the keys of their texts in the chosen language (RM.Rs).
+    Private Shared ReadOnly ModeNames() As String = {"OFF", "AUTO", "MAN", "FOAM", "WET ON", "WET OFF", "O2 ENRH", "4GAS", "SPARGE", _
         "NOA", "COA", "ON", "LVL2 DRY", "LVL3 WET", "NH3OA", "MIX", "O2N2", "NOASPG", "COASPG", "VOLADD", "VOLHRV"}
 
     Friend WithEvents lvLoops As ListView
@@ -88,7 +89,13 @@ Public Class Formcolor
                     .SubItems(2).Text = FormatDecimal(m_UnitNumber, iLp, oLoop.SetPoint)
                     .SubItems(3).Text = oLoop.Units
                     iMode = oLoop.ControlMode
-                    If iMode >= 0 And iMode <= UBound(ModeNames) Then .SubItems(4).Text = ModeNames(iMode) Else .SubItems(4).Text = CStr(iMode)
+                    If iMode >= 0 And iMode <= 2 Then
+                        .SubItems(4).Text = RM.Rs(ModeNames(iMode))
+                    ElseIf iMode >= 0 And iMode <= UBound(ModeNames) Then
+                        .SubItems(4).Text = ModeNames(iMode)
+                    Else
+                        .SubItems(4).Text = CStr(iMode)
+                    End If
                 End With
                 iRow += 1
             Next

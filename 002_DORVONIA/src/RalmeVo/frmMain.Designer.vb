@@ -503,7 +503,7 @@ Partial Class frmMain
         '
         'frmMain
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(794, 585)
         Me.ControlBox = False
         Me.Controls.Add(Me.picHtrOff)

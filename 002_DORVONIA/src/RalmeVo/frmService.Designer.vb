@@ -1448,7 +1448,7 @@ Partial Class frmService
         Me.Controls.Add(Me.grpGasMix)
         Me.Controls.Add(Me.grpFSPumps)
         Me.Font = New System.Drawing.Font("Arial", 12.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "frmService"
         Me.grpFSPumps.ResumeLayout(False)
         Me.grpGasMix.ResumeLayout(False)
