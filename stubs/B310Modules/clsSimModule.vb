@@ -97,7 +97,7 @@ Public Class clsSimModule
         Select Case ModType
             Case 0
                 If Outputs.Length >= 36 Then
-                    sb.Append(" heat FPWM0=" & Word(0) & "/1023 DOUT=" & Outputs(2))
+                    sb.Append(" FPWM0=" & Word(0) & "/1023 DOUT=" & Outputs(2))
                     For ch As Integer = 2 To 9
                         sb.Append(" SPWM" & ch & "=" & Word(4 + (ch - 2) * 4 + 2) & "/" & Word(4 + (ch - 2) * 4))
                     Next
