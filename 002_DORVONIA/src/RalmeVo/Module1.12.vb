@@ -262,24 +262,20 @@ Partial Module Module1
     ''' </summary>
     Public Sub DoLogonDialog()
         Dim kbdForm As New frmkbd
-        Dim oUser As clsUserInfo
+        Dim oUser As clsUserInfo = Nothing
         Try
             If gSecurityObj Is Nothing Then Exit Sub
             kbdForm.Visible = False
             kbdForm.Logon = True
             kbdForm.SetExistingValue("Log On", "")
             kbdForm.ShowDialog()
-            If kbdForm.Cancel Then
-                If gSecurityObj.CurrentUser Is Nothing Then CurrentPrivilegeLevel = PL_NONE
-                If gSecurityObj.CurrentUser Is Nothing And Not MainForm Is Nothing Then MainForm.SetMainButtonEnable(False)
-                Exit Sub
-            End If
-            oUser = gSecurityObj.Logon(kbdForm.UserName, kbdForm.Password)
+            If kbdForm.Cancel And gSecurityObj.CurrentUser IsNot Nothing Then Exit Sub
+            If Not kbdForm.Cancel Then oUser = gSecurityObj.Logon(kbdForm.UserName, kbdForm.Password)
             LogOffTimer = 0
             If oUser Is Nothing Then
                 CurrentPrivilegeLevel = PL_NONE
                 If Not MainForm Is Nothing Then MainForm.SetMainButtonEnable(False)
-                MsgBox("Invalid user name or password - not logged on", MsgBoxStyle.OkOnly, "Vessora Security System")
+                If Not kbdForm.Cancel Then MsgBox("Invalid user name or password - not logged on", MsgBoxStyle.OkOnly, "Vessora Security System")
             Else
                 CurrentPrivilegeLevel = oUser.PrivilegeLevel
                 If Not MainForm Is Nothing Then MainForm.SetMainButtonEnable(True)
