@@ -162,6 +162,15 @@ Public Class AppFixture
     End Function
 
     ''' <summary>
+    ''' Sets (or, with Nothing, removes) one reading of the stand-in's inputs file.
+    ''' </summary>
+    Public Sub SetInput(ByVal sKey As String, ByVal sValue As String)
+        Dim lines = IO.File.ReadAllLines(Inputs).Where(Function(s) Not s.StartsWith(sKey & "=")).ToList()
+        If sValue IsNot Nothing Then lines.Add(sKey & "=" & sValue)
+        IO.File.WriteAllLines(Inputs, lines)
+    End Sub
+
+    ''' <summary>
     ''' Waits up to iSeconds for cond (checked on the UI thread).
     ''' </summary>
     Public Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean

@@ -56,12 +56,6 @@ Public Class CalibTests
         End Try
     End Sub
 
-    Private Sub SetInput(ByVal sKey As String, ByVal sValue As String)
-        Dim lines = IO.File.ReadAllLines(App.Inputs).Where(Function(s) Not s.StartsWith(sKey & "=")).ToList()
-        If sValue IsNot Nothing Then lines.Add(sKey & "=" & sValue)
-        IO.File.WriteAllLines(App.Inputs, lines)
-    End Sub
-
     Private Function Cfg(ByVal iLp As Integer, ByVal sKey As String) As String
         Return App.OnUi(Function() GetDBValue(0, iLp, sKey))
     End Function
@@ -138,10 +132,10 @@ Public Class CalibTests
         Dim c = Open()
         Assert.Equal({"DO", "pH-Std"}, App.OnUi(Function() c.ListBox1.Items.Cast(Of frmCalib.LpItems).Select(Function(i) i.LoopName).ToArray()))
         Pick(c, "pH-Std")
-        SetInput("ph_freq", "400")
+        App.SetInput("ph_freq", "400")
         Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "400" And c.txtOffset.Text = "5100" And c.txtZStd.Text = "7" And c.txtSlope.Text = "-0.00175" And
                                     c.txtCV.Text = "15.23" And Math.Abs(goLoops(0, 6).CurrValue - 15.225) < 0.001))
-        SetInput("ph_freq", Nothing)
+        App.SetInput("ph_freq", Nothing)
     End Sub
 
     <Fact>
@@ -165,11 +159,11 @@ Public Class CalibTests
         Dim c = Open()
         Pick(c, "DO")
         Try
-            SetInput("do_freq", "5200")
+            App.SetInput("do_freq", "5200")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "5200"))
             App.Pad(c.txtZero, "0")
             App.OnUi(Sub() AppFixture.Tap(c.cmdZero))
-            SetInput("do_freq", "7200")
+            App.SetInput("do_freq", "7200")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "7200"))
             App.Pad(c.txtSpan, "100")
             App.OnUi(Sub() AppFixture.Tap(c.cmdSpan))
@@ -193,7 +187,7 @@ Public Class CalibTests
                          FillUnitIni(0)
                          SendFileDBtoDLL(0, 5)
                      End Sub)
-            SetInput("do_freq", Nothing)
+            App.SetInput("do_freq", Nothing)
         End Try
     End Sub
 
@@ -203,7 +197,7 @@ Public Class CalibTests
         Dim c = Open()
         Try
             Pick(c, "GasFlo")
-            SetInput("tmfc1", "0.5")
+            App.SetInput("tmfc1", "0.5")
             Assert.True(App.WaitFor(Function() c.lblRawCnt.Text = "5"))
             App.Pad(c.txtZero, "0")
             App.OnUi(Sub() AppFixture.Tap(c.cmdZero))
@@ -218,7 +212,7 @@ Public Class CalibTests
                          SaveDBValue(0, 7, "InputOffset", "0", True)
                          SendFileDBtoDLL(0, 7)
                      End Sub)
-            SetInput("tmfc1", Nothing)
+            App.SetInput("tmfc1", Nothing)
         End Try
     End Sub
 

@@ -194,11 +194,19 @@ Public Class GaugeTests
 
     <Fact>
     Public Sub ResetTotalZeroesThePumpTotal()
+        ' Temp has no flow rate and shows no total; GasFlo totals its TMFC flow.
         Dim g = Open(1)
-        Assert.True(App.WaitFor(Function() g.cmdRstTotal.Visible And goLoops(0, 1).PumpTotalFlowRate > 0))
-        App.OnUi(Sub() AppFixture.Tap(g.cmdRstTotal))
-        Assert.True(App.OnUi(Function() goLoops(0, 1).PumpTotalFlowRate) < 1)
-        Assert.Equal("0", App.Cfg(1, "TotalFlowRate"))
+        Assert.False(App.OnUi(Function() g.txtTotal.Visible Or g.cmdRstTotal.Visible))
+        App.SetInput("tmfc1", "1")
+        Try
+            g = Open(7)
+            Assert.True(App.WaitFor(Function() g.cmdRstTotal.Visible And goLoops(0, 7).PumpTotalFlowRate > 0))
+            App.OnUi(Sub() AppFixture.Tap(g.cmdRstTotal))
+            Assert.True(App.OnUi(Function() goLoops(0, 7).PumpTotalFlowRate) < 1)
+            Assert.Equal("0", App.Cfg(7, "TotalFlowRate"))
+        Finally
+            App.SetInput("tmfc1", Nothing)
+        End Try
     End Sub
 
     <Fact>

@@ -31,8 +31,8 @@ Public Class SetupHardwareTests
                 Assert.Contains(sLine, sCfg)
             Next
             Assert.Contains("ScaleOption=1", IO.File.ReadAllText(sActive & "CalibrationBackup0.dat"))
-            ' A loop whose output the save doesn't scale (DO) passes it on whole.
-            Assert.Equal({"100", "100"}, {App.Cfg(5, "OutputMult"), CStr(App.OnUi(Function() goLoops(0, 5).OutputMult))})
+            ' A loop whose output the save doesn't scale (DO) passes it on whole and has no flow to total.
+            Assert.Equal({"100", "100", "0"}, {App.Cfg(5, "OutputMult"), CStr(App.OnUi(Function() goLoops(0, 5).OutputMult)), App.Cfg(5, "CalFlowRate")})
             Assert.Equal(300, App.OnUi(Function() objController(0).GasMixCycleTime))
             Assert.Equal(60, App.OnUi(Function() objController(0).GasMixOffTime))
         Finally

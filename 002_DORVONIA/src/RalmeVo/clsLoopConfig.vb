@@ -32,7 +32,7 @@ Public Class clsLoopConfig
     Public Property Primary1 As Integer = 0
     Public Property CalSpanGain As Single = 1
     Public Property ZeroStandard As Single = 0
-    Public Property CalFlowRate As Double = 0.016667
+    Public Property CalFlowRate As Double = 0
     Public Property TotalFlowRate As Double = 0
     Public Property FilterBand As Single = 0
     Public Property FilterGain As Single = 0
