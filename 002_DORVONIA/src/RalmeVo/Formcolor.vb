@@ -89,13 +89,7 @@ Public Class Formcolor
                     .SubItems(2).Text = FormatDecimal(m_UnitNumber, iLp, oLoop.SetPoint)
                     .SubItems(3).Text = oLoop.Units
                     iMode = oLoop.ControlMode
-                    If iMode >= 0 And iMode <= 2 Then
-                        .SubItems(4).Text = RM.Rs(ModeNames(iMode))
-                    ElseIf iMode >= 0 And iMode <= UBound(ModeNames) Then
-                        .SubItems(4).Text = ModeNames(iMode)
-                    Else
-                        .SubItems(4).Text = CStr(iMode)
-                    End If
+                    If iMode >= 0 And iMode <= UBound(ModeNames) Then .SubItems(4).Text = If(iMode <= 2, RM.Rs(ModeNames(iMode)), ModeNames(iMode)) Else .SubItems(4).Text = CStr(iMode)
                 End With
                 iRow += 1
             Next
