@@ -15,7 +15,7 @@ Public Class AlarmTests
     End Sub
 
     Private Sub SetTemp(ByVal sValue As String)
-        IO.File.WriteAllText(App.Inputs, Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(App.Inputs), "rtd_c=[^\n]*", "rtd_c=" & sValue))
+        App.SetInput("rtd_c", sValue)
     End Sub
 
     ' The lines of an alarm file, read on the UI thread that writes it.

@@ -110,7 +110,8 @@ Public Class CalibTests
                      EngMaintMode = False
                      MaintKeyFile = ""
                  End Sub)
-        If IO.Directory.Exists(App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder") Then IO.Directory.Delete(App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder", True)
+        Dim sDir = App.WriteDrive & "USB" & IO.Path.DirectorySeparatorChar & "MaintFolder"
+        If IO.Directory.Exists(sDir) Then IO.Directory.Delete(sDir, True)
     End Sub
 
     ' The scale stand-in's load cell reads sRaw. With bFresh a scale an earlier test left is opened

@@ -135,7 +135,7 @@ Public Class CascadeTests
     End Sub
 
     Private Sub SetRtd(ByVal sCelsius As String)
-        IO.File.WriteAllText(App.Inputs, System.Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(App.Inputs), "rtd_c=[0-9.]+", "rtd_c=" & sCelsius))
+        App.SetInput("rtd_c", sCelsius)
     End Sub
 
     ' Puts a loop's cascade and setpoint back as the unit's default file has them.

@@ -24,7 +24,7 @@ Public Class TrendTests
                          f.cboLoop.SelectedIndex = f.cboLoop.Items.IndexOf("Temp")
                      End Sub)
             ' The last half minute logged at 37 (an earlier test's excursion may still be in it).
-            Assert.True(App.WaitFor(Function() Enumerable.Range(1, 6).All(Function(i) gobjLogger.GetLoggerData(0, 1, i * 5) = "37.0"), 60), "37 logged")
+            Assert.True(App.WaitFor(AddressOf LastHalfMinuteAt37, 60), "37 logged")
             Dim dChange As Date = Now
             SetRtd("45.0")
             Assert.True(App.WaitFor(Function() gobjLogger.GetLoggerData(0, 1, 5) = "45.0", 20), "45 logged")
@@ -49,7 +49,7 @@ Public Class TrendTests
 
     <Fact>
     Public Sub ShorterSampleRateKeepsTheNewestSamples()
-        Assert.True(App.WaitFor(Function() Enumerable.Range(1, 6).All(Function(i) gobjLogger.GetLoggerData(0, 1, i * 5) = "37.0"), 60), "37 logged")
+        Assert.True(App.WaitFor(AddressOf LastHalfMinuteAt37, 60), "37 logged")
         ' 5 s to 10 s and back: each 10 s sample stands twice, the newest too (no "No Data" gap).
         Dim asData As String() = App.OnUi(Function()
                                               gobjLogger.SetLogInterval(0, 1, 10)
@@ -110,8 +110,13 @@ Public Class TrendTests
         Assert.True(App.WaitFor(Function() txtBox.Text = sValue), sValue)
     End Sub
 
+    ' The last half minute of the Temp loop was logged at 37 (6 samples, 5 s apart).
+    Private Function LastHalfMinuteAt37() As Boolean
+        Return Enumerable.Range(1, 6).All(Function(i) gobjLogger.GetLoggerData(0, 1, i * 5) = "37.0")
+    End Function
+
     Private Sub SetRtd(ByVal sValue As String)
-        IO.File.WriteAllText(App.Inputs, System.Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(App.Inputs), "rtd_c=.*", "rtd_c=" & sValue))
+        App.SetInput("rtd_c", sValue)
     End Sub
 
     ' Puts the CONTROL file, the pen, the loops' intervals and trend ranges and the screen back.
