@@ -1286,8 +1286,8 @@ Public Class clsB310HdwModule
     End Sub
 
     ''' <summary>
-    ''' Dispose only drops the mutex reference. After that, the members that check mMutex for
-    ''' Nothing return their default values.
+    ''' Dispose closes the mutex and drops its reference. After that, the members that check mMutex
+    ''' for Nothing return their default values.
     ''' </summary>
     Friend Sub Dispose() Implements System.IDisposable.Dispose
         Dispose(True)
@@ -1303,6 +1303,7 @@ Public Class clsB310HdwModule
         End If
 
         If Not mMutex Is Nothing Then
+            mMutex.Close()
             mMutex = Nothing
         End If
     End Sub
@@ -1783,7 +1784,7 @@ Public Class clsB310HdwModule
 
             If miModType = 0 Then
                 ' Base Power Module 
-                If Index >= 2 And Index < 10 And mbOutOverrides(Index) = False Then
+                If Index >= 2 And Index < 10 AndAlso mbOutOverrides(Index) = False Then
                     mMutex.WaitOne()
                     mabOutput(((Index - 2) * 4) + 4) = CByte(iPer Mod 256)
                     mabOutput(((Index - 2) * 4) + 5) = CByte(iPer \ 256)
@@ -1793,14 +1794,14 @@ Public Class clsB310HdwModule
                 End If
             ElseIf miModType = 3 Then
                 ' Gas Mix Support Module
-                If Index >= 0 And Index < 4 And mbOutOverrides(Index) = False Then
+                If Index >= 0 And Index < 4 AndAlso mbOutOverrides(Index) = False Then
                     mMutex.WaitOne()
                     mabOutput(Index * 4) = CByte(iPer Mod 256)
                     mabOutput(Index * 4 + 1) = CByte(iPer \ 256)
                     mabOutput(Index * 4 + 2) = CByte(iDur Mod 256)
                     mabOutput(Index * 4 + 3) = CByte(iDur \ 256)
                     mMutex.ReleaseMutex()
-                ElseIf (Index >= 4 And Index < 8) And (UBound(mabOutput) = 31) And mbOutOverrides(Index) = False Then
+                ElseIf (Index >= 4 And Index < 8) And (UBound(mabOutput) = 31) AndAlso mbOutOverrides(Index) = False Then
                     mMutex.WaitOne()
                     mabOutput(Index * 4) = CByte(iPer Mod 256)
                     mabOutput(Index * 4 + 1) = CByte(iPer \ 256)
@@ -1809,7 +1810,7 @@ Public Class clsB310HdwModule
                     mMutex.ReleaseMutex()
                 End If
             ElseIf miModType = 6 Then
-                If Index >= 0 And Index < 16 And mbOutOverrides(Index) = False Then
+                If Index >= 0 And Index < 16 AndAlso mbOutOverrides(Index) = False Then
                     mMutex.WaitOne()
                     mabOutput(Index * 4) = CByte(iPer Mod 256)
                     mabOutput(Index * 4 + 1) = CByte(iPer \ 256)
