@@ -1419,9 +1419,14 @@ Public Class clsB310Loop
         End Get
         Set(ByVal Value As String)
 
-            msSerConfigFile = Value
-            ' Changing the file rebuilds the serial driver at once.
-            UpdateSerialDriver()
+            mMutex.WaitOne()
+            Try
+                msSerConfigFile = Value
+                ' Changing the file rebuilds the serial driver at once.
+                UpdateSerialDriver()
+            Finally
+                mMutex.ReleaseMutex()
+            End Try
 
         End Set
     End Property
@@ -1529,6 +1534,7 @@ Public Class clsB310Loop
 
         Dim InputDevices() As clsB310HdwModule.InpDev
         Dim ResultVal As InType
+        Dim bLocked As Boolean = False
 
         Try
 
@@ -1572,6 +1578,7 @@ Public Class clsB310Loop
             InputDevices = Nothing
 
             mMutex.WaitOne()
+            bLocked = True
 
             ' Asking again for the device already held succeeds with no change; IT_NONE on it
             ' releases it.
@@ -1636,7 +1643,7 @@ Public Class clsB310Loop
 
         Catch Ex As Exception
             If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
-            mMutex.ReleaseMutex()
+            If bLocked Then mMutex.ReleaseMutex()
         End Try
 
     End Function
@@ -1669,6 +1676,7 @@ Public Class clsB310Loop
 
         Dim OutputDevices() As clsB310HdwModule.OutDev
         Dim ResultVal As OutType
+        Dim bLocked As Boolean = False
 
         Try
 
@@ -1715,6 +1723,7 @@ Public Class clsB310Loop
             OutputDevices = Nothing
 
             mMutex.WaitOne()
+            bLocked = True
 
             If miOutAModule = ModNum And miOutADev = DevNum Then
                 If DevType = OutType.OT_NONE Then
@@ -1764,7 +1773,7 @@ Public Class clsB310Loop
 
         Catch Ex As Exception
             If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
-            mMutex.ReleaseMutex()
+            If bLocked Then mMutex.ReleaseMutex()
         End Try
 
     End Function
@@ -1787,6 +1796,7 @@ Public Class clsB310Loop
 
         Dim OutputDevices() As clsB310HdwModule.OutDev
         Dim ResultVal As OutType
+        Dim bLocked As Boolean = False
 
         Try
 
@@ -1808,6 +1818,7 @@ Public Class clsB310Loop
             OutputDevices = Nothing
 
             mMutex.WaitOne()
+            bLocked = True
 
             If miOutBModule = ModNum And miOutBDev = DevNum Then
                 If DevType = OutType.OT_NONE Then
@@ -1846,7 +1857,7 @@ Public Class clsB310Loop
 
         Catch Ex As Exception
             If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
-            mMutex.ReleaseMutex()
+            If bLocked Then mMutex.ReleaseMutex()
         End Try
 
     End Function
@@ -1869,6 +1880,7 @@ Public Class clsB310Loop
 
         Dim OutputDevices() As clsB310HdwModule.OutDev
         Dim ResultVal As OutType
+        Dim bLocked As Boolean = False
 
         Try
 
@@ -1890,6 +1902,7 @@ Public Class clsB310Loop
             OutputDevices = Nothing
 
             mMutex.WaitOne()
+            bLocked = True
 
             If miAuxModule = ModNum And miAuxOutDev = DevNum Then
                 If DevType = OutType.OT_NONE Then
@@ -1927,7 +1940,7 @@ Public Class clsB310Loop
 
         Catch Ex As Exception
             If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
-            mMutex.ReleaseMutex()
+            If bLocked Then mMutex.ReleaseMutex()
         End Try
 
     End Function
@@ -3628,6 +3641,7 @@ Public Class clsB310Loop
             End If
 
         Catch Ex As Exception
+            If Not ActivityLog.Logger Is Nothing Then ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERR, clsQUAVOVEXEventLogger.LogTargets.FILE, Ex.ToString() + " " + Ex.StackTrace)
         End Try
 
     End Sub

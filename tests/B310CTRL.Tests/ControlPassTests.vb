@@ -67,6 +67,14 @@ Public Class ControlPassTests
     End Sub
 
     <Fact>
+    Public Sub DeviceOnTheEmptyModuleSlotIsRefusedAndTheLoopKeepsItsOwn()
+        ' Slot 9 never holds a module.
+        Assert.False(oLoop.AssignInputDev(9, 0, clsB310Loop.InType.IT_ANALOG))
+        Assert.False(oLoop.AssignOutputDevA(9, 0, clsB310Loop.OutType.OT_FPWM))
+        Assert.Equal({0, 0}, {oLoop.InputModule, oLoop.OutputModuleA})
+    End Sub
+
+    <Fact>
     Public Sub SetpointIsHeldWithinItsLimits()
         oLoop.SetPoint = 80
         Assert.Equal(50.0F, oLoop.SetPoint)
