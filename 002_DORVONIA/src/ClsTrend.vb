@@ -18,7 +18,7 @@ Public Class ClsTrend
     Sub dispose()
         Dim i As Integer = 0
         Dim j As Integer = 0
-        For i = 0 To 3
+        For i = 0 To 20
             For j = 0 To 11
                 goTempArry0(i, j) = Nothing
                 goTempArry1(i, j) = Nothing
@@ -26,7 +26,7 @@ Public Class ClsTrend
                 goTempArry3(i, j) = Nothing
             Next j
         Next i
-        For i = 0 To 3
+        For i = 0 To 20
             For j = 0 To 600
                 goArry0(i, j) = Nothing
                 goArry1(i, j) = Nothing
@@ -200,13 +200,17 @@ Public Class ClsTrend
     Sub MoveUp()
         Dim i As Integer = 0
         Dim j As Integer = 0
-        For j = 0 To 19
-            For i = 0 To 148
+        For j = 0 To 20
+            For i = 0 To 599
                 goArry0(j, i) = goArry0(j, (i + 1))
                 goArry1(j, i) = goArry1(j, (i + 1))
                 goArry2(j, i) = goArry2(j, (i + 1))
                 goArry3(j, i) = goArry3(j, (i + 1))
             Next i
+            goArry0(j, 600) = New clsItem
+            goArry1(j, 600) = New clsItem
+            goArry2(j, 600) = New clsItem
+            goArry3(j, 600) = New clsItem
         Next j
     End Sub
     Sub Update()
