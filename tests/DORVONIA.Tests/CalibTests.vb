@@ -218,6 +218,18 @@ Public Class CalibTests
     End Sub
 
     <Fact>
+    Public Sub BackupItemNewToItsSectionButInALaterOneLeavesTheLineBeforeWhole()
+        Dim sFile As String = App.WriteDrive & "Active" & IO.Path.DirectorySeparatorChar & "CalibrationBackup3.dat"
+        IO.File.WriteAllText(sFile, "[Temp]" & vbCrLf & "InputOffset=768" & vbCrLf & "[DO]" & vbCrLf & "CalSpanGain=0.05" & vbCrLf)
+        Try
+            App.OnUi(Sub() SaveCalibrationValue(3, "Temp", "CalSpanGain", "0.002"))
+            Assert.Equal({"768", "0.002", "0.05"}, App.OnUi(Function() {GetCalibrationItem(3, "Temp", "InputOffset"), GetCalibrationItem(3, "Temp", "CalSpanGain"), GetCalibrationItem(3, "DO", "CalSpanGain")}))
+        Finally
+            IO.File.Delete(sFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProbeDataIsCheckedSavedAndSentToTheOptopHModule()
         Dim sOld = Swap(20, OptopH().LpCfgString())
         Try

@@ -159,11 +159,7 @@ Partial Module Module1
                 ' a new line is added to this one.
                 If (ItemBegins = 0) Or (ItemBegins >= NextSection) Then
                     ' Did not find item in this section, append new item to list
-                    If ItemBegins = 0 Then
-                        TextHead = Left(FileText, NextSection - 1)
-                    Else
-                        TextHead = Left(FileText, NextSection - 3)
-                    End If
+                    TextHead = Left(FileText, NextSection - 1)
                     TextTail = Right(FileText, Len(FileText) - NextSection + 1)
                 Else
                     ' Found item header, find end of item
@@ -574,9 +570,11 @@ Partial Module Module1
                             End If
                         Catch ex As Exception
                         End Try
+                        regSubKey.Close()
                     End If
                 Next
             End If
+            regKeyServices.Close()
         End If
 
         GetNetworkCardServiceNames = ret
@@ -627,6 +625,8 @@ Partial Module Module1
                 GetTCPIPParameters = True
             Catch ex As Exception
                 GetTCPIPParameters = False
+            Finally
+                regKeyTCPIP.Close()
             End Try
         Else
             Return False
@@ -664,6 +664,8 @@ Partial Module Module1
             Catch ex As Exception
                 MsgBox(ex.ToString)
                 SetTCPIPParameters = False
+            Finally
+                regKeyTCPIP.Close()
             End Try
         Else
             Return False
