@@ -13,6 +13,7 @@ Partial Module Module1
 #Region "Shut Down Functions and  modules"
 
     Public Function GetNewHisAlarmIndex(ByVal sfile As String) As Integer
+        Dim sreader As StreamReader = Nothing
         Try
 
             Dim ssTemp As String
@@ -20,8 +21,7 @@ Partial Module Module1
             Dim oAlarmStruct As AlarmStruct
             iAIdx = 0
             iCount = 0
-            Dim sreader As StreamReader
-            sreader = New StreamReader(Globals.gsAlmHisFile00)
+            sreader = New StreamReader(sfile)
             ssTemp = sreader.ReadLine
 
             ' The result is one more than the highest idx read, so a file with no records gives 1;
@@ -44,6 +44,7 @@ Partial Module Module1
 
         Catch ex As Exception
 
+            If sreader IsNot Nothing Then sreader.Close()
             VB.MsgBox(ex.Message & ControlChars.CrLf & ControlChars.CrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Module1-GetNewHisAlarmIndex")
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.ERROR_, clsQUAVOVEXEventLogger.LogTargets.MBTCP, ex.Message & ex.StackTrace)
 
@@ -56,6 +57,7 @@ Partial Module Module1
 
         Dim stmpFilename As String
         Dim msFile As String = ""
+        Dim sreader As StreamReader = Nothing
 
         Try
             Select Case iUnit
@@ -75,7 +77,6 @@ Partial Module Module1
             stmpFilename = Mid(sFilename, 1, Len(sFilename) - 3)
             stmpFilename = stmpFilename & "tmp"
             FileCopy(sFilename, stmpFilename)
-            Dim sreader As StreamReader
             sreader = New StreamReader(sFilename)
             Dim oalm() As AlarmStruct
             Dim i As Integer
@@ -120,6 +121,7 @@ Partial Module Module1
 
 
         Finally
+            If sreader IsNot Nothing Then sreader.Close()
         End Try
     End Sub
     Public Function AlarmStructToString(ByVal oStruct As AlarmStruct) As String
