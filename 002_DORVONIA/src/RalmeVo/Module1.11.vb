@@ -1384,15 +1384,17 @@ Partial Module Module1
                         .CascadeGain = 1.4286
                         .CascadeEnable = 1
                     End With
-                    With LoopConfig(O2FloLpNum)
-                        .CascadeFrom = OptDOPumpDev  ' DO loop
-                        .CascadeOffset = 70
-                        .CascadeLowLimit = 0
-                        .CascadeHighLimit = 100
-                        .CascadeLinear = 1
-                        .CascadeGain = 3.33
-                        .CascadeEnable = 1
-                    End With
+                    If O2FloLpNum >= 0 And O2FloLpNum < 32 Then
+                        With LoopConfig(O2FloLpNum)
+                            .CascadeFrom = OptDOPumpDev  ' DO loop
+                            .CascadeOffset = 70
+                            .CascadeLowLimit = 0
+                            .CascadeHighLimit = 100
+                            .CascadeLinear = 1
+                            .CascadeGain = 3.33
+                            .CascadeEnable = 1
+                        End With
+                    End If
                 Else
                     With LoopConfig(GasMixLpNum)
                         .CascadeFrom = OptDOPumpDev  ' DO loop
@@ -1403,7 +1405,7 @@ Partial Module Module1
                         .CascadeGain = 1
                         .CascadeEnable = 1
                     End With
-                    LoopConfig(O2FloLpNum).CascadeFrom = -1
+                    If O2FloLpNum >= 0 And O2FloLpNum < 32 Then LoopConfig(O2FloLpNum).CascadeFrom = -1
                 End If
             End If
         End If
