@@ -29,6 +29,14 @@ Public Class AppStartTests
     End Sub
 
     <Fact>
+    Public Sub SettingMissingFromTextWhoseLastLineHasNoLineBreakReadsNoMatch()
+        ' The start reads its settings with GetString; the search once began again from the top.
+        Dim tRead = Tasks.Task.Run(Function() GetString("Language=English" & vbCrLf & "SCADAMode=1", "SCADATCPPort"))
+        Assert.True(tRead.Wait(5000), "search does not end")
+        Assert.Equal("No match", tRead.Result)
+    End Sub
+
+    <Fact>
     Public Sub LogOnRefusesAWrongPasswordThenLogsOnChangesPasswordAndLogsOffWhenIdle()
         App.CloseDialogs.Remove("frmkbd")
         App.OnUi(Sub()

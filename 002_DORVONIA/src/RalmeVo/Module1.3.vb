@@ -39,6 +39,7 @@ Namespace RalmeVo
                 Dim ctlName As String = ""
                 Dim rec(31) As String
                 Dim jrec() As String
+                Dim UnitNumber As Integer = iUnit
 
                 '** Check to see if the file already exists
                 If Dir(sFile) = "" Then
@@ -313,9 +314,10 @@ Namespace RalmeVo
                     If EQPos = 0 Then
                         Exit Do
                     Else
-                        ' The key is everything from i up to the next "=", so a key only matches
-                        ' when i sits at the start of its line.
+                        ' The key is the text from the last line break before the next "=" up to
+                        ' that "=", so a key that follows a header line is also compared.
                         sTemp = Mid$(TStream, i, EQPos - i)
+                        If InStr(sTemp, vbLf) > 0 Then sTemp = Mid$(sTemp, InStrRev(sTemp, vbLf) + 1)
                         If sTemp = sLabel Then
                             i = EQPos + 1
                             EQPos = InStr(i, TStream, vbCr)
@@ -327,7 +329,7 @@ Namespace RalmeVo
                             i = EQPos
                             Location = InStr(i + 1, TStream, vbCr)
                             If Location = 0 Then
-                                i = 1
+                                Exit Do
                             Else
                                 ' Adding 2 steps over CR and LF. Lines are assumed to end in CRLF,
                                 ' as SaveConfigFile writes them.
@@ -449,12 +451,12 @@ Namespace RalmeVo
             End Try
         End Sub
         ''' <summary>
-        ''' The value saved is the set point read back from the loop object after assignment, not
-        ''' fValue itself.
+        ''' With hardware, the value saved is the set point read back from the loop object after
+        ''' assignment, not fValue itself. Without hardware, fValue is saved.
         ''' </summary>
         Public Sub ChangeSetPoint(ByVal iUnit As Integer, ByVal iLoop As Integer, ByVal fValue As Double)
 
-            Dim fNewSetpoint As Double
+            Dim fNewSetpoint As Double = fValue
 
             Dim sCntrlMethod As String = "Setpoint"
             Try
