@@ -124,9 +124,11 @@ Partial Module Module1
             End If
 
             'save the current calibration values
-            SaveDBValue(iUnit, iLoop, l_sKeys(0), CStr(dValue(0)), False)
-            SaveDBValue(iUnit, iLoop, l_sKeys(1), CStr(dValue(1)), False)
-            SaveDBValue(iUnit, iLoop, l_sKeys(2), CStr(dValue(2)), True)
+            If bHasHdw Then
+                SaveDBValue(iUnit, iLoop, l_sKeys(0), CStr(dValue(0)), False)
+                SaveDBValue(iUnit, iLoop, l_sKeys(1), CStr(dValue(1)), False)
+                SaveDBValue(iUnit, iLoop, l_sKeys(2), CStr(dValue(2)), True)
+            End If
 
             'Update the control.ini values
             lModule = goLoops(iUnit, iLoop).InputModule
@@ -313,13 +315,15 @@ Partial Module Module1
             'Write the totals to database once more than 60 minutes have passed.
             If DateDiff(DateInterval.Minute, dLastTotalUpdate, Now) > 60 Then
                 dLastTotalUpdate = Now()
-                Dim j As Integer
-                ' Only unit 0's loops 0 to 31 are written here, whatever iUnit was passed in.
-                For j = 0 To 31
-                    If goLoops(0, j) IsNot Nothing Then
-                        SaveDBValue(0, j, l_sKey(1), CStr(goLoops(0, j).PumpTotalFlowRate), True)
-                    End If
-                Next j
+                Dim j, u As Integer
+                ' Loops 0 to 31 of every unit are written here, whatever iUnit was passed in.
+                For u = 0 To UBound(goLoops, 1)
+                    For j = 0 To 31
+                        If goLoops(u, j) IsNot Nothing Then
+                            SaveDBValue(u, j, l_sKey(1), CStr(goLoops(u, j).PumpTotalFlowRate), True)
+                        End If
+                    Next j
+                Next u
             End If
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.ltnDebug, clsQUAVOVEXEventLogger.LogTargets.litFile, "End Pump Totalizers")
 
