@@ -611,6 +611,7 @@ Partial Module Module1
 
         Try
             If Dir(sFile, FileAttribute.Normal) <> "" Then
+                sBackfile = Path.ChangeExtension(sFile, ".BAK")
                 FileCopy(sFile, sBackfile)
                 Kill(sFile)
             End If
