@@ -141,9 +141,9 @@ Partial Module Module1
 
             ChangeDspHighLimit(iUnit, iLoop, iHighVal)
             ChangeDspLowLimit(iUnit, iLoop, iLowVal)
-            ' The gas mix period belongs to the unit, not the loop, so creating any loop resets
-            ' the unit's period to 5000.
-            ChangeGasMixPeriod(iUnit, iPeriod)
+            ' The gas mix period belongs to the unit, not the loop, so creating any loop keeps
+            ' the unit's current period.
+            ChangeGasMixPeriod(iUnit, If(bHasHdw, objController(iUnit).GasMixPeriod, iPeriod))
             ChangeIGain(iUnit, iLoop, iGain)
             ChangePGain(iUnit, iLoop, iGain)
             ChangeLoopInputType(iUnit, iLoop, CStr(iLowVal), False)
