@@ -101,13 +101,14 @@ Partial Module Module1
             End If
 
             ' A loop's block runs from its "[nn]" tag up to the next "[". When no "[" follows, as
-            ' for the last block in the file, nothing is written.
+            ' for the last block in the file, the block runs to the end of the file.
             sensor_end = "["
             Loop_start = InStr(1, sAry(0), sLoopSec, CompareMethod.Text)
             ' If the loop tag or key is missing, the file is left unchanged and only the
             ' diagnostic entry above is logged.
             If Loop_start > 0 Then
                 Loop_end = InStr(Loop_start + 1, sAry(0), sensor_end, CompareMethod.Text)
+                If Loop_end = 0 Then Loop_end = Len(sAry(0)) + 1
                 If Loop_end > Loop_start Then
                     ' The file is cut into three parts: text before the block (sAry(1)), the block
                     ' itself (sAry(10)), and everything from the next "[" on (sAry(6)). Only the
@@ -124,6 +125,7 @@ Partial Module Module1
                         sec_end = InStr(sec_start, sAry(10), "=", CompareMethod.Text)
                         If sec_end > sec_start Then
                             s2 = InStr(sec_end + 1, sAry(10), sensor_end, CompareMethod.Text)
+                            If s2 = 0 Then s2 = Len(sAry(10)) + 1
                             If Loop_end > sec_end Then
                                 ' Keeps the block up to and including the first "=" after the key,
                                 ' plus everything from the following CRLF on. For example, block
@@ -636,10 +638,10 @@ Partial Module Module1
             iresult = GetFileHisAlarms(0, 200, aryAlm)
             If iresult > 0 Then
                 For iCntr = 0 To iresult - 1
-                    ' TimeOfAlarm is text in the format SetNewFileAlarm writes. The implicit
+                    ' TimeOfAlarm is text in the format SetNewFileAlarm writes. The invariant-culture
                     ' conversion to Date throws on text it cannot parse, which ends the pass at
                     ' that record.
-                    sDate = aryAlm(iCntr).TimeOfAlarm
+                    sDate = Date.Parse(aryAlm(iCntr).TimeOfAlarm, System.Globalization.DateTimeFormatInfo.InvariantInfo)
                     ' DateDiff by day counts calendar-day boundaries. Records dated 31 or more
                     ' days before today are removed, while those exactly 30 days back are kept.
                     If DateDiff(DateInterval.Day, sDate, Now) > 30 Then
