@@ -61,7 +61,10 @@ Partial Public Class clsDataLogger
         mbDataLoggerFlag = True
         mLogCount += 1
         If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.DebugMessage, B310CTRL.clsQUAVOVEXEventLogger.LogTargets.FileOnly, "DataLogger TimerElapsed")
-        If moLoops Is Nothing Then Exit Sub
+        If moLoops Is Nothing Then
+            mbDataLoggerFlag = False
+            Exit Sub
+        End If
 
         ' Held for the whole pass, so a reset or a LogSeconds read never lands in the middle of an
         ' update.
@@ -403,6 +406,15 @@ Partial Public Class clsDataLogger
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         Dim i As Integer
         Dim l As Integer
+        If Not (mDLogTmr Is Nothing) Then
+            ' Change(-1, -1) stops further callbacks before the timer is disposed. Dispose then
+            ' waits until any tick already running has finished.
+            mDLogTmr.Change(-1, -1)
+            Using tmrDone As New System.Threading.ManualResetEvent(False)
+                If mDLogTmr.Dispose(tmrDone) Then tmrDone.WaitOne()
+            End Using
+            mDLogTmr = Nothing
+        End If
         For l = 0 To UBound(moDataArray)
             For i = 0 To 31
                 moDataArray(l, i).Dispose()
@@ -414,13 +426,7 @@ Partial Public Class clsDataLogger
         moSettings.Dispose()
         moSettings = Nothing
         moLoops = Nothing
-
-        If Not (mDLogTmr Is Nothing) Then
-            ' Change(-1, -1) stops further callbacks before the timer is disposed.
-            mDLogTmr.Change(-1, -1)
-            mDLogTmr.Dispose()
-            mDLogTmr = Nothing
-        End If
+        mMutex.Close()
     End Sub
 
 End Class
