@@ -8,9 +8,9 @@ Public Class clsSecurity
 
     Public Sub New()
         If System.IO.File.Exists(m_File) Then
-            ReadSecurityFile(m_File)
             m_CurrentUser = Nothing
             m_Enabled = True
+            ReadSecurityFile(m_File)
         Else
             Dim defUser As New clsUserInfo("Admin", "ADMIN", 0, True)
             m_Users.Add(defUser, "ADMIN")
@@ -22,7 +22,7 @@ Public Class clsSecurity
     Private Sub ReadSecurityFile(ByVal FilePath As String)
         Dim iBytes As Integer
         Dim bBuff(63) As Byte
-        Dim oRead As IO.FileStream
+        Dim oRead As IO.FileStream = Nothing
         Dim bGood As Boolean = False
 
         Try
@@ -37,14 +37,18 @@ Public Class clsSecurity
 
             Loop While iBytes = 64
             oRead.Close()
-            If Not bGood Then
-                Dim defUser As New clsUserInfo("Admin", "ADMIN", 0, True)
-                m_Users.Add(defUser, "ADMIN")
-                m_CurrentUser = defUser
-                m_Enabled = False
-            End If
         Catch ex As Exception
+            m_Users.Clear()
+            bGood = False
+        Finally
+            If Not oRead Is Nothing Then oRead.Close()
         End Try
+        If Not bGood Then
+            Dim defUser As New clsUserInfo("Admin", "ADMIN", 0, True)
+            m_Users.Add(defUser, "ADMIN")
+            m_CurrentUser = defUser
+            m_Enabled = False
+        End If
     End Sub
     Public Sub WriteSecurityFile()
         Dim oWrite As IO.FileStream
@@ -155,7 +159,7 @@ Public Class clsSecurity
             If m_CurrentUser.PrivilegeLevel <> 0 Then Exit Property
             If Value And Not m_Enabled Then
                 If System.IO.File.Exists(m_BkFile) Then
-                    System.IO.File.Copy(m_BkFile, m_File)
+                    System.IO.File.Copy(m_BkFile, m_File, True)
                     System.IO.File.Delete(m_BkFile)
                     m_Users = Nothing
                     m_Users = New Collection
