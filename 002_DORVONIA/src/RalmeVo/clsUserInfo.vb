@@ -46,10 +46,10 @@ Public Class clsUserInfo
         For i = 0 To 63
             bBuff(i) = &H80
         Next
-        For i = 0 To Len(m_Name) - 1
+        For i = 0 To Math.Min(Len(m_Name), 32) - 1
             bBuff(i) = Asc(Mid$(m_Name, i + 1, 1)) + &H80
         Next
-        For i = 0 To Len(m_PW) - 1
+        For i = 0 To Math.Min(Len(m_PW), 16) - 1
             bBuff(i + 32) = Asc(Mid$(m_PW, i + 1, 1)) + &H80
         Next
         bBuff(48) = m_PL + &H80
