@@ -22,8 +22,8 @@ Public Class frmCGSynoptic
     End Sub
 
     ''' <summary>
-    ''' LpNum is only set here, and this only runs from Load. Tags changed later in UpdateForm do
-    ''' not rebind a gauge until the form loads again.
+    ''' LpNum is only set here. This runs from Load, and again from UpdateForm when it changes
+    ''' the gas gauge tags.
     ''' </summary>
     Private Sub SetupGauges()
         'Goes through all gauges and sets the loop number
@@ -60,6 +60,7 @@ Public Class frmCGSynoptic
     Public Sub UpdateForm()
         Dim Gauge As SynLoop, Index As Integer, GaugeIndex As Integer
         Dim TempName As String, Changed As Boolean = False
+        Dim OldTag As Object = SynLoop4.Tag
 
         ' With more than one TMFC the gas gauges show the mass-flow loops, otherwise the
         ' volume-flow loops. This matches the constructor, which shows the gas-mix picture only
@@ -74,6 +75,9 @@ Public Class frmCGSynoptic
             SynLoop5.Tag = "O2"
             SynLoop6.Tag = "N2"
             SynLoop7.Tag = "CO2"
+        End If
+        If Not colGauges Is Nothing AndAlso Not Object.Equals(OldTag, SynLoop4.Tag) Then
+            SetupGauges()
         End If
 
         ' The gas-mix picture spans x 20–156 and y 48–326, which covers gauges 4–7 (x 21, y
