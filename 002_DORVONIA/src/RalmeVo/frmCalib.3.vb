@@ -58,7 +58,7 @@ Partial Public Class frmCalib
             End If
 
             'disable this text box if calibration has not been done yet.
-            If m_LoopNumber < 32 Then
+            If m_LoopNumber < 32 Or m_LoopNumber = 255 Then
                 Exit Sub
             End If
 
@@ -73,6 +73,7 @@ Partial Public Class frmCalib
             frm.SetExistingValue(sBuf, txtCV.Text)           'caption, current contents
             frm.SetChangeItem(iSENS)                         'item is one of those verified in ValidateChange()
             frm.ShowDialog()
+            frm.Dispose()
             lblFocus.Select()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textZero")
@@ -234,6 +235,7 @@ Partial Public Class frmCalib
       ' The entry dialog clips to 0 to 100, the same range cmdPrbSet checks.
       frm.SetLimits(0, 100)             'values clipped to range
       frm.ShowDialog()
+      frm.Dispose()
       lblFocus.Select()
     Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textIMax")
@@ -261,6 +263,7 @@ Partial Public Class frmCalib
       frm.SetChangeItem(-1)              'item is put in LoopScreen DB
       frm.SetLimits(0, 100)             'values clipped to range
       frm.ShowDialog()
+      frm.Dispose()
       lblFocus.Select()
     Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textIMin")
@@ -288,6 +291,7 @@ Partial Public Class frmCalib
       frm.SetChangeItem(-1)              'item is put in LoopScreen DB
       frm.SetLimits(0, 100)             'values clipped to range
       frm.ShowDialog()
+      frm.Dispose()
       lblFocus.Select()
     Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textdpH")
@@ -316,6 +320,7 @@ Partial Public Class frmCalib
       ' The pH0 range 0 to 14 here matches the check in cmdPrbSet.
       frm.SetLimits(0, 14)             'values clipped to range
       frm.ShowDialog()
+      frm.Dispose()
       lblFocus.Select()
     Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textpH0")
@@ -333,6 +338,7 @@ Partial Public Class frmCalib
     Dim value As Single
     Dim text As String
     Dim kLoop As Int32 = m_LoopNumber
+    If kLoop < 0 Or kLoop > 31 Then Exit Sub
     ' The loop name is read once here and used as the key for every calibration record below.
     Dim Name As String = goLoops(0, kLoop).LpName
 
@@ -633,6 +639,7 @@ Partial Public Class frmCalib
             ' The Cal T range 0 to 80 here matches the check in cmdPrbSet.
             frm.SetLimits(0, 80)             'values clipped to range
             frm.ShowDialog()
+            frm.Dispose()
             lblFocus.Select()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textCalT")
@@ -660,6 +667,7 @@ Partial Public Class frmCalib
             frm.SetExistingValue(sBuf, txtCompT.Text)           'caption, current contents
             frm.SetChangeItem(-1)              'item is put in LoopScreen DB
             frm.ShowDialog()
+            frm.Dispose()
             lblFocus.Select()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Calib-textCompT")
