@@ -162,17 +162,18 @@ Partial Public Class frmCalib
     ''' <summary>
     ''' Edits one byte-wide module register named by the sender's Tag, which holds "address,label",
     ''' for example "12,Sensor Current" gives register 12 and the prompt label "Sensor Current". Any
-    ''' exception, such as a non-numeric address or a failed write, is swallowed and the box keeps
-    ''' whatever text the dialog left in it.
+    ''' exception, such as a non-numeric address or a failed write, is swallowed and the box is set
+    ''' back to its old value.
     ''' </summary>
     Private Sub EditByteRegister(ByVal sender As Object)
+
+        Dim stmp As String = sender.Text
 
         Try
 
             Dim s As String
             Dim I As Integer
             Dim RegNumb As Integer
-            Dim stmp As String
 
             ' Obtain the register Tag and Old Value
             s = sender.Tag
@@ -198,6 +199,7 @@ Partial Public Class frmCalib
             frm.SetLimits(0, 255)
 
             frm.ShowDialog()
+            frm.Dispose()
             ' The module is written only when the text differs from the old value, so cancelling
             ' or re-entering the same value sends nothing.
             If Not sender.Text = stmp Then
@@ -205,7 +207,8 @@ Partial Public Class frmCalib
             End If
 
         Catch ex As Exception
-            ' Do nothing 
+            ' Restore the old value
+            sender.Text = stmp
         End Try
 
     End Sub
@@ -294,12 +297,13 @@ Partial Public Class frmCalib
     ''' </summary>
     Private Sub EditWordRegister(ByVal sender As Object)
 
+        Dim stmp As String = sender.Text
+
         Try
 
             Dim s As String
             Dim I As Integer
             Dim RegNumb As Integer
-            Dim stmp As String
 
             ' Obtain the register Tag and Old Value
             s = sender.Tag
@@ -322,6 +326,7 @@ Partial Public Class frmCalib
             frm.SetLimits(0, 65535)
 
             frm.ShowDialog()
+            frm.Dispose()
             If Not sender.Text = stmp Then
                 ' The boxes hold scaled integers. Params 1-4 are divided by 100, param 5 by 1 and
                 ' param 6 by 10, so "250" in Cal1 sends 2.5 and "35" in Cal6 sends 3.5.
@@ -331,7 +336,8 @@ Partial Public Class frmCalib
 
 
         Catch ex As Exception
-            ' Do nothing 
+            ' Restore the old value
+            sender.Text = stmp
         End Try
 
     End Sub
