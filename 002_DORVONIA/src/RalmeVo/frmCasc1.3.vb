@@ -376,7 +376,7 @@ Partial Public Class frmCasc1
         Dim CascName As String = ""
         Dim PassMin As Double
         Dim PassMax As Double
-        Dim frmPop As frmInNumber
+        Dim frmPop As frmInNumber = Nothing
         idxTo = -1
         Try
             idxFrom = iLpFrom
@@ -482,6 +482,7 @@ Partial Public Class frmCasc1
             MsgBox(e.Message & vbCrLf & vbCrLf & e.StackTrace, MsgBoxStyle.Critical, "ERROR:Cascade-CallNumber")
             If EvLogger Is Nothing = False Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.ERR, B310CTRL.clsQUAVOVEXEventLogger.LogTargets.FILE, e.Message & e.StackTrace)
         Finally
+            If frmPop IsNot Nothing Then frmPop.Dispose()
         End Try
     End Sub
 
