@@ -217,7 +217,7 @@ Partial Public Class frmCasc1
     ''' <summary>
     ''' Only changed cascades are written, one after another, from 1 to 5. The flags are cleared
     ''' only after all five checks return. An exception from SaveCasc therefore leaves every flag
-    ''' set and skips closing the progress window.
+    ''' set, though the progress window is still closed.
     ''' </summary>
     Private Sub SaveAllCascades()
         Dim frm As New frmProgress
@@ -237,35 +237,38 @@ Partial Public Class frmCasc1
         frm.Refresh()
 
         Dim iLp As Integer
-        If bCascDirty(0) Then
-            SaveCasc(1)
-        End If
-        frm.pbProgress.Value = 1
-        frm.Refresh()
+        Try
+            If bCascDirty(0) Then
+                SaveCasc(1)
+            End If
+            frm.pbProgress.Value = 1
+            frm.Refresh()
 
-        If bCascDirty(1) Then
-            SaveCasc(2)
-        End If
-        frm.pbProgress.Value = 2
-        frm.Refresh()
+            If bCascDirty(1) Then
+                SaveCasc(2)
+            End If
+            frm.pbProgress.Value = 2
+            frm.Refresh()
 
-        If bCascDirty(2) Then
-            SaveCasc(3)
-        End If
-        frm.pbProgress.Value = 3
-        frm.Refresh()
+            If bCascDirty(2) Then
+                SaveCasc(3)
+            End If
+            frm.pbProgress.Value = 3
+            frm.Refresh()
 
-        If bCascDirty(3) Then
-            SaveCasc(4)
-        End If
-        frm.pbProgress.Value = 4
-        frm.Refresh()
+            If bCascDirty(3) Then
+                SaveCasc(4)
+            End If
+            frm.pbProgress.Value = 4
+            frm.Refresh()
 
-        If bCascDirty(4) Then
-            SaveCasc(5)
-        End If
+            If bCascDirty(4) Then
+                SaveCasc(5)
+            End If
 
-        frm.Close()
+        Finally
+            frm.Close()
+        End Try
         Me.Refresh()
         For iLp = 0 To 4
             bCascDirty(iLp) = False
