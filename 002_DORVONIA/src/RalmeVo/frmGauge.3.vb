@@ -371,11 +371,12 @@ Partial Public Class frmGauge
             X3 = X1
             X4 = X1
             Y3 = 0
-            Y4 = Y3 + (100 - iValue)
+            Y4 = Y3 + (panel1.Height * iValue) / 100
 
             graph1 = panel1.CreateGraphics
-            ' Only the red line is drawn here, so no earlier drawing is cleared before it.
+            ' The background pen runs from the top down to the red fill's top edge, so earlier fill above it is cleared.
             graph1.DrawLine(pen2, X1, Y1, X2, Y2)
+            graph1.DrawLine(pen, X3, Y3, X4, Y4)
 
             pen2.Dispose()
             pen.Dispose()
