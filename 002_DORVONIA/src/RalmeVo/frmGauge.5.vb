@@ -101,6 +101,9 @@ Partial Public Class frmGauge
                 cmd4Gas.BackColor = clrCmdBack
                 cmd4Gas.ForeColor = clrCmdFore
                 cmd4Gas.Enabled = False
+                cmdSparge.BackColor = clrCmdBack
+                cmdSparge.ForeColor = clrCmdFore
+                cmdSparge.Enabled = False
 
             Else
                 ' The label is restored on every tick, because a shutdown may have replaced it.
