@@ -50,7 +50,7 @@ Partial Public Class frmGauge
 		
         Dim nLoop As Integer
         Try
-            ' Reads row 0 of goLoops and objController(0). The rest of the form also reads loops
+            ' Reads row 0 of goLoops and objController(m_UnitNumber). The rest of the form also reads loops
             ' at row 0, while UnitIni and objController elsewhere are indexed by m_UnitNumber.
             nLoop = m_LoopNumber
             MsgBox(goLoops(0, nLoop).LpName & vbCrLf _
@@ -82,7 +82,7 @@ Partial Public Class frmGauge
             & "ZeroStd    = " & goLoops(0, nLoop).ZeroStandard & vbCrLf _
             & "Sensitivity= " & goLoops(0, nLoop).Sensitivity & vbCrLf _
             & "Raw Input  = " & goLoops(0, nLoop).RawInput & vbCrLf _
-                & vbCrLf & "Gas Mix Period" & objController(0).GasMixPeriod _
+                & vbCrLf & "Gas Mix Period" & objController(m_UnitNumber).GasMixPeriod _
             , MsgBoxStyle.OkOnly)
 
         Catch ex As Exception
@@ -273,6 +273,7 @@ Partial Public Class frmGauge
             frmInNumGauge.SetLimits(CSng(TMFCMin), CSng(TMFCMax))
 
             frmInNumGauge.ShowDialog()
+            frmInNumGauge.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-TextPWMClick")
