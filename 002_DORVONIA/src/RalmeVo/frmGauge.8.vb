@@ -48,6 +48,7 @@ Partial Public Class frmGauge
 
 			frmT.SetExistingValue(sTitle, Me.txtFBand.Text)
 			frmT.ShowDialog()
+			frmT.Dispose()
 
 
             'TEST FOR CORRECT ENTRY FORMAT
@@ -86,6 +87,7 @@ Partial Public Class frmGauge
 
 			frmT.SetExistingValue(sTitle, Me.txtFGain.Text)
 			frmT.ShowDialog()
+			frmT.Dispose()
 
             ' Non-numeric text leaves the filter gain unchanged in the controller.
             If IsNumeric(txtFGain.Text) Then
@@ -119,6 +121,7 @@ Partial Public Class frmGauge
 			frmT.SetExistingValue(Globals.RM.Rs("CCTM"), Me.txtCyTime.Text)
 			frmT.SetLimits(10, 10000)
 			frmT.ShowDialog()
+			frmT.Dispose()
 
             If Not (IsNumeric(txtCyTime.Text)) Then
                 ' A non-numeric entry resets to 120 rather than to the previous value, and that
@@ -185,6 +188,7 @@ Partial Public Class frmGauge
             frmT.SetLimits(0, CInt(txtCyTime.Text))
 
             frmT.ShowDialog()
+            frmT.Dispose()
 
             If Not (IsNumeric(txtOffTime.Text)) Then
                 txtOffTime.Text = "0"
@@ -410,6 +414,7 @@ Partial Public Class frmGauge
             ' mix flow makes CSng throw, so the dialog never opens.
             frmF.SetLimits(0, fMix)
             frmF.ShowDialog()
+            frmF.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-TextPWMClick")
             If Not (EvLogger Is Nothing) Then
@@ -484,6 +489,7 @@ Partial Public Class frmGauge
 
 			frmT.SetExistingValue(sTitle, Me.txtBoost.Text)
 			frmT.ShowDialog()
+			frmT.Dispose()
 
 		Catch ex As Exception
 			MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-IntBoostClick")
@@ -536,6 +542,7 @@ Partial Public Class frmGauge
 
 			frmT.SetExistingValue(sTitle, Me.txtCutOff.Text)
 			frmT.ShowDialog()
+			frmT.Dispose()
 
 		Catch ex As Exception
 			MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-CutOffBand")
