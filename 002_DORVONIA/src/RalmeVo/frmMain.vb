@@ -1875,8 +1875,9 @@ Public Class frmMain
         btnChgPW.Visible = False
         Me.Refresh()
 
+        Dim kbdForm As frmkbd = Nothing
         Try
-            Dim kbdForm As New frmkbd
+            kbdForm = New frmkbd
             Dim sOldPW As String
             Dim sNewPW As String
 
@@ -1905,9 +1906,10 @@ Public Class frmMain
             Else
                 MsgBox("Old Password is Incorrect - Password not changed", MsgBoxStyle.OkOnly, "Vessora Security SDystem")
             End If
-            kbdForm.Dispose()
         Catch
             'Do nothing
+        Finally
+            If kbdForm IsNot Nothing Then kbdForm.Dispose()
         End Try
     End Sub
 
