@@ -84,10 +84,6 @@ Partial Public Class frmTabSetup
                         "  The system will restart to complete the change.",
                         MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "QUAVOVEX Process Control")
 
-                If Not objControlBus Is Nothing Then
-                    objControlBus.PauseBusCommThread = True
-                    objControlBus.Dispose()
-                End If
                 Dim NewVol As String
                 NewVol = "\\.\C:"
                 Dim bytVolABC(40) As Byte
@@ -101,11 +97,15 @@ Partial Public Class frmTabSetup
                 hANY = EwfMgrOpenProtected(bytVolABC)
 
                 ' -1 is the invalid handle value. In that case the sub returns without committing
-                ' or rebooting, and the control bus has already been disposed above.
+                ' or rebooting, and the control bus is left running.
                 If hANY = -1 Then
                     MsgBox("EwfMgrOpenProtected failed - make sure volume exists.")
                     Exit Sub
                 Else
+                    If Not objControlBus Is Nothing Then
+                        objControlBus.PauseBusCommThread = True
+                        objControlBus.Dispose()
+                    End If
                     ' A failed commit is reported, but the handle is still closed and the reboot
                     ' still goes ahead.
                     If EwfMgrCommit(hANY) Then
@@ -272,10 +272,10 @@ Partial Public Class frmTabSetup
     ''' returns Nothing when there is no adapter or WMI fails.
     ''' </summary>
     Private Function GetMgmtTCPIPInfo() As String()
+        Dim moSearcher As System.Management.ManagementObjectSearcher = Nothing
+        Dim moCollection As System.Management.ManagementObjectCollection = Nothing
         Try
             Dim info(2) As String
-            Dim moSearcher As System.Management.ManagementObjectSearcher
-            Dim moCollection As System.Management.ManagementObjectCollection
             Dim moItem As System.Management.ManagementObject
             Dim sValues() As String
             moSearcher = New System.Management.ManagementObjectSearcher(
@@ -308,6 +308,9 @@ Partial Public Class frmTabSetup
 
         Catch err As System.Management.ManagementException
             MessageBox.Show("An error occurred while querying for WMI data: " & err.Message)
+        Finally
+            If Not moCollection Is Nothing Then moCollection.Dispose()
+            If Not moSearcher Is Nothing Then moSearcher.Dispose()
         End Try
         Return Nothing
     End Function
@@ -323,6 +326,7 @@ Partial Public Class frmTabSetup
 
             Dim sIPInfo As String()
             sIPInfo = GetMgmtTCPIPInfo()
+            If sIPInfo Is Nothing Then sIPInfo = New String(2) {}
 
             If Not sIPInfo(0) Is Nothing Then
                 txtIP.Text = sIPInfo(0)
