@@ -111,6 +111,7 @@ Partial Public Class frmTabSetup
         InnerNumberForm.SetChangeItem(255)
         InnerNumberForm.SetLimits(iMin, iMax)
         InnerNumberForm.ShowDialog()
+        InnerNumberForm.Dispose()
     End Sub
 
     Private Sub txtYear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtYear.Click
@@ -126,6 +127,7 @@ Partial Public Class frmTabSetup
         InnerNumberForm.SetChangeItem(255)
         InnerNumberForm.SetLimits(iMin, iMax)
         InnerNumberForm.ShowDialog()
+        InnerNumberForm.Dispose()
     End Sub
 
     Private Sub txtHours_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtHours.Click
@@ -141,6 +143,7 @@ Partial Public Class frmTabSetup
         InnerNumberForm.SetChangeItem(255)
         InnerNumberForm.SetLimits(iMin, iMax)
         InnerNumberForm.ShowDialog()
+        InnerNumberForm.Dispose()
     End Sub
 
     Private Sub txtMins_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtMins.Click
@@ -156,6 +159,7 @@ Partial Public Class frmTabSetup
         InnerNumberForm.SetChangeItem(255)
         InnerNumberForm.SetLimits(iMin, iMax)
         InnerNumberForm.ShowDialog()
+        InnerNumberForm.Dispose()
     End Sub
 
     Private Sub txtAMPM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAMPM.Click
@@ -176,6 +180,7 @@ Partial Public Class frmTabSetup
         InnerNumberForm.SetChangeItem(255)
         InnerNumberForm.SetLimits(iMin, iMax)
         InnerNumberForm.ShowDialog()
+        InnerNumberForm.Dispose()
     End Sub
 
     Private Sub cmdSetTime_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSetTime.Click
@@ -488,6 +493,7 @@ Partial Public Class frmTabSetup
         cmbFlow.Items.Clear()
         cmbFlow.Items.Add("High Flow")
         cmbFlow.Items.Add("Low Flow")
+        cmbFlow.SelectedIndex = iX
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick         'This will add the code here to fire when Screen Save is NOT the active screen.
