@@ -7,6 +7,8 @@ Namespace RalmeVo
 Partial Public Class frmTabSetup
     Inherits System.Windows.Forms.Form
 
+    Private mbRecipeLoadOk As Boolean
+
     Private Sub RefreshLogFilter()
         With cmbLogFilter
             .Items.Clear()
@@ -161,12 +163,14 @@ Partial Public Class frmTabSetup
 
             sFile = WRITEDRIVE & "RECIPES\" & SelectedRecipe
 
+            Dim sOldRecipe As String = UnitIni(miUnitNumber).RecipeFile
             lblRecipeFile.Text = SelectedRecipe
             UnitIni(miUnitNumber).RecipeFile = SelectedRecipe
 
             'Disable active vessel timer to avoid multi-threaded croscall issues
             MainForm.Timer1.Enabled = False
             LoadFile(sFile)
+            If Not mbRecipeLoadOk Then UnitIni(miUnitNumber).RecipeFile = sOldRecipe
 
             'Re-enable the active vessel timer
             MainForm.Timer1.Enabled = True
@@ -266,6 +270,7 @@ Partial Public Class frmTabSetup
                 End If
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "ERROR:Setup-RecipeDelete")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.Error, _
                                                               B310CTRL.clsQUAVOVEXEventLogger.LogTargets.Memory, _
                                                               ex.Message & ex.StackTrace)
@@ -345,10 +350,11 @@ Partial Public Class frmTabSetup
         Dim sBuffer As String
         Dim sActiveBuffer As String
         Dim pos As Integer
-        Dim LoadWait As frmProgress
+        Dim LoadWait As frmProgress = Nothing
         Dim i As Integer
         Dim FileAddress As String
 
+        mbRecipeLoadOk = False
         Try
 
             If sFileName <> gsDefFile Then
@@ -431,15 +437,21 @@ Partial Public Class frmTabSetup
             Next i
 
 
-            LoadWait.Hide()
+            LoadWait.Close()
             LoadWait = Nothing
             bNewCfgUnit = 255
+            mbRecipeLoadOk = True
         Catch ex As Exception
+            bNewCfgUnit = 255
             MsgBox(ex.Message & vbNewLine & vbNewLine & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Recipe-LoadFile")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.Error, _
                                                               B310CTRL.clsQUAVOVEXEventLogger.LogTargets.Memory, _
                                                               ex.Message & ex.StackTrace)
         Finally
+            If Not LoadWait Is Nothing Then
+                LoadWait.Close()
+                LoadWait = Nothing
+            End If
         End Try
 
     End Sub
@@ -488,7 +500,7 @@ Partial Public Class frmTabSetup
         UpdateMessage = RM.Rs("CFUPD")
 
         UpdateMessage = UpdateMessage & vbNewLine & vbNewLine & RM.Rs("CFUP3") & "  " & RM.Rs("CFUP4")
-        Ans = MsgBox(UpdateMessage, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Question + MsgBoxStyle.Critical, "QUAVOVEX Software Update")
+        Ans = MsgBox(UpdateMessage, MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.Question, "QUAVOVEX Software Update")
         If Ans <> MsgBoxResult.Yes Then Exit Sub
 
         Me.Refresh()
@@ -690,6 +702,11 @@ Partial Public Class frmTabSetup
             Next
             If Not SaveOccured Then MsgBox("Insert the USB backup device before clicking Save.", MsgBoxStyle.OkOnly, "QUAVOVEX System Backup")
         Catch ex As Exception
+            If Not frmWait Is Nothing Then
+                frmWait.Close()
+                frmWait = Nothing
+            End If
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "QUAVOVEX System Backup")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.Error, _
                                                               B310CTRL.clsQUAVOVEXEventLogger.LogTargets.Memory, _
                                                               ex.Message & ex.StackTrace)
