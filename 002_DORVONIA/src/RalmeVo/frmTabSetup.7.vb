@@ -133,10 +133,13 @@ Partial Public Class frmTabSetup
             UnitIni(miUnitNumber).RecipeFile = "None"
 
             ' The main timer is stopped while LoadFile replaces the settings and restarted
-            ' afterwards. If LoadFile throws, the catch below does not re-enable it.
+            ' afterwards. If LoadFile throws, it is restarted before the catch below logs it.
             MainForm.Timer1.Enabled = False
-            LoadFile(RT)
-            MainForm.Timer1.Enabled = True
+            Try
+                LoadFile(RT)
+            Finally
+                MainForm.Timer1.Enabled = True
+            End Try
             ChangeUnitUpdate(miUnitNumber)
         Catch ex As Exception
             If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.EXCEPTION, clsQUAVOVEXEventLogger.LogTargets.BOTH, ex.Message & ex.StackTrace)
@@ -186,8 +189,15 @@ Partial Public Class frmTabSetup
         ' Source is this unit's active configuration, e.g. unit 1 gives "D:\Active\CONTROL1.CFG".
         ' It overwrites the factory default file.
         newfilename = WRITEDRIVE & "Active\CONTROL" & CStr(miUnitNumber) & ".CFG"
+        Try
+            FileCopy(newfilename, oldfilename & ".tmp")
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Set Factory Default")
+            If EvLogger IsNot Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.EXCEPTION, clsQUAVOVEXEventLogger.LogTargets.BOTH, ex.Message & ex.StackTrace)
+            Exit Sub
+        End Try
         If Dir(oldfilename) <> "" Then DeleteFile(oldfilename) 'if the default file exists, destroy it
-        FileCopy(newfilename, oldfilename)
+        Rename(oldfilename & ".tmp", oldfilename)
         ' The copy is flushed before the commit so the new default file is on disk when the volume
         ' is committed.
         FlushFileToDisk(oldfilename)
@@ -380,6 +390,7 @@ Partial Public Class frmTabSetup
             ' out-of-range values are clamped.
             CS.SetLimits(10, 10000)
             CS.ShowDialog()
+            CS.Dispose()
             bChanged = True
             If IsNumeric(txtCyTime.Text) = False Then
                 txtCyTime.Text = "120"
@@ -411,6 +422,7 @@ Partial Public Class frmTabSetup
             ' numeric, CInt throws and the catch below reports it.
             CS.SetLimits(0, CInt(txtCyTime.Text))
             CS.ShowDialog()
+            CS.Dispose()
             bChanged = True
             If IsNumeric(txtOffTime.Text) = False Then
                 txtOffTime.Text = "0"
