@@ -248,6 +248,7 @@ Namespace RalmeVo
                 Call frmInNumber.SetExistingValue("SS Probe Char Space (mSec)", Me.txtCharSp.Text)
                 Call frmInNumber.SetLimits(10, 10000)
                 Call frmInNumber.ShowDialog()
+                frmInNumber.Dispose()
                 If IsNumeric(Me.txtCharSp.Text) = False Then
                     Me.txtCharSp.Text = "300"
                 ElseIf CInt(Me.txtCharSp.Text) > 10000 Then
@@ -578,32 +579,33 @@ SkipFromError:
 
         Private Sub btnAddUsr_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAddUsr.Click
             Try
-                Dim sNewUser As New frmkbd
-                sNewUser.Visible = False
-                sNewUser.SetPW = True
-                sNewUser.ShowDialog()
-                If sNewUser.Cancel = True Then Exit Sub
+                Using sNewUser As New frmkbd
+                    sNewUser.Visible = False
+                    sNewUser.SetPW = True
+                    sNewUser.ShowDialog()
+                    If sNewUser.Cancel = True Then Exit Sub
 
-                If sNewUser.UserName = "" Then
-                    MsgBox("Please enter a non-empty user name.", MsgBoxStyle.OkOnly, "QUAVOVEX Security System")
-                    Exit Sub
-                End If
-
-                If Not gSecurityObj Is Nothing Then
-                    Dim sUserInfo As clsUserInfo
-                    sUserInfo = gSecurityObj.GetUserByName(sNewUser.UserName)
-                    If Not sUserInfo Is Nothing Then
-                        MsgBox("This user name already exists.", MsgBoxStyle.OkOnly, "QUAVOVEX Security System")
+                    If sNewUser.UserName = "" Then
+                        MsgBox("Please enter a non-empty user name.", MsgBoxStyle.OkOnly, "QUAVOVEX Security System")
                         Exit Sub
                     End If
 
-                    lstOper.Items.Add(UCase$(sNewUser.UserName))
-                    lstOper.SelectedIndex = lstOper.Items.Count - 1
-                    lstSupv.SelectedIndex = -1
-                    lstAdmins.SelectedIndex = -1
+                    If Not gSecurityObj Is Nothing Then
+                        Dim sUserInfo As clsUserInfo
+                        sUserInfo = gSecurityObj.GetUserByName(sNewUser.UserName)
+                        If Not sUserInfo Is Nothing Then
+                            MsgBox("This user name already exists.", MsgBoxStyle.OkOnly, "QUAVOVEX Security System")
+                            Exit Sub
+                        End If
 
-                    gSecurityObj.AddUser(sNewUser.UserName, sNewUser.Password, clsUserInfo.gePermissionLevel.ePLOperator)
-                End If
+                        lstOper.Items.Add(UCase$(sNewUser.UserName))
+                        lstOper.SelectedIndex = lstOper.Items.Count - 1
+                        lstSupv.SelectedIndex = -1
+                        lstAdmins.SelectedIndex = -1
+
+                        gSecurityObj.AddUser(sNewUser.UserName, sNewUser.Password, clsUserInfo.gePermissionLevel.ePLOperator)
+                    End If
+                End Using
 
             Catch ex As Exception
 
