@@ -25,7 +25,7 @@ Module modForms
     Public Const ILRGCHARS = 50, ISMLCHARS = 51, INUMBERS = 52, IALMMSG = 53
 
     Private Declare Function SetSystemTime Lib "kernel32" _
-        (ByVal lpSystemTime As SYSTEMTIME) As Long
+        (ByRef lpSystemTime As SYSTEMTIME) As Long
 
     ''' <summary>
     ''' The ANSI entry point. lpReturnedString must already hold at least nSize characters, e.g.
@@ -37,7 +37,7 @@ Module modForms
         ByVal lpKeyName As String, _
         ByVal lpDefault As String, _
         ByVal lpReturnedString As String, _
-        ByVal nSize As Long, _
+        ByVal nSize As Integer, _
         ByVal lpFileName As String) As Long
 
     ''' <summary>
@@ -46,7 +46,7 @@ Module modForms
     ''' </summary>
     Public Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, _
                          ByVal lpReturnedString As String, _
-                         ByVal nSize As Long, _
+                         ByVal nSize As Integer, _
                          ByVal lpFileName As String) As Long
 
 
@@ -69,12 +69,12 @@ Module modForms
     ''' <summary>
     ''' Returns the time in UTC, not local time.
     ''' </summary>
-    Declare Sub GetSystemTime Lib "kernel32" (ByVal lpSystemTime As SYSTEMTIME)
+    Declare Sub GetSystemTime Lib "kernel32" (ByRef lpSystemTime As SYSTEMTIME)
 
     Public Declare Function GetSystemTimeAdjustment Lib "kernel32" _
-    (ByVal lpTimeAdjustment As Long, _
-    ByVal lpTimeIncrement As Long, _
-    ByVal lpTimeAdjustmentDisabled As Boolean) As Long
+    (ByRef lpTimeAdjustment As Integer, _
+    ByRef lpTimeIncrement As Integer, _
+    ByRef lpTimeAdjustmentDisabled As Boolean) As Long
 
 
     ''' <summary>
@@ -100,14 +100,14 @@ Module modForms
     ''' wDayOfWeek counts from 0 = Sunday.
     ''' </summary>
     Public Structure SYSTEMTIME 'The type required by the above functions.
-        Dim wYear As Integer
-        Dim wMonth As Integer
-        Dim wDayOfWeek As Integer
-        Dim wDay As Integer
-        Dim wHour As Integer
-        Dim wMinute As Integer
-        Dim wSecond As Integer
-        Dim wMilliseconds As Integer
+        Dim wYear As Short
+        Dim wMonth As Short
+        Dim wDayOfWeek As Short
+        Dim wDay As Short
+        Dim wHour As Short
+        Dim wMinute As Short
+        Dim wSecond As Short
+        Dim wMilliseconds As Short
     End Structure
 
 
