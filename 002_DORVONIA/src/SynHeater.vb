@@ -25,6 +25,7 @@ Public Class SynHeater
 
         'Add any initialization after the InitializeComponent() call
 
+        m_Mode = -1
         Mode = 0    'default
     End Sub
 
@@ -45,8 +46,7 @@ Public Class SynHeater
         Set(ByVal Value As Integer)
             Dim imgSource As Bitmap
 
-            ' Setting the current value does nothing, so the constructor's Mode = 0 leaves no
-            ' background image shown.
+            ' Setting the current value does nothing.
             If m_Mode <> Value Then
                 m_Mode = Value
                 ' Any nonzero value shows the on picture, not only CM_AUTO.
