@@ -87,7 +87,7 @@ Public Class clsOptopHLogger
     End Sub
     Private Sub AppendLineToFile(ByVal LineText As String)
         Dim fi As FileInfo
-        Dim sw As StreamWriter
+        Dim sw As StreamWriter = Nothing
         Try
             If logFilePath = "" Then
                 Exit Sub
@@ -101,10 +101,13 @@ Public Class clsOptopHLogger
             End If
             If sw IsNot Nothing Then
                 sw.WriteLine(LineText)
-                sw.Close()
             End If
 
         Catch ex As Exception
+        Finally
+            If sw IsNot Nothing Then
+                sw.Close()
+            End If
         End Try
     End Sub
 End Class
