@@ -528,6 +528,7 @@ Partial Public Class frmCalib
 
             'SET NUMBER DESIRED
             frmInNum.ShowDialog()
+            frmInNum.Dispose()
 
             ' ShowDialog blocks until entry ends, so focus moves off the text box only after the
             ' value is set.
@@ -567,6 +568,7 @@ Partial Public Class frmCalib
 
             'SET NUMBER DESIRED
             frmInNum.ShowDialog()
+            frmInNum.Dispose()
             lblFocus.Select()
 
         Catch ex As Exception

@@ -356,6 +356,7 @@ Partial Public Class frmGauge
             prof = lblSetpoint.Text
             myValue.SetExistingValue(prof, txtSetpoint.Text)
             myValue.ShowDialog()
+            myValue.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-SetpointClick")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.MinorError, B310CTRL.clsQUAVOVEXEventLogger.LogTargets.EventLog, ex.Message & ex.StackTrace)

@@ -242,6 +242,7 @@ Partial Public Class frmGauge
             prof = lblPWM.Text
             myValue.SetExistingValue(prof, txtPWM.Text)
             myValue.ShowDialog()
+            myValue.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-TextPWMClick")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.MinorError, B310CTRL.clsQUAVOVEXEventLogger.LogTargets.EventLog, ex.Message & ex.StackTrace)
@@ -278,6 +279,7 @@ Partial Public Class frmGauge
                     prof = lblNormal.Text
                     myValue.SetExistingValue(prof, txtNormal.Text)
                     myValue.ShowDialog()
+                    myValue.Dispose()
 
             End Select
         Catch ex As Exception
@@ -307,6 +309,7 @@ Partial Public Class frmGauge
             prof = lblDeadBand.Text
             myValue.SetExistingValue(prof, txtDeadband.Text)
             myValue.ShowDialog()
+            myValue.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-Hardware")
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(B310CTRL.clsQUAVOVEXEventLogger.LogType.MinorError, B310CTRL.clsQUAVOVEXEventLogger.LogTargets.EventLog, ex.Message & ex.StackTrace)
@@ -331,6 +334,7 @@ Partial Public Class frmGauge
             myValue.SetExistingValue(prof, txtIntegral.Text)
 
             myValue.ShowDialog()
+            myValue.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-Integral Click")
@@ -354,6 +358,7 @@ Partial Public Class frmGauge
             prof = lblProportional.Text
             myValue.SetExistingValue(prof, txtProportional.Text)
             myValue.ShowDialog()
+            myValue.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-txtProportional-Click")
@@ -384,6 +389,7 @@ Partial Public Class frmGauge
 
             myValue.SetExistingValue(prof, txtSetLow.Text)
             myValue.ShowDialog()
+            myValue.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-SetLowClick")
@@ -426,6 +432,7 @@ Partial Public Class frmGauge
             myValue.SetExistingValue(prof, txtSetHigh.Text)
 
             myValue.ShowDialog()
+            myValue.Dispose()
 
             ' ShowDialog blocks until the pad closes, so the high limit read here is the one
             ' present after editing. The CO2 multiplier follows it for gas type 0, or for process
@@ -472,6 +479,7 @@ Partial Public Class frmGauge
             myValue.SetExistingValue(prof, txtDspHigh.Text)
 
             myValue.ShowDialog()
+            myValue.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-DispHighClick")
@@ -500,6 +508,7 @@ Partial Public Class frmGauge
             myValue.SetExistingValue(prof, txtDspLow.Text)
 
             myValue.ShowDialog()
+            myValue.Dispose()
 
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & vbCrLf & ex.StackTrace, MsgBoxStyle.Critical, "ERROR:Gauge-DspLowClick")

@@ -973,6 +973,7 @@ Public Class frmService
         tfrm.SetChangeItem(0)
         tfrm.SetLimits(SPLimLo, SPLimHi)
         tfrm.ShowDialog()
+        tfrm.Dispose()
         '
         Setpt = source.Text
         ' The value is read back from the label after the dialog closes. With SPLimLo at 0, only
