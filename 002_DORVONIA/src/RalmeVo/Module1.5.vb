@@ -12,7 +12,7 @@ Partial Module Module1
     Public Sub ChangeZeroCalib(ByVal iUnit As Integer, ByVal iLoop As Integer, ByVal fValue As Single)
         'determine the agitator loops based on the current option page
         'selected
-        Dim l_sKeys(3), l_sSQL, sLpName As String
+        Dim l_sKeys(3), sLpName As String
         l_sKeys(0) = "CalSpanGain"          'calcurve parameters tblLoop
         l_sKeys(1) = "InputOffset"
         l_sKeys(2) = "ZeroStandard"
@@ -95,7 +95,7 @@ Partial Module Module1
     Public Sub ChangeSpanCalib(ByVal iUnit As Integer, ByVal iLoop As Integer, ByVal fValue As Single)
         'determine the agitator loops based on the current option page
         'selected
-        Dim l_sKeys(3), l_sSQL, sLpName As String
+        Dim l_sKeys(3), sLpName As String
         l_sKeys(0) = "CalSpanGain"          'calcurve parameters tblLoop
         l_sKeys(1) = "InputOffset"
         l_sKeys(2) = "ZeroStandard"
@@ -338,7 +338,7 @@ Partial Module Module1
         Dim l_sKey As String
         l_sKey = "TotalFlowRate"          'calcurve parameters tblLoop
         Try
-            Dim s(20), sTempValue As String
+            Dim s(20) As String
             Dim l_dbValue As Double
 
             l_dbValue = 0

@@ -46,7 +46,7 @@ Partial Module Module1
     Public Sub FillMainIni()
         'Initalize and fill the mainINI section array objects for loop, scale and controller sections of MAIN.INI
         Dim i, iStart, iLen As Integer
-        Dim sBuffer, sHold, sFile, sKey, sLine, sIniFile As String
+        Dim sBuffer, sFile, sKey, sLine, sIniFile As String
 
         Dim sMainBuffer As String = ""
         iStart = 0
@@ -124,7 +124,7 @@ Partial Module Module1
     Public Sub FillUnitIni(ByVal i As Integer)
         'Initalize and fill the UnitINI section array objects for loop, scale and controller sections of UNIT1.INI
         Dim iStart, iLen As Integer
-        Dim sBuffer, sHold, sFile, sLoopFile, sKey, sLine, sIniFile, sCntl, sTMFC, sBKFile As String
+        Dim sBuffer, sFile, sLoopFile, sKey, sLine, sIniFile, sCntl, sTMFC, sBKFile As String
 
         Dim sLoopBuffer As String = ""
         iStart = 0
@@ -449,7 +449,7 @@ Partial Module Module1
 
     Public Sub SaveIniValue(ByVal Sitem As String, ByVal sNewValue As String)
         'Saves value to the main ini file.
-        Dim i, iStart, iEnd, iLen As Integer
+        Dim iStart, iEnd As Integer
         Dim sFile, sKey, sLeft, sRight, sIniFile, sLine, sVal As String
 
         Dim sLoopBuffer As String = ""
@@ -523,7 +523,7 @@ Partial Module Module1
 
     Public Sub SaveControlIniValue(ByVal Unit As Integer, ByVal Sitem As String, ByVal sNewValue As String)
         'Saves value to the unit's control ini file.
-        Dim i, iStart, iEnd, iLen As Integer
+        Dim iStart, iEnd As Integer
         Dim sFile, sKey, sLeft, sRight, sIniFile, sLine, sVal As String
 
         Dim sLoopBuffer As String = ""

@@ -16,10 +16,6 @@ Partial Module Module1
     ''' only logged, with no message box.
     ''' </summary>
     Public Sub SendUnitIniToDLL(ByVal iUnit As Integer)
-        Dim sDBKey As String
-        Dim sDBValue As String
-        Dim sDBSection As String
-        Dim iLp As Integer
 
         Try
 
@@ -188,7 +184,6 @@ Partial Module Module1
     Public Function GetFSValue(ByVal iUnit As Integer, ByVal iLoop As Integer, _
                                ByVal sSection As String) As String
         Dim bFermValid As Boolean
-        Dim sMode As String
         Dim iType As Integer
 
         Dim sFSValue As String
@@ -475,12 +470,9 @@ Partial Module Module1
     ''' </summary>
     Public Function GetFileCurAlarms(ByVal iUnit As Integer, ByVal iLoop As Integer, ByRef sary() As AlarmStruct) As Integer
         Dim sAlarmFile As String
-        Dim iIndex As Integer
         Dim sReadLine As String
         Dim sFirstchar As String
         Dim sr As StreamReader
-        Dim sAlm As AlarmStruct
-        Dim sData As String
         Dim iAlmIndex As Integer = 0
         Dim iCount As Integer
         ReDim sary(0)
@@ -582,10 +574,8 @@ Partial Module Module1
     ''' </summary>
     Public Function GetNewCurAlarmIndex(ByVal sfile As String) As Integer
         Dim sr As StreamReader
-        Dim sAlarmsFile As String
         Dim sReadLine As String
         Dim sFirstchar As String
-        Dim iItmCnt As Integer
         Dim stAlm As AlarmStruct
 
         Dim iresult As Integer = 0
@@ -667,12 +657,9 @@ Partial Module Module1
     Public Function GetFileHisAlarms(ByVal iUnit As Integer, ByVal iLoop As Integer, ByRef sary() As AlarmStruct) As Integer
 
         Dim sAlarmFile As String
-        Dim iIndex As Integer
         Dim sReadLine As String
         Dim sFirstchar As String
         Dim sr As StreamReader
-        Dim sTimeFlt As String
-        Dim sTimeOut As String
 
 
         Try

@@ -9,7 +9,6 @@ Partial Public Class frmCasc1
         Dim lContinue As Boolean
         Dim iMainLoop As Integer
         Dim iMainCombo As Integer
-        Dim iMainItem As Integer
         Dim Lp1Item As LpItems
         Dim ComboItem As SimpleLpItems
         Dim iIdx As Integer

@@ -12,8 +12,6 @@ Partial Public Class frmGauge
         'Purpose:   Fill Pulse Width Modulation Period
         '              This is only done for heating and cooling type loops
         Dim sTemp As Double
-        Dim nLoop As Integer
-        Dim nGasLoop As Integer
 
         ' Without hardware the loop tables are not read and the fields keep their text.
         If bHasHdw = False Then Return

@@ -321,9 +321,7 @@ Partial Public Class frmGauge
 		
 		Dim MyPackage As clsSCPackage = New clsSCPackage
 		Dim objGasMod As clsB310HdwModule
-		Dim MySCSN As Integer
 		Dim MyIndex As Integer
-		Dim MyResult As Boolean
 		
 		
 

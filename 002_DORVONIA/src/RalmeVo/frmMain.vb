@@ -672,7 +672,6 @@ Public Class frmMain
         Try
             Dim iNumButtons As Integer = 0
             Dim iLastButton As Integer = 0
-            Dim iWidth As Integer
 
             Panel3.Left = 2
             Panel3.Width = 796
@@ -938,8 +937,6 @@ Public Class frmMain
         ' the panel5 buttons, and then moves on to screen order
         Dim iTemp1 As Integer
         Try
-            Dim iMaint As Integer
-            Dim iPort As Integer
             LogOffTimer = 0
             Dim iSpc As Integer = 0
 

@@ -186,7 +186,7 @@ Partial Public Class frmTabSetup
     Private Sub cmdSetTime_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSetTime.Click
         'date string looks like "1/23/2004"
         'time string looks like "12:07:33"
-        Dim iMaxDays, idex, imonth, iday As Integer
+        Dim iMaxDays, imonth, iday As Integer
         Dim strTime, strDate As String
         Dim tempstr As String
         Dim slash As String

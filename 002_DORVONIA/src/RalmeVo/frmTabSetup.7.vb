@@ -38,7 +38,6 @@ Partial Public Class frmTabSetup
         End If
         Try
             Dim oldfilename As String
-            Dim newfilename As String
             Dim fileNamePtr() As Byte
             Dim Ptr As Integer
 
