@@ -319,7 +319,6 @@ Partial Public Class frmGauge
 	
 	Private Sub OverrideGasLps()
 		
-		Dim MyPackage As clsSCPackage = New clsSCPackage
 		Dim objGasMod As clsB310HdwModule
 		Dim MyIndex As Integer
 		
