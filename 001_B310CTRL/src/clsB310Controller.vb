@@ -587,7 +587,6 @@ Public Class clsB310Controller
             For i = 0 To 14
                 If i <> 9 Then
                     objHdwModule(i) = New clsB310HdwModule(i, Me)
-                    Dim HdwMod = objHdwModule(i)    ' at this point in time not set to None
                 End If
             Next
             Dim OutT As clsB310Loop.OutType
@@ -596,7 +595,6 @@ Public Class clsB310Controller
                 For i = 0 To 31
                     If objLoop(i) Is Nothing Then
                         objLoop(i) = New clsB310Loop(i, Me)
-                        Dim Lo As clsB310Loop = objLoop(i)
                     End If
                 Next
                 miNumLoops = 32

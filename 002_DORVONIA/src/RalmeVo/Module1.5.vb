@@ -294,8 +294,6 @@ Partial Module Module1
                     ' negative output leaves it unchanged. The step is calibrated rate times
                     ' output fraction, so 2.0 at 50% output adds 1.0 on each call.
                     dTotFlowRate = dTotFlowRate + ((dCalFlowRate) * (dOutput / 100))
-                Else
-                    dTotFlowRate = dTotFlowRate
                 End If
             Else    'run as a CURRENT input ua/min ==> uL/min
                 dOutput = goLoops(iUnit, iLoop).CurrValue
@@ -303,8 +301,6 @@ Partial Module Module1
                     ' In current mode the live value is divided by 60 before it is added, so 90
                     ' adds 1.5.
                     dTotFlowRate = dTotFlowRate + dOutput / 60
-                Else
-                    dTotFlowRate = dTotFlowRate
                 End If
             End If
 

@@ -459,7 +459,6 @@ Partial Module Module1
             If Not EvLogger Is Nothing Then EvLogger.LogEvent(clsQUAVOVEXEventLogger.LogType.Errors, clsQUAVOVEXEventLogger.LogTargets.All, exp.Message & exp.StackTrace)
             ' On any parse error the partly filled sResult is not returned. The function yields
             ' its default value instead.
-            AlarmStringToStruct = AlarmStringToStruct
         Finally
         End Try
 
