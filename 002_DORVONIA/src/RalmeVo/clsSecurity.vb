@@ -36,7 +36,6 @@ Public Class clsSecurity
                 End If
 
             Loop While iBytes = 64
-            oRead.Close()
         Catch ex As Exception
             m_Users.Clear()
             bGood = False

@@ -437,8 +437,6 @@ Partial Public Class frmTabSetup
             Next i
 
 
-            LoadWait.Close()
-            LoadWait = Nothing
             bNewCfgUnit = 255
             mbRecipeLoadOk = True
         Catch ex As Exception
