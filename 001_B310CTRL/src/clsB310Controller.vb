@@ -829,7 +829,7 @@ Public Class clsB310Controller
                     End If
 
                     ' Turn off gas mix valves if no control on currently or gas mix cycle never run yet
-                    If objHdwModule(3) IsNot Nothing And mbLoopActive Then
+                    If objHdwModule(3) IsNot Nothing Then
                         objHdwModule(3).SetSPWM(clsB310HdwModule.OutDevIdxs.CO2_PrimOut, miGasMixPer, miCO2Duty)
                         objHdwModule(3).SetSPWM(clsB310HdwModule.OutDevIdxs.N2_PrimOut, miGasMixPer, miN2Duty)
                         ' The overlay outputs are only written when module 3 reports a firmware
@@ -1024,10 +1024,11 @@ Public Class clsB310Controller
         End Get
         Set(ByVal value As Integer)
             ' The interval is changed under the control mutex so it never takes effect in the
-            ' middle of a pass. Change restarts the period from now.
+            ' middle of a pass. Change restarts the period from now; an inactive controller's timer
+            ' stays stopped, and SetActive starts it with the new interval.
             mCtrlMutex.WaitOne()
             mControlInterval = value
-            If objControlTmr IsNot Nothing Then
+            If objControlTmr IsNot Nothing And mbActive Then
                 objControlTmr.Change(value, value)
             End If
             mCtrlMutex.ReleaseMutex()

@@ -67,6 +67,33 @@ Public Class ControlPassTests
     End Sub
 
     <Fact>
+    Public Sub GasValveClosesOnceTheLastLoopGoesInactive()
+        Dim oMix As clsB310HdwModule = oCtrl.HdwModules(3)
+        Dim oGas As clsB310Loop = oCtrl.Loops(1)
+        oMix.SetActive(True)
+        oGas.LoopType = clsB310Loop.LpType.LT_GAS
+        Assert.True(oGas.AssignOutputDevA(3, 0, clsB310Loop.OutType.OT_SPWM)) ' CO2 sparge valve
+        oGas.SPHighLimit = 100
+        oGas.ControlMode = clsB310Loop.ContMode.CM_MANUAL
+        oGas.SetPoint = 50
+        oGas.Active = True
+        Dim fDuty As Func(Of Integer) = Function() oMix.Outputs(2) + oMix.Outputs(3) * 256
+        Assert.True(WaitFor(Function() fDuty() > 0), "duty " & fDuty())
+        oGas.Active = False
+        oLoop.Active = False
+        Assert.True(WaitFor(Function() fDuty() = 0), "duty " & fDuty())
+    End Sub
+
+    <Fact>
+    Public Sub IntervalSetOnAnInactiveControllerRunsNoPass()
+        oCtrl.SetActive(False)
+        Dim lPasses As Long = oCtrl.ControlPassCount
+        oCtrl.ControlTimerInterval = 100
+        Threading.Thread.Sleep(600)
+        Assert.Equal(lPasses, oCtrl.ControlPassCount)
+    End Sub
+
+    <Fact>
     Public Sub DeviceOnTheEmptyModuleSlotIsRefusedAndTheLoopKeepsItsOwn()
         ' Slot 9 never holds a module.
         Assert.False(oLoop.AssignInputDev(9, 0, clsB310Loop.InType.IT_ANALOG))
