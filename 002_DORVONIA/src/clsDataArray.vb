@@ -72,7 +72,6 @@ Class clsDataArray
             Dim idx As Integer
             Dim idxOld As Integer
             Dim i As Integer
-            Dim inc As Integer
             Dim newItvl As Integer
 
             ' Rounds down to a multiple of the 5 s tick, minimum 5: 17 gives 15, and 3 gives
@@ -84,25 +83,25 @@ Class clsDataArray
             If newItvl = miLogInterval Then
                 Exit Property
             ElseIf newItvl > miLogInterval Then
-                ' Going from 5 to 15 gives inc 3, so every third stored sample is kept and
-                ' packed toward the newest end. The loop runs from newest backward, so each
-                ' source slot is read before it is overwritten.
-                inc = newItvl \ miLogInterval
-                For i = 1 To ((UBound(masDataArray) + 1) \ inc)
+                ' Going from 5 to 15, every third stored sample is kept and packed toward the
+                ' newest end; from 10 to 15, new sample i is old sample i * 15 \ 10 back. The
+                ' loop runs from newest backward, so each source slot is read before it is
+                ' overwritten.
+                For i = 1 To ((UBound(masDataArray) + 1) * miLogInterval \ newItvl)
                     'Copy older point forward in time
                     idx = miLogPosition - i
                     If idx < 0 Then
                         idx = idx + UBound(masDataArray) + 1
                     End If
-                    idxOld = miLogPosition - (i * inc)
+                    idxOld = miLogPosition - (i * newItvl \ miLogInterval)
                     If idxOld < 0 Then
                         idxOld = idxOld + UBound(masDataArray) + 1
                     End If
                     masDataArray(idx) = masDataArray(idxOld)
                 Next i
-                ' The older slots now have no source and are set to the empty marker. For inc
-                ' 3 that is every slot more than 2880 back.
-                For i = ((UBound(masDataArray) + 1) \ inc) + 1 To UBound(masDataArray)
+                ' The older slots now have no source and are set to the empty marker. For 5 to
+                ' 15 that is every slot more than 2880 back.
+                For i = ((UBound(masDataArray) + 1) * miLogInterval \ newItvl) + 1 To UBound(masDataArray)
                     idx = miLogPosition - i
                     If idx < 0 Then
                         idx = idx + UBound(masDataArray) + 1
@@ -110,17 +109,17 @@ Class clsDataArray
                     masDataArray(idx) = 1.0E+20
                 Next i
             ElseIf newItvl < miLogInterval Then
-                ' Going from 15 to 5 gives inc 3, so each old sample is repeated three times.
-                ' The loop runs from the oldest slot forward, because each source lies no
-                ' further back than its target and must be read first.
-                inc = miLogInterval \ newItvl
+                ' Going from 15 to 5, each old sample is repeated three times; from 15 to 10,
+                ' new sample k back is old sample k * 10 / 15 back, rounded up. The loop runs
+                ' from the oldest slot forward, because each source lies no further back than
+                ' its target and must be read first.
                 For i = 1 To UBound(masDataArray)
                     'Copy older point forward in time
                     idx = miLogPosition - (UBound(masDataArray) + 1 - i)
                     If idx < 0 Then
                         idx = idx + UBound(masDataArray) + 1
                     End If
-                    idxOld = miLogPosition - ((UBound(masDataArray) + inc - i) \ inc)
+                    idxOld = miLogPosition - (((UBound(masDataArray) + 1 - i) * newItvl + miLogInterval - 1) \ miLogInterval)
                     If idxOld < 0 Then
                         idxOld = idxOld + UBound(masDataArray) + 1
                     End If

@@ -60,6 +60,30 @@ Public Class TrendTests
     End Sub
 
     <Fact>
+    Public Sub SampleRateChangeByHalfAStepResamplesByThatRatio()
+        ' Temp setpoints 31 to 36 logged 10 s apart in a buffer of the test's own.
+        Dim oTemp As B310CTRL.clsB310Loop = goLoops(0, 1)
+        Dim fOld As Single = oTemp.SetPoint
+        Dim oArr As New clsDataArray(goLoops) With {.UnitNumber = 0, .LoopNumber = 1, .LogInterval = 10}
+        Try
+            For i As Integer = 31 To 36
+                oTemp.SetPoint = i
+                oArr.LogSP()
+                oArr.LogSP()
+            Next
+        Finally
+            oTemp.SetPoint = fOld
+        End Try
+        ' 15 s: 30 s back is the sample 30 s old (34), 60 s back the oldest (31).
+        oArr.LogInterval = 15
+        Assert.Equal({"36.0", "34.0", "31.0"}, {oArr.GetLoggerData(15), oArr.GetLoggerData(30), oArr.GetLoggerData(60)})
+        ' Back to 10 s: each takes the next older 15 s sample, 20 s back the 30 s one (34) and
+        ' 50 s back the 60 s one (31).
+        oArr.LogInterval = 10
+        Assert.Equal({"34.0", "31.0"}, {oArr.GetLoggerData(20), oArr.GetLoggerData(50)})
+    End Sub
+
+    <Fact>
     Public Sub PenSettingsAreStoredAndKeptAfterReopeningAndRestart()
         Dim sOld As String = IO.File.ReadAllText(sCfg)
         Try
