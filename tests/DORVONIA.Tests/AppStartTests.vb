@@ -61,6 +61,10 @@ Public Class AppStartTests
         Assert.Null(App.OnUi(Function() gSecurityObj.CurrentUser))
         Assert.Equal(PL_NONE, App.OnUi(Function() CurrentPrivilegeLevel))
 
+        ' The code once built into the program resets nothing without the setting.
+        LogOn("security", "RESET_CODE_PLACEHOLDER")
+        Assert.True(App.OnUi(Function() gSecurityObj.CurrentUser Is Nothing And gSecurityObj.Enabled And gSecurityObj.GetUserByName("OPER1") IsNot Nothing))
+
         LogOn("OPER1", "pw1")
         Assert.True(App.WaitFor(Function() CurrentPrivilegeLevel = PL_OPER))
         Assert.True(App.OnUi(Function() App.Main.btnCal.Enabled))

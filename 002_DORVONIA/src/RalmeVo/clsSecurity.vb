@@ -104,7 +104,10 @@ Public Class clsSecurity
         Dim userItem As clsUserInfo
         m_CurrentUser = Nothing
 
-        If User = "security" And PW = "RESET_CODE_PLACEHOLDER" Then
+        ' The service reset (user "security") takes its code from the setting DORVONIA_SECURITYRESET;
+        ' without it no code resets security.
+        Dim sReset As String = Environment.GetEnvironmentVariable("DORVONIA_SECURITYRESET")
+        If User = "security" And sReset <> "" And PW = sReset Then
             If System.IO.File.Exists(m_File) Then
                 System.IO.File.Delete(m_File)
             End If
