@@ -60,6 +60,16 @@ Public Class ServiceTests
             App.OnUi(Sub() AppFixture.Tap(frm.btnSGOff))
             Assert.True(App.WaitFor(Function() Outputs(3).Contains("SPWM0=0/2000 SPWM1=0/2000 SPWM2=0/2000 SPWM3=0/2000")), Outputs(3))
             Assert.Equal(System.Drawing.Color.Red, App.OnUi(Function() frm.btnSGOff.BackColor))
+            ' Without the unit's controller a gas button does nothing, as the other buttons.
+            App.OnUi(Sub()
+                         Dim oCtrl = objController(0)
+                         objController(0) = Nothing
+                         Try
+                             AppFixture.Tap(frm.btnSGCO2)
+                         Finally
+                             objController(0) = oCtrl
+                         End Try
+                     End Sub)
         Finally
             CloseService()
         End Try

@@ -94,6 +94,13 @@ Public Class SetupHardwareTests
                                      AppFixture.Tap(f.btnClrErrs)
                                      Return objController(0).HdwModules(0).GoodCount + objController(0).HdwModules(0).ErrorCount
                                  End Function))
+        ' The last row selected, and the next listing is one module shorter.
+        Assert.Equal(-1, App.OnUi(Function()
+                                      f.Unit1Modules.SelectedIndex = f.Unit1Modules.Items.Add("15|Gone|Active|000000|0|")
+                                      f.tabSetup.SelectedIndex = 0
+                                      f.tabSetup.SelectedIndex = 3
+                                      Return f.Unit1Modules.SelectedIndex
+                                  End Function))
     End Sub
 
     <Fact>
@@ -124,6 +131,16 @@ Public Class SetupHardwareTests
             Assert.True(App.OnUi(Function() f.grpBrooks.Visible And objController(0).HdwModules(10).TMFCType = "Brooks"))
             App.Keyboard(Sub() AppFixture.Tap(f.txtTMFCSN1), "12345678")
             Assert.True(App.WaitFor(Function() UnitIni(0).TMFCCalGain(1) = "12345678"))
+            ' A TMFC refresh while the unit's controller is absent leaves the lamps as they are.
+            App.OnUi(Sub()
+                         Dim oCtrl = objController(0)
+                         objController(0) = Nothing
+                         Try
+                             f.chkOvlTMFC.Checked = Not f.chkOvlTMFC.Checked
+                         Finally
+                             objController(0) = oCtrl
+                         End Try
+                     End Sub)
         Finally
             App.OnUi(Sub() AppFixture.Tap(f.optBurk))
         End Try

@@ -60,7 +60,7 @@ Public Class frmService
                 ElseIf nModI < 100 Then
                     i = objController(mUnit).HdwModules(0)
                     If i Is Nothing Then Exit Sub
-                    i.OverrideSPWM(9, 2000, 2000)
+                    i.OverrideSPWM(4, 2000, 2000)
                 End If
 
             Else
@@ -1013,6 +1013,7 @@ Public Class frmService
 
         Dim i As B310CTRL.clsB310HdwModule
 
+        If objController(mUnit) Is Nothing Then Exit Sub
         If source.FlatStyle = Windows.Forms.FlatStyle.Standard Then
 
             ' TabIndex tells the two mixers apart: sparge buttons use 100 to 104 and overlay

@@ -135,8 +135,8 @@ Partial Public Class frmTabSetup
                 Next i
             End If
             ' The selection is restored by position, not by content, so after a rescan it can
-            ' point at a different module.
-            Unit1Modules.SelectedIndex = nPrevItem
+            ' point at a different module, or at none when the list is now shorter.
+            If nPrevItem < Unit1Modules.Items.Count Then Unit1Modules.SelectedIndex = nPrevItem
             Unit1Modules.EndUpdate()
         End With
 
@@ -327,7 +327,7 @@ Partial Public Class frmTabSetup
 
         If UnitIni(miUnitNumber).TMFCType = "Brooks" Then
             optBrooks.Checked = True
-            If grpBrooks.Visible = True Then
+            If grpBrooks.Visible = True And Not objController(miUnitNumber) Is Nothing Then
 
                 If objController(miUnitNumber).HdwModules(10).TMFCID Is Nothing = False Then
                     picTMFC1.Image = picTMFCOn.Image
