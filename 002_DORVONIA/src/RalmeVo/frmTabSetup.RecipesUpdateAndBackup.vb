@@ -524,37 +524,47 @@ Partial Public Class frmTabSetup
         frmWait.Show()
         frmWait.Refresh()
 
-        FileSource = CStr(lstUpdateFiles.SelectedItem) & "\"
-        System.IO.Directory.CreateDirectory(WRITEDRIVE & "UPDATE\")
-        frmWait.pbProgress.Value = 2
-        frmWait.Refresh()
+        ' The bus is closed by now, so a failed copy is shown and the program ends as it does
+        ' after an update.
+        Try
+            FileSource = CStr(lstUpdateFiles.SelectedItem) & "\"
+            System.IO.Directory.CreateDirectory(WRITEDRIVE & "UPDATE\")
+            frmWait.pbProgress.Value = 2
+            frmWait.Refresh()
 
-        CopyFilesRecursive(FileSource, WRITEDRIVE & "UPDATE\")
+            CopyFilesRecursive(FileSource, WRITEDRIVE & "UPDATE\")
 
 
-        'Copy the file to load to root directory of D drive
-        ExeTarget = WRITEDRIVE & "NBSSOFTUPDATE.EXE"
+            'Copy the file to load to root directory of D drive
+            ExeTarget = WRITEDRIVE & "NBSSOFTUPDATE.EXE"
 
-        If System.IO.File.Exists(ExeTarget) Then System.IO.File.Delete(ExeTarget)
-        With frmWait
-            .pbProgress.Value = 20
-            .Refresh()
-        End With
+            If System.IO.File.Exists(ExeTarget) Then System.IO.File.Delete(ExeTarget)
+            With frmWait
+                .pbProgress.Value = 20
+                .Refresh()
+            End With
 
-        If System.IO.File.Exists(WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE") Then
-            FileSource = WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE"
-        Else
-            'Look for a file in the base directory
-            FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE.EXE"
-            iVersion = 1
-            Do While System.IO.File.Exists(READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE")
-                FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE"
-                iVersion = iVersion + 1
-            Loop
+            If System.IO.File.Exists(WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE") Then
+                FileSource = WRITEDRIVE & "UPDATE\DRIVE_C\DORVONIA\NBSSOFTUPDATE.EXE"
+            Else
+                'Look for a file in the base directory
+                FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE.EXE"
+                iVersion = 1
+                Do While System.IO.File.Exists(READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE")
+                    FileSource = READDRIVE & "DORVONIA\NBSSOFTUPDATE" & CStr(iVersion) & ".EXE"
+                    iVersion = iVersion + 1
+                Loop
 
-        End If
+            End If
 
-        FileCopy(FileSource, ExeTarget)
+            FileCopy(FileSource, ExeTarget)
+        Catch ex As Exception
+            frmWait.Hide()
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "QUAVOVEX Software Update")
+            Me.Close()
+            MainForm.Close()
+            End
+        End Try
 
         'Launch new application
         frmWait.Hide()
