@@ -60,7 +60,6 @@ Public Class clsB310Controller
     Private miUnitType As Integer = -1
     Private msMainVersion As String
     Private mbControlFlag As Boolean
-    Private mbLoopActive As Boolean
     Private moStateObj As StateObject
     Private mfMixTotalFlow As Single
     Private mfMixMinFlow As Single
@@ -800,10 +799,8 @@ Public Class clsB310Controller
                     miO2Duty = 0
                     miN2Duty = 0
                     miCO2Duty = 0
-                    mbLoopActive = False
                     For i = 0 To 31
                         If objLoop(i).Active Then
-                            mbLoopActive = True
                             If ActivityLog.Logger IsNot Nothing Then
                                 ActivityLog.Logger.LogEvent(clsQUAVOVEXEventLogger.LogType.DEBUG, clsQUAVOVEXEventLogger.LogTargets.FILE, "Running control function for loop " & i & ".")
                             End If
